@@ -1,0 +1,1131 @@
+using SELVINIA.Enums;
+namespace SELVINIA.DAL
+{
+    using SELVINIA.DAL;
+    using SELVINIA.Helpers;
+    using System;
+    using System.Collections.Generic;
+    using System.Data.Linq;
+    using System.Linq;
+
+    /// <summary>
+    /// Approval row for one approver on one scanned invoice. Nullable database columns are mapped
+    /// to non-null defaults (0 or false) when read.
+    /// </summary>
+    public class WorkflowApproveInvoiceDAL
+    {
+        public long ID { get; set; }
+        public long? KingConfigID { get; set; }
+        public long InvoiceID { get; set; }
+        public long ApproverID { get; set; }
+        public Enums.Enums.ApproveInvoiceStatus ApprovalStatus { get; set; }
+        public DateTime ApproveBeforeDate { get; set; }
+        public string Comments { get; set; }
+
+        public DateTime AddedDate { get; set; }
+        public DateTime LastUpdated { get; set; }
+        public string ApproveInvoiceGUID { get; set; }
+        public string ApproverName { get; set; }
+        public string ApproverEmail { get; set; }
+        public string ApproverGUID { get; set; }
+        public int ApproveOrder { get; set; }
+        public bool DoNotBlockInvoice { get; set; }
+        public int MatchingRules { get; set; }
+        public int MinimumApprovers { get; set; }
+        public long ApproverGroup { get; set; }
+        public int ApproverGroupOrder { get; set; }
+        public long ForwardToApproverID { get; set; }
+        public long CreatedByApproverID { get; set; }
+        public string CreatedByApproverComment { get; set; }
+        public string ApproverCommentForNextApprover { get; set; }
+        public bool Archived { get; set; }
+        public bool LockForwarding { get; set; }
+        public bool SyncToPortal { get; set; }
+        public string TemporaryPDFLocation { get; set; }
+        public DateTime? InvoicePortalAddedDate { get; set; }
+        public DateTime? InvoicePortalLastUpdated { get; set; }
+        public bool? SentDeletedToPortal { get; set; }
+        public bool? SentFinishedToPortal { get; set; }
+        public string PortalApprovalGUID { get; set; }
+        public bool hasPreviousUserApprovedInvoice { get; set; }
+
+        /// <summary>
+        /// Only non-archived rows count, and a null Archived is treated as not archived.
+        /// Whitespace-only comments are treated as no comment.
+        /// </summary>
+        public static bool ContainsComments(long InvoiceID)
+        {
+            var queryapprovers = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                queryapprovers = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                                  where approveinvoice.InvoiceID == InvoiceID
+                                  && approveinvoice.Archived.GetValueOrDefault(false) != true
+                                  select new WorkflowApproveInvoiceDAL
+                                  {
+                                      Comments = approveinvoice.Comments
+                                  }).ToList();
+
+                if (queryapprovers.Any(x => !string.IsNullOrWhiteSpace(x.Comments)))
+                    return true;
+            }
+            return false;
+        }
+
+        /// <summary>
+        /// Null and 0 both mean not edited. The invoice itself is checked first, then its split
+        /// totals; any split row edited by an approver is enough.
+        /// </summary>
+        public static bool ApproverEdited(long InvoiceID)
+        {
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+
+                long? query = (from approveinvoice in m_DataContext.GetTable<SQL.BatchScannedInvoice>()
+                               where approveinvoice.ID == InvoiceID
+                               select approveinvoice.EditedByApproverID).FirstOrDefault();
+
+                if (query != null && query != 0)
+                    return true;
+
+                var queries =
+                    from approveinvoice in m_DataContext.GetTable<SQL.SplitInvoiceTotal>()
+                    where approveinvoice.ScannedInvoiceID == InvoiceID
+                    select approveinvoice;
+
+                if (queries.Any(x => x.EditedByApproverID != null && x.EditedByApproverID != 0))
+                    return true;
+            }
+
+            return false;
+        }
+
+        /// <summary>
+        /// Renumbers ApproveOrder in place into one running counter across all groups, so the
+        /// result is a dense 1, 2, 3 ... sequence. Rows that share a group and an original order
+        /// keep a shared number. The counter is never reset per group; it keeps rising. Example:
+        /// group 1 with orders 5, 5, 9 and group 2 with order 3 become 1, 1, 2 and 3. Archived
+        /// rows, status 99 rows and rows of the given admin approver are skipped and keep their
+        /// stored order, but they are still in the returned list, which is the same list instance
+        /// that was passed in.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> CalculateNiceApproveOrder(List<WorkflowApproveInvoiceDAL> approveinvoices, long SELVINIAAdminID)
+        {
+            long ApproverGroupTemp = 0;
+            int ApproveOrderTemp = 0;
+            int ApproveOrderCounter = 0;
+
+            foreach (WorkflowApproveInvoiceDAL approvalinvoice in approveinvoices.Where(x => !x.Archived && x.ApprovalStatus != (Enums.Enums.ApproveInvoiceStatus) 99 && x.ApproverID != SELVINIAAdminID).OrderBy(x => x.ApproverGroup).ThenBy(x => x.ApproverGroupOrder).ThenBy(x => x.ApproveOrder).ThenBy(x => x.ApproverID))
+            {
+                // ApproverGroupTemp starts at 0 and the check requires it to be non-zero. So the
+                // first row always takes a new number, and rows in group 0 never share one, even
+                // when their orders match.
+                if (approvalinvoice.ApproverGroup == ApproverGroupTemp &&
+                    ApproverGroupTemp != 0)
+                {
+                    // Consecutive rows with the same original order inside one group get the same
+                    // counter value. This only holds because the sort above puts equal orders next
+                    // to each other; changing the sort keys changes the numbering.
+                    if (ApproveOrderTemp == approvalinvoice.ApproveOrder)
+                    {
+                        ApproveOrderTemp = approvalinvoice.ApproveOrder;
+                        approvalinvoice.ApproveOrder = ApproveOrderCounter;
+                    }
+                    else
+                    {
+                        ApproveOrderTemp = approvalinvoice.ApproveOrder;
+                        ApproveOrderCounter = ApproveOrderCounter + 1;
+                        approvalinvoice.ApproveOrder = ApproveOrderCounter;
+                    }
+                }
+                else
+                {
+                    ApproveOrderTemp = approvalinvoice.ApproveOrder;
+                    ApproveOrderCounter = ApproveOrderCounter + 1;
+                    approvalinvoice.ApproveOrder = ApproveOrderCounter;
+                }
+
+                ApproverGroupTemp = approvalinvoice.ApproverGroup;
+            }
+
+            return approveinvoices;
+        }
+
+        /// <summary>
+        /// ID 0 returns an empty name without a lookup.
+        /// </summary>
+        private static string GetApproverName(long ApproverID)
+        {
+            if (ApproverID == 0) return "";
+            WorkflowApproverDAL approver = new WorkflowApproverDAL();
+            WorkflowApproverDAL currentapprover = approver.GetWorkflowApproverByID(ApproverID);
+            return currentapprover.Name;
+        }
+
+        /// <summary>
+        /// Returns a list with at most the one row matching the key. An unknown ID gives an empty
+        /// list, not null.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetApproveInvoiceByApproveInvoiceID(long ApproveInvoiceID)
+        {
+            List<WorkflowApproveInvoiceDAL> query = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    query = m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             .Where(approveinvoice => approveinvoice.ID == ApproveInvoiceID)
+                             .Select(x => new WorkflowApproveInvoiceDAL
+                             {
+                                 ID = x.ID,
+                                 AddedDate = x.AddedDate,
+                                 ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                                 ApproveBeforeDate = x.ApproveBeforeDate,
+                                 ApproverID = x.ApproverID,
+                                 Comments = x.Comments,
+                                 InvoiceID = x.InvoiceID,
+                                 LastUpdated = x.LastUpdated,
+                                 ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                 PortalApprovalGUID = x.PortalApprovalGUID,
+                                 ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
+                                 DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
+                                 MatchingRules = x.MatchingRules.GetValueOrDefault(),
+                                 MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
+                                 InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                                 InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                                 SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                                 SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                                 ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                                 ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                                 Archived = x.Archived.GetValueOrDefault(false),
+                                 LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                                 SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                                 CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                                 CreatedByApproverComment = x.CreatedByApproverComment,
+                                 ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                                 ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                                 TemporaryPDFLocation = x.TemporaryPDFLocation
+
+                             }).ToList();
+                }
+                catch { throw; }
+            }
+
+            return query;
+        }
+
+        /// <summary>
+        /// More than one row can share a portal GUID, so all matches are returned.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetApproveInvoiceByApprovalGUID(string ApprovalGUID)
+        {
+            List<WorkflowApproveInvoiceDAL> query = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    query = m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             .Where(approveinvoice => approveinvoice.PortalApprovalGUID == ApprovalGUID)
+                             .Select(x => new WorkflowApproveInvoiceDAL
+                             {
+                                 ID = x.ID,
+                                 AddedDate = x.AddedDate,
+                                 ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                                 ApproveBeforeDate = x.ApproveBeforeDate,
+                                 ApproverID = x.ApproverID,
+                                 Comments = x.Comments,
+                                 InvoiceID = x.InvoiceID,
+                                 LastUpdated = x.LastUpdated,
+                                 ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                 PortalApprovalGUID = x.PortalApprovalGUID,
+                                 ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
+                                 DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
+                                 MatchingRules = x.MatchingRules.GetValueOrDefault(),
+                                 MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
+                                 InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                                 InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                                 SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                                 SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                                 ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                                 ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                                 Archived = x.Archived.GetValueOrDefault(false),
+                                 LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                                 SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                                 CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                                 CreatedByApproverComment = x.CreatedByApproverComment,
+                                 ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                                 ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                                 TemporaryPDFLocation = x.TemporaryPDFLocation
+
+                             }).ToList();
+                }
+                catch { throw; }
+            }
+
+            return query;
+        }
+
+        /// <summary>
+        /// Returns the InvoiceID of the row with that approval GUID, or 0 when none matches.
+        /// </summary>
+        public static long GetApproveInvoiceIDByInvoiceGUID(string InvoiceGUID)
+        {
+            long query = 0;
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    query = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             where approveinvoice.ApproveInvoiceGUID == InvoiceGUID
+                             select approveinvoice.InvoiceID).FirstOrDefault();
+                }
+                catch { throw; }
+            }
+
+            return query;
+        }
+
+        /// <summary>
+        /// One invoice by ID with all fields, plus its computed approval status. The
+        /// approver-edited check adds queries, so it runs only on request.
+        /// </summary>
+        public static List<InvoiceDAL> GetToApproveInvoicesByKingConfigIDAllFieldsByInvoiceID(long InvoiceID, bool CheckForApproverEdited)
+        {
+            List<InvoiceDAL> queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    queryapproveinvoices = (from invoice in
+                                                (from invoice in m_DataContext.GetTable<SQL.BatchScannedInvoice>()
+                                                 where invoice.ID == InvoiceID
+                                                 orderby invoice.ID
+                                                 select invoice)
+                                            select new InvoiceDAL
+                                            {
+                                                ID = invoice.ID,
+                                                CreditorNumber = invoice.CreditorNumber,
+                                                CustomerName = invoice.CustomerName,
+                                                ExternalCustomerID = invoice.ExternalCustomerID,
+                                                ExternalInvoiceID = invoice.ExternalInvoiceID,
+                                                FactuurStatus = (Enums.Enums.InvoiceStatus?)invoice.FactuurStatus,
+                                                InvoiceBookingDate = invoice.InvoiceBookingDate,
+                                                InvoiceCostBookingDate = invoice.InvoiceCostBookingDate,
+                                                InvoiceDate = invoice.InvoiceDate,
+                                                InvoiceDescription = invoice.InvoiceDescription,
+                                                InvoiceDueDate = invoice.InvoiceDueDate,
+                                                InvoiceTotal = ConvertDecimalField(invoice.Total, invoice.InvoiceTotal),
+                                                InvoiceVATTarriff = ConvertDecimalField(invoice.VATTarriff, invoice.InvoiceVATTarriff),
+                                                InvoiceVATTotal = ConvertDecimalField(invoice.VATTotal, invoice.InvoiceVATTotal),
+                                                JournalRowDescription = invoice.JournalRowDescription,
+                                                KingConfigID = invoice.KingConfigID,
+                                                KingVATCode = invoice.KingVATCode,
+                                                LedgerNumber = invoice.LedgerNumber,
+                                                PaymentDescription = invoice.PaymentDescription,
+                                                PDFLocation = invoice.PDFLocation,
+                                                SkipInvoice = invoice.SkipInvoice,
+                                                UseMiscCreditor = invoice.UseMiscCreditor,
+                                                VATNumber = invoice.VATNumber,
+                                                ImportUserID = invoice.ImportUserID,
+                                                EditUserID = invoice.EditUserID,
+                                                ApproveUserID = invoice.ApproveUserID,
+                                                isUsed = invoice.isUsed,
+                                                isUsedByID = invoice.isUsedByID,
+                                                isApproved = invoice.isApproved,
+                                                CustomXMLLocation = invoice.CustomXMLLocation,
+                                                InvoiceType = invoice.InvoiceType,
+                                                DAIngelezen = invoice.DAIngelezen,
+                                                DAExternID = invoice.DAExternID,
+                                                FAIngelezen = invoice.FAIngelezen,
+                                                KingPDFLocation = invoice.KingPDFLocation,
+                                                BlockInKing = invoice.BlockInKing,
+                                                MatchNumberType = Convert.ToInt32(invoice.MatchNumberType),
+                                                isReadyForExport = invoice.isReadyForExport,
+                                                ItemNumber = invoice.ItemNumber,
+                                                JournalrowReferenceNumber = invoice.JournalrowReferenceNumber,
+                                                CurrencyCode = invoice.CurrencyCode,
+                                                NotSureAboutVATCode = invoice.NotSureAboutVATCode,
+                                                TemporaryPDFLocation = invoice.TemporaryPDFLocation,
+                                                ProcessorQuestion = invoice.ProcessorQuestion,
+                                                DirectDebitInvoice = invoice.DirectDebitInvoice,
+                                                WarehouseCreditorNumber = invoice.WarehouseCreditorNumber,
+                                                EditedByApproverID = invoice.EditedByApproverID.GetValueOrDefault(0),
+                                                EditedFields = invoice.EditedFields,
+                                                CustomPaymentConditionType = invoice.CustomPaymentConditionType.GetValueOrDefault(0)
+                                            }).Distinct().ToList();
+
+                    // Each invoice is handled on a thread-pool thread. GetApprovalStatus and
+                    // ApproverEdited open their own contexts, so the outer context is not shared
+                    // across threads. Exceptions are swallowed per field, which leaves
+                    // ApprovalStatus or ApproverEdited at its default for that invoice.
+                    System.Threading.Tasks.Parallel.ForEach(queryapproveinvoices, currentInvoice => { try { currentInvoice.ApprovalStatus = GetApprovalStatus(currentInvoice.ID); } catch (Exception) { } if (CheckForApproverEdited) { try { currentInvoice.ApproverEdited = ApproverEdited(currentInvoice.ID); } catch (Exception) { } } });
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        public static List<InvoiceDAL> GetToApproveInvoicesByKingConfigIDForTiles(int KingConfigID, string InvoiceType)
+        {
+            List<InvoiceDAL> queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
+                    var approveinvs = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    // The join yields one row per matching approval, so Distinct is needed to get
+                    // one entry per invoice. Only approvals with status below 50, not 99 and not
+                    // archived count, and invoices already Geaccordeerd are left out.
+                    queryapproveinvoices = (from invoice in
+                                                (from invoice in invoices
+                                                 join approveinvoice in approveinvs
+                                                 on invoice.ID equals approveinvoice.InvoiceID
+                                                 where approveinvoice.ApprovalStatus != 99
+                                                 && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                                                 where invoice.KingConfigID == KingConfigID
+                                                 where invoice.InvoiceType == InvoiceType
+                                                 && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                                                 && approveinvoice.ApprovalStatus < 50
+                                                 && ((Enums.Enums.InvoiceStatus)invoice.FactuurStatus) != Enums.Enums.InvoiceStatus.Geaccordeerd
+                                                 orderby invoice.ID
+                                                 select invoice)
+                                            select new InvoiceDAL
+                                            {
+                                                ID = invoice.ID
+                                            }).Distinct().ToList();
+
+                    // An exception rethrown inside Parallel.ForEach reaches the caller wrapped in
+                    // an AggregateException, not as the original type.
+                    System.Threading.Tasks.Parallel.ForEach(queryapproveinvoices, currentInvoice =>
+                       {
+                           try
+                           {
+                               currentInvoice.ApprovalStatus = GetApprovalStatus(currentInvoice.ID);
+                           }
+                           catch (Exception)
+                           {
+                               throw;
+                           }
+                       });
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        public static List<InvoiceDAL> GetNotSyncedInvoiceIDsByKingConfigID(long KingConfigID, long SELVINIAAdminID)
+        {
+            var queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var approvals = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
+
+                    // Invoices for this config that have at least one approval with a non-blank
+                    // GUID still waiting for portal sync (SyncToPortal false). Only CRED and UBL
+                    // invoice types are included. The admin approver's rows, status 99 rows and
+                    // invoices with FactuurStatus 4 do not qualify. A null SyncToPortal does not
+                    // equal false in SQL, so such rows are not picked up.
+                    queryapproveinvoices = (from x in
+                                                (from approvers in approvals
+                                                 join invoice in invoices
+                                                 on approvers.InvoiceID equals invoice.ID
+                                                 where invoice.KingConfigID == KingConfigID
+                                                 && (approvers.ApproveInvoiceGUID != null && approvers.ApproveInvoiceGUID.Trim() != string.Empty)
+                                                 && invoice.FactuurStatus != 4
+                                                 && approvers.ApprovalStatus != 99
+                                                 && approvers.ApproverID != SELVINIAAdminID
+                                                 && approvers.SyncToPortal == false
+                                     && (invoice.InvoiceType == "CRED" || invoice.InvoiceType == "UBL")
+                                 orderby invoice.ID
+                                                 select invoice)
+                                            select new InvoiceDAL
+                                            {
+                                                ID = x.ID,
+                                                CreditorNumber = x.CreditorNumber,
+                                                CustomerName = x.CustomerName,
+                                                CurrencyCode = x.CurrencyCode,
+                                                DAIngelezen = x.DAIngelezen,
+                                                ExternalCustomerID = x.ExternalCustomerID,
+                                                ExternalInvoiceID = x.ExternalInvoiceID,
+                                                FAIngelezen = x.FAIngelezen,
+                                                InvoiceBookingDate = x.InvoiceBookingDate,
+                                                InvoiceCostBookingDate = x.InvoiceCostBookingDate,
+                                                InvoiceDate = x.InvoiceDate,
+                                                InvoiceDueDate = x.InvoiceDueDate,
+                                                InvoiceDescription = x.InvoiceDescription,
+                                                InvoiceTotal = ConvertDecimalField(x.Total, x.InvoiceTotal),
+                                                InvoiceVATTarriff = ConvertDecimalField(x.VATTarriff, x.InvoiceVATTarriff),
+                                                JournalRowDescription = x.JournalRowDescription,
+                                                KingVATCode = x.KingVATCode,
+                                                LedgerNumber = x.LedgerNumber,
+                                                PaymentDescription = x.PaymentDescription,
+                                                PDFLocation = x.PDFLocation,
+                                                KingPDFLocation = x.KingPDFLocation
+                                            }).Distinct().ToList();
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// Returns GUID and invoice pairs for approvals already flagged SyncToPortal. Distinct
+        /// removes repeats caused by the join.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetUpdatedInvoiceIDsByKingConfigID(int KingConfigID)
+        {
+            var queryapproveinvoices = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var approvals = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
+
+                    queryapproveinvoices = (from x in
+                                                (from approvers in approvals
+                                                 join invoice in invoices
+                                                 on approvers.InvoiceID equals invoice.ID
+                                                 where invoice.KingConfigID == KingConfigID
+                                                 && approvers.SyncToPortal == true
+                                                 && invoice.FactuurStatus != 4
+                                                 orderby invoice.ID
+                                                 select approvers)
+                                            select new WorkflowApproveInvoiceDAL
+                                            {
+                                                ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                                InvoiceID = x.InvoiceID
+
+                                            }).Distinct().ToList();
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// Approvals with a non-blank GUID on invoices with FactuurStatus 6 whose finished state
+        /// has not yet been sent to the portal. Archived rows are excluded, and null Archived
+        /// counts as not archived.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetNotFinishedConfirmedForPortalByKingConfigID(int KingConfigID)
+        {
+            var queryapprovers = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var approvals = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
+
+                    queryapprovers = (from x in
+                                          (from approveinvoice in approvals
+                                           join invoice in invoices
+                                           on approveinvoice.InvoiceID equals invoice.ID
+                                           where invoice.KingConfigID == KingConfigID
+                                           && (approveinvoice.ApproveInvoiceGUID != null
+                                           && approveinvoice.ApproveInvoiceGUID.Trim() != string.Empty)
+                                           && invoice.FactuurStatus == 6
+                                           && approveinvoice.SentFinishedToPortal == false
+                                           && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                                           orderby approveinvoice.ID
+                                           select approveinvoice)
+                                      select new WorkflowApproveInvoiceDAL
+                                      {
+                                          ID = x.ID,
+                                          AddedDate = x.AddedDate,
+                                          ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                                          ApproveBeforeDate = x.ApproveBeforeDate,
+                                          ApproverID = x.ApproverID,
+                                          Comments = x.Comments,
+                                          InvoiceID = x.InvoiceID,
+                                          LastUpdated = x.LastUpdated,
+                                          ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                          PortalApprovalGUID = x.PortalApprovalGUID,
+                                          ApproveOrder = x.ApproveOrder.GetValueOrDefault(0),
+                                          DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(false),
+                                          MatchingRules = x.MatchingRules.GetValueOrDefault(0),
+                                          MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(0),
+                                          InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                                          InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                                          SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                                          SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                                          ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                                          ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                                          Archived = x.Archived.GetValueOrDefault(false),
+                                          LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                                          SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                                          CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                                          CreatedByApproverComment = x.CreatedByApproverComment,
+                                          ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                                          ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                                          TemporaryPDFLocation = x.TemporaryPDFLocation
+                                      }).Distinct().ToList();
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapprovers;
+        }
+
+        /// <summary>
+        /// Approvals with a non-blank GUID that still need a deleted notice. Either the invoice has
+        /// FactuurStatus 4 and the approval has status 99, or the invoice itself has FactuurStatus
+        /// 99. SentDeletedToPortal must be false; null does not match.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetNotDeletedConfirmedForPortalByKingConfigID(int KingConfigID)
+        {
+            var queryapprovers = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var approvals = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
+
+                    queryapprovers = (from x in
+                                          (from approveinvoice in approvals
+                                           join invoice in invoices
+                                           on approveinvoice.InvoiceID equals invoice.ID
+                                           where invoice.KingConfigID == KingConfigID
+                                           && (approveinvoice.ApproveInvoiceGUID != null
+                                           && approveinvoice.ApproveInvoiceGUID.Trim() != string.Empty)
+                                           && ((invoice.FactuurStatus == 4 && approveinvoice.ApprovalStatus == 99)
+                                           || invoice.FactuurStatus == 99)
+                                           && approveinvoice.SentDeletedToPortal == false
+                                           && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                                           orderby approveinvoice.ID
+                                           select approveinvoice)
+                                      select new WorkflowApproveInvoiceDAL
+                                      {
+                                          ID = x.ID,
+                                          AddedDate = x.AddedDate,
+                                          ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                                          ApproveBeforeDate = x.ApproveBeforeDate,
+                                          ApproverID = x.ApproverID,
+                                          Comments = x.Comments,
+                                          InvoiceID = x.InvoiceID,
+                                          LastUpdated = x.LastUpdated,
+                                          ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                          PortalApprovalGUID = x.PortalApprovalGUID,
+                                          ApproveOrder = x.ApproveOrder.GetValueOrDefault(0),
+                                          DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(false),
+                                          MatchingRules = x.MatchingRules.GetValueOrDefault(0),
+                                          MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(0),
+                                          InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                                          InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                                          SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                                          SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                                          ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                                          ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                                          Archived = x.Archived.GetValueOrDefault(false),
+                                          LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                                          SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                                          CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                                          CreatedByApproverComment = x.CreatedByApproverComment,
+                                          ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                                          ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                                          TemporaryPDFLocation = x.TemporaryPDFLocation
+
+                                      }).Distinct().ToList();
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapprovers;
+        }
+
+        /// <summary>
+        /// Loads only ID and both timestamps of approvals on FactuurStatus 6 invoices that have a
+        /// portal update time, so the caller can compare and correct LastUpdated.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetToCorrectLastUpdateTimeProcessedApprovals()
+        {
+            var queryapprovers = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var approvals = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
+
+                    queryapprovers = (from x in
+                                          (from approveinvoice in approvals
+                                           join invoice in invoices
+                                           on approveinvoice.InvoiceID equals invoice.ID
+                                           where invoice.FactuurStatus == 6
+                                           && approveinvoice.InvoicePortalLastUpdated != null
+                                           orderby approveinvoice.ID
+                                           select approveinvoice)
+                                      select new WorkflowApproveInvoiceDAL
+                                      {
+                                          ID = x.ID,
+                                          LastUpdated = x.LastUpdated,
+                                          InvoicePortalLastUpdated = x.InvoicePortalLastUpdated
+                                      }).ToList();
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapprovers;
+        }
+
+        /// <summary>
+        /// Writes only LastUpdated, leaving all other columns untouched. An unknown ID is ignored
+        /// silently.
+        /// </summary>
+        public static void UpdateApproveInvoiceLastUpdated(WorkflowApproveInvoiceDAL approveinvoice)
+        {
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                var query = (from Change in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             where Change.ID == approveinvoice.ID
+                             select Change).FirstOrDefault();
+
+                if (query != null)
+                {
+                    query.LastUpdated = approveinvoice.LastUpdated;
+                    m_DataContext.SubmitChanges();
+                }
+            }
+        }
+
+        /// <summary>
+        /// Loads the invoice's active rows (status not 99, Archived false or null) and delegates to
+        /// GetApproveInvoiceStatus. No rows gives Wachten.
+        /// </summary>
+        public static string GetApprovalStatus(long InvoiceID)
+        {
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                var approvelist = m_DataContext.GetTable<SQL.ApproveInvoice>().Where(approveinvoice => approveinvoice.InvoiceID == InvoiceID
+                    && approveinvoice.ApprovalStatus != 99
+                    && (approveinvoice.Archived == false || approveinvoice.Archived == null)).ToList();
+
+                return GetApproveInvoiceStatus(approvelist);
+            }
+        }
+
+        /// <summary>
+        /// Reduces all approval rows of one invoice to a single status name, returned as a string.
+        /// Multi-word names have their underscores replaced by spaces. An empty list yields
+        /// Wachten. Status 99 rows are ignored here as well, so callers that pre-filter and callers
+        /// that do not get the same distinct set.
+        /// </summary>
+        public static string GetApproveInvoiceStatus(List<SQL.ApproveInvoice> approvelist)
+        {
+            if (approvelist.Count > 0)
+            {
+                IEnumerable<int> ApprovalStatuses = approvelist.Where(approveinvoice => approveinvoice.ApprovalStatus != 99).Select(approveinvoice => approveinvoice.ApprovalStatus).Distinct();
+                // With more than one distinct status, Geblokkeerd wins over everything else. Only
+                // a mix that contains Wachten is evaluated further. A mix with neither of them
+                // (for example only approved plus other values) falls out of this block and ends
+                // at the final Wachten return.
+                if (ApprovalStatuses.Count() > 1)
+                {
+                    if (ApprovalStatuses.Contains(Convert.ToInt32(Enums.Enums.ApproveInvoiceStatus.Geblokkeerd)))
+                    {
+                        return Enums.Enums.ApproveInvoiceStatus.Geblokkeerd.ToString();
+                    }
+                    else if (ApprovalStatuses.Contains(Convert.ToInt32(Enums.Enums.ApproveInvoiceStatus.Wachten)))
+                    {
+                        // This branch runs when no row has a positive group total, or when every
+                        // group order is zero. Each group must then reach its own minimum on its
+                        // own before the invoice counts as approved.
+                        if (approvelist.Sum(x => x.ApproverGroup) <= 0 || approvelist.Sum(x => x.ApproverGroupOrder) == 0)
+                        {
+                            var groups = approvelist.Where(approveinvoice => approveinvoice.ApprovalStatus != 99).
+                                    GroupBy(approveinvoice => new SQL.ApproveInvoice
+                                    {
+                                        ApproverGroup = approveinvoice.ApproverGroup,
+                                        MinimumApprovers = approveinvoice.MinimumApprovers
+                                    }).OrderBy(g => g.Key.ApproverGroup).Select(g => new SQL.ApproveInvoice
+                                    {
+                                        ApproverGroup = g.Key.ApproverGroup,
+                                        MinimumApprovers = g.Key.MinimumApprovers
+                                    }).ToList();
+
+                            bool isreachedbutblocked = false;
+                            foreach (var groupinvoice in groups)
+                            {
+                                // A minimum of 0 means every row of the group must approve.
+                                // Example: a group of 3 rows with MinimumApprovers 0 needs 3
+                                // Goedgekeurd rows.
+                                if (groupinvoice.MinimumApprovers == 0)
+                                    groupinvoice.MinimumApprovers = approvelist.Count(x => x.ApproverGroup == groupinvoice.ApproverGroup);
+
+                                // The first group that falls short returns the waiting status
+                                // immediately, so later groups are not checked. The approved
+                                // result below is reached only when every group met its minimum.
+                                if (groupinvoice.MinimumApprovers != 0 &&
+                                   groupinvoice.MinimumApprovers <= approvelist.Where(x => x.ApproverGroup == groupinvoice.ApproverGroup).Count(x => x.ApprovalStatus == Convert.ToInt32(Enums.Enums.ApproveInvoiceStatus.Goedgekeurd)))
+                                {
+                                    isreachedbutblocked = true;
+                                }
+                                else return Enums.Enums.ApproveInvoiceStatus.Wachten_op_meerdere_goedkeuringen.ToString().Replace("_", " ");
+                            }
+
+                            if (isreachedbutblocked)
+                            {
+                                return Enums.Enums.ApproveInvoiceStatus.Goedgekeurd.ToString();
+                            }
+                        }
+                        // Only used when group orders are set. Groups are visited in ascending
+                        // group order, and each pass overwrites the flag, so after the loop it
+                        // holds the result for the highest group order only. Each group order is
+                        // mapped to the group of its first matching row.
+                        var grouporderhasreached = false;
+                        if (approvelist.Sum(x => x.ApproverGroupOrder) != 0)
+                        {
+                            foreach (int? group in approvelist.Select(x => x.ApproverGroupOrder).Distinct().OrderBy(x => x))
+                            {
+                                var groupfirst = Convert.ToInt32(approvelist.FirstOrDefault(x => Convert.ToInt32(x.ApproverGroupOrder) == group).ApproverGroup);
+                                grouporderhasreached = RequiredMinApproversReached(approvelist, groupfirst);
+                            }
+                        }
+
+                        if (grouporderhasreached)
+                            return Enums.Enums.ApproveInvoiceStatus.Goedgekeurd.ToString();
+                        else if (approvelist.FirstOrDefault().ApproveBeforeDate < DateTime.Now
+                            && approvelist.Sum(x => x.ApprovalStatus) == 0)
+                        {
+                            return Enums.Enums.ApproveInvoiceStatus.Verlopen.ToString();
+                        }
+                        else return Enums.Enums.ApproveInvoiceStatus.Wachten_op_meerdere_goedkeuringen.ToString().Replace("_", " ");
+                    }
+                   
+                }
+                else if (!ApprovalStatuses.Contains(Convert.ToInt32(Enums.Enums.ApproveInvoiceStatus.Goedgekeurd)) &&
+                       !ApprovalStatuses.Contains(Convert.ToInt32(Enums.Enums.ApproveInvoiceStatus.Geblokkeerd)) &&
+                   approvelist.Count > 0 && approvelist.FirstOrDefault().ApproveBeforeDate < DateTime.Now)
+                {
+                    return Enums.Enums.ApproveInvoiceStatus.Verlopen.ToString();
+                }
+                else return Convert.ToString((Enums.Enums.ApproveInvoiceStatus)ApprovalStatuses.FirstOrDefault());
+            }
+
+            // Reached for an empty list and for mixed statuses without Geblokkeerd or Wachten.
+            return Enums.Enums.ApproveInvoiceStatus.Wachten.ToString();
+        }
+
+        /// <summary>
+        /// Loads the same active rows as GetApprovalStatus and asks whether the approver may see
+        /// the invoice.
+        /// </summary>
+        private static bool PreviousUserApprovedInvoice(long InvoiceID, long approverid)
+        {
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                var approvelist = m_DataContext.GetTable<SQL.ApproveInvoice>().Where(approveinvoice => approveinvoice.InvoiceID == InvoiceID
+                    && approveinvoice.ApprovalStatus != 99
+                    && (approveinvoice.Archived == false || approveinvoice.Archived == null)).ToList();
+
+                return ShowToApproveInvoiceToApprover(approvelist, approverid);
+            }
+        }
+
+        /// <summary>
+        /// True when every active row of the group has status 1. A group with no active rows also
+        /// passes, because 0 equals 0, and this check runs before the minimum lookup below.
+        /// Otherwise the minimum is taken from the first active row of the group, and a minimum of
+        /// 0 or less means not reached. Note that the approval count here includes archived and
+        /// status 99 rows, unlike the first comparison.
+        /// </summary>
+        public static bool RequiredMinApproversReached(List<SQL.ApproveInvoice> queryApproveOrder, int approvegroupid)
+        {
+            if (queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).Count(x => x.ApproverGroup == approvegroupid && x.ApprovalStatus == 1)
+                == queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).Count(x => x.ApproverGroup == approvegroupid))
+            {
+                return true;
+            }
+            else
+            {
+                int? minapproversreached = Convert.ToInt32(queryApproveOrder.Where(x => x.ApprovalStatus != 99 && ((x.Archived == null || x.Archived == false))).FirstOrDefault(x => x.ApproverGroup == approvegroupid).MinimumApprovers);
+                int approvalsreached = 0;
+                if (minapproversreached > 0)
+                {
+                    approvalsreached = Convert.ToInt32(queryApproveOrder.Where(x => x.ApprovalStatus != 99 && ((x.Archived == null || x.Archived == false))).FirstOrDefault(x => x.ApproverGroup == approvegroupid).MinimumApprovers);
+                    if (queryApproveOrder.Count(x => x.ApproverGroup == approvegroupid && x.ApprovalStatus == 1) >= approvalsreached)
+                        return true;
+                }
+            }
+
+            return false;
+        }
+
+        /// <summary>
+        /// Decides whether the given approver may see the invoice now, based on group and order.
+        /// Side effect: rows with order 0 are rewritten to 1 in the passed list objects, so callers
+        /// see the changed values afterwards.
+        /// </summary>
+        public static bool ShowToApproveInvoiceToApprover(List<SQL.ApproveInvoice> queryApproveOrder, long approverid)
+        {
+            foreach (SQL.ApproveInvoice invoice in queryApproveOrder.Where(x => x.ApproveOrder == 0.5 || x.ApproveOrder == 0))
+            {
+                invoice.ApproveOrder = 1;
+            }
+
+            // The group-aware pass runs only when there is more than one active group and more
+            // than one group order. Rows are sorted by CalculateApprovalOrder of group order and
+            // matching rules, then by group and order. The first row belonging to the approver
+            // returns true.
+            if ((queryApproveOrder.Where(x => x.ApprovalStatus != 99 && ((x.Archived == null || x.Archived == false))).GroupBy(x => x.ApproverGroup).Select(x => x.First()).ToList().Count > 1)
+                && queryApproveOrder.GroupBy(x => x.ApproverGroupOrder).Select(x => x.First()).ToList().Count > 1)
+            {
+                foreach (SQL.ApproveInvoice approval in queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).OrderBy(x => (CalculateApprovalOrder(Convert.ToDecimal(x.ApproverGroupOrder), Convert.ToDecimal(x.MatchingRules)))).ThenBy(x => x.ApproverGroup).ThenBy(x => x.ApproverGroup).ThenBy(x => x.ApproveOrder))
+                {
+                    if (approval.ApproverID != approverid)
+                    {
+                        //wie is de aanvrager?
+                        var currentapproval = queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).FirstOrDefault(x => x.ApproverID == approverid);
+                        // If a row of another approver shares the approver's group and order, both
+                        // are parallel approvers, so the approver sees the invoice as well.
+                        if (approval.ApproverGroup == currentapproval.ApproverGroup
+                            && approval.ApproveOrder == currentapproval.ApproveOrder)
+                        {
+                            return true;
+                        }
+                        else if (approval.ApproverGroup < currentapproval.ApproverGroup)
+                        {
+                            // An earlier group (lower group number) that has not reached its
+                            // minimum blocks the approver.
+                            if (!RequiredMinApproversReached(queryApproveOrder, Convert.ToInt32(approval.ApproverGroup)))
+                            {
+                                return false;
+                            }
+                        }
+
+                        // The lowest-ordered active row of the visited group must have status 1.
+                        // Otherwise the approver is still blocked.
+                        if (queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).Where(x => x.ApproverGroup == approval.ApproverGroup).OrderBy(x => x.ApproveOrder).FirstOrDefault().ApprovalStatus != 1)
+                        {
+                            return false;
+                        }
+                    }
+                    else
+                    {
+                        return true;
+                    }
+                }
+            }
+
+            // A single distinct ApproveOrder across all rows, archived ones included, means no
+            // sequence applies, so everyone may see the invoice.
+            if (queryApproveOrder.GroupBy(x => x.ApproveOrder).Select(x => x.First()).ToList().Count == 1)
+            {
+                return true;
+            }
+            else
+            {
+                foreach (SQL.ApproveInvoice approval in queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).OrderBy(x => x.ApproveOrder))
+                {
+                    int? currentapprovalorder = approval.ApproveOrder;
+
+                    // First throws when the approver has no active row in the list; the caller
+                    // must pass an invoice the approver is part of.
+                    int? approverapprovalorder = queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).First(x => x.ApproverID == approverid).ApproveOrder;
+
+                    if (currentapprovalorder == approverapprovalorder)
+                    {
+                        return true;
+                    }
+                    else if (approval.ApproverID != approverid && approval.ApprovalStatus != Convert.ToInt32(Enums.Enums.ApproveInvoiceStatus.Goedgekeurd))
+                    {
+                        return false;
+                    }
+                    else if (approval.ApproverID == approverid)
+                    {
+                        return true;
+                    }
+                }
+            }
+
+            return false;
+        }
+
+        /// <summary>
+        /// Ratio of order to matching rules, rounded to 2 decimals. Example: 3 and 2 give 1.5, and
+        /// 1 and 3 give 0.33. Either input at 0 yields 0, which avoids division by zero and sorts
+        /// such rows first.
+        /// </summary>
+        public static decimal CalculateApprovalOrder(decimal ApproveOrder, decimal MatchingRules)
+        {
+            if (ApproveOrder != 0 && MatchingRules != 0)
+            {
+                return decimal.Round(ApproveOrder / MatchingRules, 2);
+            }
+            return 0;
+        }
+
+        /// <summary>
+        /// Same calculation for group order. Example: 5 and 4 give 1.25; a zero input gives 0.
+        /// </summary>
+        public static decimal CalculateApproverGroupOrder(decimal ApproverGroupOrder, decimal MatchingRules)
+        {
+            if (ApproverGroupOrder != 0 && MatchingRules != 0)
+            {
+                return decimal.Round(ApproverGroupOrder / MatchingRules, 2);
+            }
+            return 0;
+        }
+
+        /// <summary>
+        /// Upsert keyed on ID: an existing ID is updated through UpdateApproveInvoice in its own
+        /// context; otherwise a new row is inserted. For an insert, the returned ID is the key
+        /// filled in by SubmitChanges.
+        /// </summary>
+        public static long SaveApproveInvoice(WorkflowApproveInvoiceDAL newapproveinvoice)
+        {
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                var query = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             where approveinvoice.ID == newapproveinvoice.ID
+                             select approveinvoice).FirstOrDefault();
+                if (query != null)
+                {
+                    UpdateApproveInvoice(newapproveinvoice);
+                    return query.ID;
+                }
+                else
+                {
+                    SQL.ApproveInvoice newapproveinvoiceslq = new SQL.ApproveInvoice
+                            {
+                                PortalApprovalGUID = newapproveinvoice.PortalApprovalGUID,
+                                AddedDate = newapproveinvoice.AddedDate,
+                                ApprovalStatus = Convert.ToInt32(newapproveinvoice.ApprovalStatus),
+                                ApproveBeforeDate = newapproveinvoice.ApproveBeforeDate,
+                                ApproverID = newapproveinvoice.ApproverID,
+                                Comments = newapproveinvoice.Comments.Left(4000),
+                                InvoiceID = newapproveinvoice.InvoiceID,
+                                LastUpdated = newapproveinvoice.LastUpdated,
+                                ApproveInvoiceGUID = newapproveinvoice.ApproveInvoiceGUID,
+                                ApproveOrder = newapproveinvoice.ApproveOrder,
+                                DoNotBlockInvoice = newapproveinvoice.DoNotBlockInvoice,
+                                MatchingRules = newapproveinvoice.MatchingRules,
+                                MinimumApprovers = newapproveinvoice.MinimumApprovers,
+                                InvoicePortalAddedDate = newapproveinvoice.InvoicePortalAddedDate,
+                                InvoicePortalLastUpdated = newapproveinvoice.InvoicePortalLastUpdated,
+                                SentDeletedToPortal = newapproveinvoice.SentDeletedToPortal,
+                                SentFinishedToPortal = newapproveinvoice.SentFinishedToPortal,
+                                ApproverGroup = Convert.ToInt32(newapproveinvoice.ApproverGroup),
+                                ApproverGroupOrder = newapproveinvoice.ApproverGroupOrder,
+                                Archived = newapproveinvoice.Archived,
+                                LockForwarding = newapproveinvoice.LockForwarding,
+                                SyncToPortal = newapproveinvoice.SyncToPortal,
+                                CreateByApproverID = newapproveinvoice.CreatedByApproverID,
+                                CreatedByApproverComment = newapproveinvoice.CreatedByApproverComment.Left(4000),
+                                ApproverCommentForNextApprover = newapproveinvoice.ApproverCommentForNextApprover.Left(4000),
+                                ForwardToApproverID = newapproveinvoice.ForwardToApproverID,
+                                TemporaryPDFLocation = newapproveinvoice.TemporaryPDFLocation
+
+                            };
+                    m_DataContext.GetTable<SQL.ApproveInvoice>().InsertOnSubmit(newapproveinvoiceslq);
+                    m_DataContext.SubmitChanges();
+                    return newapproveinvoiceslq.ID;
+                }
+            }
+        }
+
+        /// <summary>
+        /// Overwrites every mapped column from the object, including dates and flags. Callers must
+        /// pass a fully loaded object, or unset fields are stored as their defaults. An unknown ID
+        /// is ignored silently.
+        /// </summary>
+        public static void UpdateApproveInvoice(WorkflowApproveInvoiceDAL approveinvoice)
+        {
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                var query = (from Change in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             where Change.ID == approveinvoice.ID
+                             select Change).FirstOrDefault();
+
+                if (query != null)
+                {
+                    query.PortalApprovalGUID = approveinvoice.PortalApprovalGUID;
+                    query.AddedDate = approveinvoice.AddedDate;
+                    query.ApprovalStatus = Convert.ToInt32(approveinvoice.ApprovalStatus);
+                    query.ApproveBeforeDate = approveinvoice.ApproveBeforeDate;
+                    query.ApproverID = approveinvoice.ApproverID;
+                    query.Comments = approveinvoice.Comments.Left(4000);
+                    query.ID = approveinvoice.ID;
+                    query.InvoiceID = approveinvoice.InvoiceID;
+                    query.LastUpdated = approveinvoice.LastUpdated;
+                    query.ApproveInvoiceGUID = approveinvoice.ApproveInvoiceGUID;
+                    query.ApproveOrder = approveinvoice.ApproveOrder;
+                    query.DoNotBlockInvoice = approveinvoice.DoNotBlockInvoice;
+                    query.MatchingRules = approveinvoice.MatchingRules;
+                    query.MinimumApprovers = approveinvoice.MinimumApprovers;
+                    query.InvoicePortalAddedDate = approveinvoice.InvoicePortalAddedDate;
+                    query.InvoicePortalLastUpdated = approveinvoice.InvoicePortalLastUpdated;
+                    query.SentDeletedToPortal = approveinvoice.SentDeletedToPortal;
+                    query.SentFinishedToPortal = approveinvoice.SentFinishedToPortal;
+                    // Throws OverflowException for group values outside the int range, before
+                    // anything is submitted.
+                    query.ApproverGroup = Convert.ToInt32(approveinvoice.ApproverGroup);
+                    query.ApproverGroupOrder = approveinvoice.ApproverGroupOrder;
+                    query.Archived = approveinvoice.Archived;
+                    query.LockForwarding = approveinvoice.LockForwarding;
+                    query.SyncToPortal = approveinvoice.SyncToPortal;
+                    query.CreateByApproverID = approveinvoice.CreatedByApproverID;
+                    query.CreatedByApproverComment = approveinvoice.CreatedByApproverComment.Left(4000);
+                    query.ApproverCommentForNextApprover = approveinvoice.ApproverCommentForNextApprover.Left(4000);
+                    query.ForwardToApproverID = approveinvoice.ForwardToApproverID;
+                    query.TemporaryPDFLocation = approveinvoice.TemporaryPDFLocation;
+                    m_DataContext.SubmitChanges();
+                }
+            }
+        }
+
+        /// <summary>
+        /// Prefers the numeric column. When it is null, the text column is parsed with
+        /// CleanUp.ConvertToCurrency, and blank or whitespace text gives null rather than 0.
+        /// </summary>
+        private static decimal? ConvertDecimalField(decimal? NewField, string OldField)
+        {
+            if (!NewField.HasValue)
+                return string.IsNullOrWhiteSpace(OldField) ? null : (decimal?)CleanUp.ConvertToCurrency(OldField);
+
+            return NewField;
+        }
+    }
+}

@@ -1,0 +1,4 @@
+Partial Public Class ConfigKingAdministrations
+    Inherits System.Windows.Controls.UserControl
+
+End Class
