@@ -8,7 +8,7 @@ namespace SELVINIA.Enums
     public class Enums
     {
         /// <summary>
-        /// Values are explicit and not contiguous (4 and 7 to 49 unused), so stored numbers must
+        /// Values are explicit and not contiguous (9 to 49 unused), so stored numbers must
         /// never be renumbered.
         /// </summary>
         public enum ApproveInvoiceStatus
@@ -19,6 +19,9 @@ namespace SELVINIA.Enums
             Verlopen = 3,
             In_proces = 5,
             Afgerond = 6,
+            Geblokkeerd = 4,
+            Wachten = 7,
+            Wachten_op_meerdere_goedkeuringen = 8,
             Verwerkt = 50,
             Geannuleerd = 99
         }
@@ -26,13 +29,15 @@ namespace SELVINIA.Enums
         public enum DatabaseType
         {
             SQLCeCompact,
-            SQLServer
+            SQLServer,
+            Access
         }
 
         public enum SELVINIAType
         {
             SU,
-            MU
+            MU,
+            Simple
         }
 
         public enum ImportProcessType
@@ -44,7 +49,33 @@ namespace SELVINIA.Enums
             ShowWorkflowInvoice = 5,
             ImportUBLInvoice = 6,
             ImportUBLSalesInvoice = 7,
-            EditWorkflowInvoice = 8
+            EditWorkflowInvoice = 8,
+            ChangeDocumentType = 9,
+            CreditInvoice = 10,
+            Customers = 11,
+            DeleteOPForBSInvoices = 12,
+            Excel_Inkoop = 13,
+            ExpenseClaim = 14,
+            GMB = 15,
+            GMBSkipBarcode = 16,
+            IMPORT_PURCHASE_ORDER = 17,
+            IMPORT_PURCHASE_RETURN = 18,
+            ImportSplitFacturen = 19,
+            KINGIMPORT = 20,
+            MakeCreditInvoice = 21,
+            MakeCreditLedger = 22,
+            MatchWithoutExcel = 23,
+            Nieuwe_Verkoop = 24,
+            PurchaseFTP = 25,
+            Rekendebiteuren = 26,
+            SalesInvoiceProduction = 27,
+            SalesInvoiceToStockCompanyAdditionalData = 28,
+            SalesProcessFromCSV = 29,
+            SalesProcessFromFile = 30,
+            UBLToKing = 31,
+            UBLToKingCombined = 32,
+            WithoutInvoice = 33,
+            prestashop_customers = 34
         }
 
         /// <summary>
@@ -61,6 +92,9 @@ namespace SELVINIA.Enums
             Valideren,
             GedeblokkeerdInKing,
             TijdelijkeFactuur,
+            Gearchiveerd = 8,
+            Verwijderen = 9,
+            Mislukt = 10,
             Geannuleerd = 99
         }
 
@@ -91,14 +125,16 @@ namespace SELVINIA.Enums
         {
             Btw = 1,
             Kvk = 2,
-            IBAN = 3
+            IBAN = 3,
+            Invoice = 4
         }
 
         public enum ProjectReferenceField
         {
             CreditorNumber = 0,
             MutationNumber = 1,
-            ProjectCode = 2
+            ProjectCode = 2,
+            FactuurNummer = 3
         }
     }
 }

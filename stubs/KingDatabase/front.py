@@ -1,7 +1,8 @@
 #!/usr/bin/env python3
 # Stands in for the SELECT TOP dialect of the King ERP database server (SQL Anywhere): a front
 # between the ODBC driver and MariaDB that passes the MySQL client/server protocol through
-# unchanged, except that it rewrites "SELECT TOP n ..." into "SELECT ... LIMIT n" in COM_QUERY and
+# unchanged, except that it rewrites "SELECT TOP n ..." into "SELECT ... LIMIT n", and the string
+# concatenation 'a' + CAST(...) + 'b' (numeric addition in MariaDB) into CONCAT, in COM_QUERY and
 # COM_STMT_PREPARE packets. Usage: front.py <listen port> <MariaDB port> (both on 127.0.0.1).
 import re
 import socket
@@ -10,9 +11,11 @@ import threading
 
 COMMANDS = (b'\x03', b'\x16')  # COM_QUERY, COM_STMT_PREPARE
 TOP = re.compile(rb'(\s*SELECT\s+(?:DISTINCT\s+)?)TOP\s+(\d+)\s+(.*?)(\s*;?\s*)', re.I | re.S)
+PLUS = re.compile(rb"('[^']*')\s*\+\s*(CAST\([^()]*\))\s*\+\s*('[^']*')", re.I)
 
 
 def rewrite(sql):
+    sql = PLUS.sub(rb'CONCAT(\1, \2, \3)', sql)
     m = TOP.fullmatch(sql)
     return m.group(1) + m.group(3) + b' LIMIT ' + m.group(2) + m.group(4) if m else sql
 

@@ -54,11 +54,11 @@ namespace SELVINIA.DAL
             get
             {
                 IDbConnection connection = null;
-                if (DBType == Enums.DatabaseType.SQLCE)
+                if (DBType == Enums.DatabaseType.SQLCeCompact)
                 {
                     connection = new SqlCeConnection(ConnectionString);
                 }
-                else if (DBType == Enums.DatabaseType.MSSQL)
+                else if (DBType == Enums.DatabaseType.SQLServer)
                 {
                     connection = new SqlConnection(ConnectionString);
                 }
@@ -100,7 +100,7 @@ namespace SELVINIA.DAL
         /// </summary>
         public static string CheckDBExistOrCreate()
         {
-            if (DBType == Enums.DatabaseType.SQLCE)
+            if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
                 try
                 {
@@ -170,7 +170,7 @@ namespace SELVINIA.DAL
                     return ("Het aanmaken van de PDF scan database is niet gelukt, het systeem gaf de volgende foutmelding: " + Environment.NewLine + Environment.NewLine + ex.Message);
                 }
             }
-            else if (DBType == Enums.DatabaseType.MSSQL)
+            else if (DBType == Enums.DatabaseType.SQLServer)
             {
                 bool Installed = false;
                 try
@@ -314,7 +314,7 @@ namespace SELVINIA.DAL
         /// </summary>
         private static bool TableExists(string tablename)
         {
-            if (DBType == Enums.DatabaseType.SQLCE)
+            if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
                 using (SqlCeConnection con = new SqlCeConnection(ConnectionString))
                 {
@@ -329,7 +329,7 @@ namespace SELVINIA.DAL
                     return ((columnExist > 0 || CreateTable(tablename)));
                 }
             }
-            else if (DBType == Enums.DatabaseType.MSSQL)
+            else if (DBType == Enums.DatabaseType.SQLServer)
             {
                 using (SqlConnection con = new SqlConnection(ConnectionString))
                 {
@@ -426,7 +426,7 @@ namespace SELVINIA.DAL
                 QueryPrimary = "ALTER TABLE [ProcessedWarehouseReceipts] ADD CONSTRAINT [PK_ProcessedWarehouseReceipts] PRIMARY KEY ([ID]);";
             }
 
-            if (DBType == Enums.DatabaseType.SQLCE)
+            if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
                 try
                 {
@@ -462,7 +462,7 @@ namespace SELVINIA.DAL
                     return false;
                 }
             }
-            else if (DBType == Enums.DatabaseType.MSSQL)
+            else if (DBType == Enums.DatabaseType.SQLServer)
             {
                 try
                 {
@@ -509,7 +509,7 @@ namespace SELVINIA.DAL
         /// </summary>
         private static void UpdateRowValues(string tablename, string columnname, string defaultvalue)
         {
-            if (DBType == Enums.DatabaseType.SQLCE)
+            if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
                 using (SqlCeConnection con = new SqlCeConnection(ConnectionString))
             {
@@ -521,7 +521,7 @@ namespace SELVINIA.DAL
                 con.Close();
                 }
             }
-            else if (DBType == Enums.DatabaseType.MSSQL)
+            else if (DBType == Enums.DatabaseType.SQLServer)
             {
                 using (SqlConnection con = new SqlConnection(ConnectionString))
             {
@@ -548,7 +548,7 @@ namespace SELVINIA.DAL
         /// </summary>
         private static void CheckColumnExistElseAdd(string tablename, string columnname, string columntype, string defaultvalue, bool setdefaultvalue)
         {
-            if (DBType == Enums.DatabaseType.SQLCE)
+            if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
                 using (SqlCeConnection con = new SqlCeConnection(ConnectionString))
             {
@@ -597,7 +597,7 @@ namespace SELVINIA.DAL
                 }
                 }
             }
-            else if (DBType == Enums.DatabaseType.MSSQL)
+            else if (DBType == Enums.DatabaseType.SQLServer)
             {
                 using (SqlConnection con = new SqlConnection(ConnectionString))
             {
@@ -646,7 +646,7 @@ namespace SELVINIA.DAL
         /// </summary>
         private static object EditColumn (string tablename, string columnname, string columntype)
         {
-        if (DBType == Enums.DatabaseType.SQLCE)
+        if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
                 using (SqlCeConnection con = new SqlCeConnection(ConnectionString))
             {
@@ -655,7 +655,7 @@ namespace SELVINIA.DAL
                     cmd.ExecuteScalar();
                 }
             }
-            else if (DBType == Enums.DatabaseType.MSSQL)
+            else if (DBType == Enums.DatabaseType.SQLServer)
             {
                 using (SqlConnection con = new SqlConnection(ConnectionString))
                 {
@@ -688,7 +688,7 @@ namespace SELVINIA.DAL
             {
                 if (!string.IsNullOrWhiteSpace(QueryCreate))
                 {
-                    if (DBType == Enums.DatabaseType.SQLCE)
+                    if (DBType == Enums.DatabaseType.SQLCeCompact)
                     {
                         using (SqlCeConnection con = new SqlCeConnection(ConnectionString))
                         {
@@ -700,7 +700,7 @@ namespace SELVINIA.DAL
                             con.Close();
                         }
                     }
-                    else if (DBType == Enums.DatabaseType.MSSQL)
+                    else if (DBType == Enums.DatabaseType.SQLServer)
                     {
                         using (SqlConnection con = new SqlConnection(ConnectionString))
                         {

@@ -1612,6 +1612,17 @@ namespace SELVINIA.DAL
             }
         }
 
+        /// <summary>
+        /// SetAnonimizeLogging writes every row, so the first row tells; false without rows.
+        /// </summary>
+        public static bool GetAnonimizeLogging()
+        {
+            using (var context = DatabaseDAL.Context)
+            {
+                return context.GetTable<KingConfig>().Select(change => change.AnonimizeLogging).FirstOrDefault() ?? false;
+            }
+        }
+
         public static bool SetAnonimizeLogging(bool AnonimizeLogging)
         {
             using (var context = DatabaseDAL.Context)

@@ -46,7 +46,7 @@ namespace SELVINIA.DAL
                                                       where receipt.ReceiptNumber == ReceiptNumber 
                                                       && receipt.ArticleNumber == ArticleNumber 
                                                       && receipt.RowNumber == RowNumber
-                                                      && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Verwijderen
+                                                      && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Verwijderen
                                                       orderby receipt.ID
                                                       select new ProcessedWarehouseReceiptDAL()
                                                       {
@@ -73,8 +73,8 @@ namespace SELVINIA.DAL
                                                       where receipt.ReceiptNumber == ReceiptNumber
                                                       && receipt.ArticleNumber == ArticleNumber
                                                       && receipt.RowNumber == RowNumber
-                                                      && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Gearchiveerd
-                                                      && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Verwijderen
+                                                      && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Gearchiveerd
+                                                      && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Verwijderen
                                                       orderby receipt.ID
                                                       select new ProcessedWarehouseReceiptDAL()
                                                       {
@@ -123,8 +123,8 @@ namespace SELVINIA.DAL
                                                  && receipt.ReceiptNumber == ReceiptNumber
                                                  && receipt.ArticleNumber == ArticleNumber
                                                  && receipt.RowNumber == RowNumber
-                                                 && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Gearchiveerd
-                                                 && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Verwijderen
+                                                 && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Gearchiveerd
+                                                 && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Verwijderen
                                                  orderby receipt.ID
                                                  select new ProcessedWarehouseReceiptDAL()
                                                  {
@@ -160,8 +160,8 @@ namespace SELVINIA.DAL
                     processedwarehousereceipts = (from receipt in dc.GetTable<SQL.ProcessedWarehouseReceipt>()
                                                   join invoice in dc.GetTable<SQL.BatchScannedInvoice>() on receipt.ScannedInvoiceID equals invoice.ID
                                                   where receipt.ReceiptNumber == ReceiptNumber && receipt.ScannedInvoiceID == ScannedInvoiceID
-                                                  && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Gearchiveerd
-                                                  && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Verwijderen
+                                                  && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Gearchiveerd
+                                                  && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Verwijderen
                                                   orderby receipt.ID
                                                   select new ProcessedWarehouseReceiptDAL()
                                                   {
@@ -197,8 +197,8 @@ namespace SELVINIA.DAL
                     processedwarehousereceipt = (from receipt in dc.GetTable<SQL.ProcessedWarehouseReceipt>()
                                                  join invoice in dc.GetTable<SQL.BatchScannedInvoice>() on receipt.ScannedInvoiceID equals invoice.ID
                                                  where receipt.ScannedInvoiceID == ScannedInvoiceID
-                                                 && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Gearchiveerd
-                                                 && invoice.FactuurStatus != (int)Enums.FactuurStatusEnum.Verwijderen
+                                                 && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Gearchiveerd
+                                                 && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Verwijderen
                                                  select receipt.ReceiptNumber).Distinct().ToList();
                 }
                 catch (Exception ex)

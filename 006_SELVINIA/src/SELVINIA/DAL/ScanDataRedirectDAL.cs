@@ -1,4 +1,4 @@
-using SELVINIA.SQL;
+using SQL;
 using System;
 using System.Collections.Generic;
 using System.Data.Linq.SqlClient;

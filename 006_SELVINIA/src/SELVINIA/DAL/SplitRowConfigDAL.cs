@@ -1,4 +1,4 @@
-using SELVINIA.SQL;
+using SQL;
 using System;
 using System.Data.SqlServerCe;
 using System.Linq;

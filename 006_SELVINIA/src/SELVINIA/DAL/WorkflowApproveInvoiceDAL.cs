@@ -397,7 +397,7 @@ namespace SELVINIA.DAL
                                                  where invoice.InvoiceType == InvoiceType
                                                  && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                                                  && approveinvoice.ApprovalStatus < 50
-                                                 && ((Enums.Enums.InvoiceStatus)invoice.FactuurStatus) != Enums.Enums.InvoiceStatus.Geaccordeerd
+                                                 && ((Enums.Enums.InvoiceStatus)invoice.FactuurStatus) != Enums.Enums.InvoiceStatus.Goedgekeurd
                                                  orderby invoice.ID
                                                  select invoice)
                                             select new InvoiceDAL

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.Collections.Generic;
 using System.Linq;
-using SQL =  SELVINIA.DAL.SQL;
 using Ent = SELVINIA.Enums;
 
 namespace SELVINIA.DAL
