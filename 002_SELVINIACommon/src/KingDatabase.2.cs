@@ -6,11 +6,9 @@ using SELVINIA.Helpers;
 using log4net;
 using SELVINIA.DAL;
 using SELVINIA.Common.Interfaces;
-using SELVINIA.Common.Exceptions;
 using SELVINIA.Enums;
 using static SELVINIA.Enums.Enums;
 using SELVINIA.Common.Singletons;
-using SELVINIA.Common.Models;
 
 namespace SELVINIA.Common
 {

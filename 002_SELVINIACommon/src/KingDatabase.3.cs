@@ -1,6 +1,6 @@
 using SELVINIA.Common.Interfaces;
 using SELVINIA.Common.Singletons;
-using SELVINIA.Enums.Enums;
+using static SELVINIA.Enums.Enums;
 using SELVINIA.Helpers;
 using log4net;
 using System;

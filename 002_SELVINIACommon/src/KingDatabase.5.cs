@@ -51,7 +51,7 @@ namespace SELVINIA.Common
             // BtwSoort selects cost VAT (1) for invoices and expense claims and delivery VAT (2)
             // for all other process types. The same split decides which creditor default is read
             // further down.
-            if (ProcessType.Instance.ImportProcessType == ImportProcessType.Incoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+            if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
             {
                 //BTWKosten
                 BTWSoort = 1;
@@ -98,7 +98,7 @@ namespace SELVINIA.Common
                                 // GetDefaultKingVATCodeSalesInvoice, and every other process type
                                 // uses GetDefaultKingVATCode. This mirrors the BtwSoort choice
                                 // above.
-                                if (ProcessType.Instance.ImportProcessType == ImportProcessType.Incoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+                                if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
                                 {
                                     KingVATCode = GetDefaultKingVATCodeSalesInvoice(CreditorNumber.Trim());
                                 }
@@ -183,7 +183,7 @@ namespace SELVINIA.Common
             // The creditor number is passed here untrimmed, while GetKingVATCodeRow trims it.
             if (!string.IsNullOrWhiteSpace(CreditorNumber))
             {
-                if (ProcessType.Instance.ImportProcessType == ImportProcessType.Incoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+                if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
                 {
                     KingVATCode = GetDefaultKingVATCodeSalesInvoice(CreditorNumber);
                 }

@@ -8,7 +8,7 @@ using System.Linq;
 namespace SELVINIA.Common
 {
     using Enums;
-    using Helpers;
+    using SELVINIA.Helpers;
 
     public partial class KingDatabase : Interfaces.IKingDatabase
     {

@@ -123,7 +123,7 @@ namespace SELVINIA.Common
           {
             // Sales imports match against the debtor view; every other process type uses the
             // creditor view. Only archive entries created by Factuur2King are considered.
-            if (ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Verkoop || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Rekendebiteuren)
+            if (ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Rekendebiteuren)
             {
               // TOP 1 with DarNummer DESC picks the most recently numbered archive document when
               // the same external ID exists more than once.
@@ -227,7 +227,7 @@ namespace SELVINIA.Common
               }
             }
 
-            if (ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Verkoop || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Rekendebiteuren)
+            if (ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Rekendebiteuren)
             {
               kingDagboekCode = KingConfiguration.KingDagboekCodeVerkoopfacturen;
             }
@@ -314,7 +314,7 @@ namespace SELVINIA.Common
           {
             // Both branches run the same query against the creditor view. Parameter names differ,
             // but ODBC binds by position, so the names have no effect.
-            if (ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Verkoop || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Rekendebiteuren)
+            if (ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.Rekendebiteuren)
             {
               dbCommand.CommandText = "SELECT TOP 1 vwKMBCredOsp.OspIsGeblokkeerd FROM KingSystem.vwKMBCredOsp WHERE (vwKMBCredOsp.DgbCode = ?) AND (vwKMBCredOsp.RksInvoer = ?) AND (vwKMBCredOsp.OspFactuurNummer = ?) AND (vwKMBCredOsp.OspFactuurDatum = ?) ORDER BY vwKMBCredOsp.LaatsteJpGid DESC";
               dbCommand.Parameters.AddWithValue("KingDagboekCodeVerkoopfacturen", kingDagboekCode);

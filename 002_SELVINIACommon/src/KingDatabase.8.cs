@@ -43,12 +43,12 @@ namespace SELVINIA.Common
                 }
                 catch (OdbcException ex)
                 {
-                    if (Helpers.Logging.IsErrorLoggingEnabled())
+                    if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                         _logger.Error("GetProjectDagboek", ex);
                 }
                 catch (InvalidOperationException ex)
                 {
-                    if (Helpers.Logging.IsErrorLoggingEnabled())
+                    if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                         _logger.Error("GetProjectDagboek", ex);
                 }
             }
@@ -97,13 +97,13 @@ namespace SELVINIA.Common
                 }
                 catch (OdbcException ex)
                 {
-                    if (Helpers.Logging.IsErrorLoggingEnabled())
+                    if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                         _logger.Error("GetBuyingLedgers", ex);
                     return Ledgers;
                 }
                 catch (InvalidOperationException ex)
                 {
-                    if (Helpers.Logging.IsErrorLoggingEnabled())
+                    if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                         _logger.Error("GetBuyingLedgers", ex);
                     return Ledgers;
                 }
@@ -147,16 +147,16 @@ namespace SELVINIA.Common
             List<WarehouseReceipt> warehouseReceipts = new List<WarehouseReceipt>();
             if (!string.IsNullOrWhiteSpace(CreditorNumber) && !string.IsNullOrWhiteSpace(LedgerNumber))
             {
-                if (Helpers.Logging.IsLoggingEnabled())
+                if (SELVINIA.Helpers.Logging.IsLoggingEnabled())
                     _logger.Info($"      Get receipt booked total of warehouseReceipts for CreditorNumber {CreditorNumber} with LedgerNumber {LedgerNumber}");
                 var ReceiptsBooked = GetReceiptBookedTotalForWarehouseReceipt(CreditorNumber, LedgerNumber, ConnectionString);
-                if (Helpers.Logging.IsLoggingEnabled())
+                if (SELVINIA.Helpers.Logging.IsLoggingEnabled())
                     _logger.Info($"      Finished getting receipt booked total of warehouseReceipt");
 
-                if (Helpers.Logging.IsLoggingEnabled())
+                if (SELVINIA.Helpers.Logging.IsLoggingEnabled())
                     _logger.Info($"      Get remaining totals of warehouseReceipts for CreditorNumber {CreditorNumber} with LedgerNumber {LedgerNumber}");
                 var RemainingItems = GetRemainingForWarehouseReceipt(CreditorNumber, LedgerNumber, ConnectionString, WarehouseReceiptIDExcludeList);
-                if (Helpers.Logging.IsLoggingEnabled())
+                if (SELVINIA.Helpers.Logging.IsLoggingEnabled())
                     _logger.Info($"      Finished getting remaining totals of warehouseReceipt");
                 
 
@@ -189,7 +189,7 @@ namespace SELVINIA.Common
                     {
                         using (OdbcCommand command = connection.CreateCommand())
                         {
-                            if (Helpers.Logging.IsLoggingEnabled())
+                            if (SELVINIA.Helpers.Logging.IsLoggingEnabled())
                                 _logger.Info($"      Look into combination CreditorNumber {CreditorNumber} with LedgerNumber {LedgerNumber}");
 
                             // Looks back one month when the setting is 0 or cannot be read. With a
@@ -203,7 +203,7 @@ namespace SELVINIA.Common
                             }
                             catch (Exception ex)
                             {
-                                if (Helpers.Logging.IsErrorLoggingEnabled())
+                                if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                                     _logger.Error("WarehouseReceiptMonths not set", ex);
 
                             }
@@ -224,7 +224,7 @@ namespace SELVINIA.Common
                                     // receipt line, so it is swallowed here.
                                     try
                                     {
-                                        if (Helpers.Logging.IsLoggingEnabled())
+                                        if (SELVINIA.Helpers.Logging.IsLoggingEnabled())
                                             _logger.Info($"      Found warehousereceipt ID {reader["MohkNummer"]?.ToString()} - Factuur/ref {reader["MohkFactuurnummer"]?.ToString()} - Pakbon {reader["MohkPakbonnummerLeverancier"]?.ToString()} - Artikelnr. {reader["MohrArtCode"]?.ToString()}");
                                     }
                                     catch { }
@@ -338,12 +338,12 @@ namespace SELVINIA.Common
                     }
                     catch (OdbcException ex)
                     {
-                        if (Helpers.Logging.IsErrorLoggingEnabled())
+                        if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                             _logger.Error("GetWareHouseReceipts", ex);
                     }
                     catch (InvalidOperationException ex)
                     {
-                        if (Helpers.Logging.IsErrorLoggingEnabled())
+                        if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                             _logger.Error("GetWareHouseReceipts", ex);
                     }
                 }

@@ -8,7 +8,7 @@ using SELVINIA.Helpers;
 using SELVINIA.Common.Interfaces;
 using SELVINIA.Common.Singletons;
 using SELVINIA.Common.Model;
-using SELVINIA.Enums.Enums;
+using static SELVINIA.Enums.Enums;
 
 namespace SELVINIA.Common
 {

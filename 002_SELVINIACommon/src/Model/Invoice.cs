@@ -177,7 +177,7 @@ namespace SELVINIA.Common.Model
                 // check.
                 if (string.IsNullOrWhiteSpace(this.JournalrowReferenceNumber) == false)
                 {
-                    if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
+                    if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
                     {
                         IsNameValid("LedgerNumber", LedgerNumber, SkipInvoice, SplitRows, KingConfigSingleton.Instance.LedgerMatchingLedgernumberSalesInvoice);
                     }
@@ -429,7 +429,7 @@ namespace SELVINIA.Common.Model
         /// </summary>
         public void CheckPaymentCondition()
         {
-            if (FactuurStatus != Enums.InvoiceStatus.GeannuleerdInkoop && FactuurStatus != Enums.InvoiceStatus.GeannuleerdVerkoop)
+            if (FactuurStatus != Enums.InvoiceStatus.Geannuleerd)
             {
                 // Both kinds are cleared first, so a creditor change never keeps a discount that
                 // belonged to the old creditor.
@@ -557,7 +557,7 @@ namespace SELVINIA.Common.Model
                                 // off again for CurrencyCode.
                                 DoNotPerformKingChecks = false;
                                 string ledgerNumberInConfig = "";
-                                if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
+                                if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
                                 {
                                     ledgerNumberInConfig = KingConfigSingleton.Instance.LedgerMatchingLedgernumberSalesInvoice;
                                 }
@@ -577,7 +577,7 @@ namespace SELVINIA.Common.Model
                                     LedgerNumber = ledgerNumberInConfig;
                                 }
                                 DoNotPerformKingChecks = true;
-                                if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
+                                if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
                                 {
                                     // Sales imports look up the debtor ("DEB") currency, purchase
                                     // imports the creditor ("CRED") one.
@@ -803,7 +803,7 @@ namespace SELVINIA.Common.Model
                             // ID, only digits and spaces are copied. Any other character clears
                             // the item number. For example, "2023 15" is copied and "F-15" gives
                             // "".
-                            if ((ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true && KingConfigSingleton.Instance.ManualItemNumberISExternalInvoiceID == true && ExternalInvoiceID != null)
+                            if ((ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true && KingConfigSingleton.Instance.ManualItemNumberISExternalInvoiceID == true && ExternalInvoiceID != null)
                             {
                                 if (Regex.IsMatch(ExternalInvoiceID, "^[0-9 ]+$"))
                                 {
@@ -1118,7 +1118,7 @@ namespace SELVINIA.Common.Model
                 // The duplicate check and validation apply only when manual item numbers are on
                 // for the current process type. Purchase and sales imports use different journals.
                 // In every other mode the value is stored and only notified.
-                if ((ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportInkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMBSkipBarcode) && KingConfigSingleton.Instance.ManualItemNumber == true)
+                if ((ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMBSkipBarcode) && KingConfigSingleton.Instance.ManualItemNumber == true)
                 {
                     if (!DoNotPerformKingChecks && UserIsEditing == true && !String.IsNullOrWhiteSpace(ItemNumber))
                     {
@@ -1130,7 +1130,7 @@ namespace SELVINIA.Common.Model
                     }
                     OnPropertyChanged("ItemNumber");
                 }
-                else if ((ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true)
+                else if ((ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true)
                 {
                     if (!DoNotPerformKingChecks && UserIsEditing == true && !String.IsNullOrWhiteSpace(ItemNumber))
                     {
@@ -1188,7 +1188,7 @@ namespace SELVINIA.Common.Model
                 {
                     if (string.IsNullOrWhiteSpace(JournalrowReferenceNumber) == false)
                     {
-                        if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
+                        if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
                         {
                             IsNameValid("LedgerNumber", LedgerNumber, SkipInvoice, SplitRows, KingConfigSingleton.Instance.LedgerMatchingLedgernumberSalesInvoice);
                         }
@@ -1352,7 +1352,7 @@ namespace SELVINIA.Common.Model
                         // The field holds a VAT number, a chamber of commerce number or an IBAN,
                         // depending on MatchNumberType. A match looks up the creditor and assigns
                         // it, which triggers the full creditor cascade.
-                        if (!String.IsNullOrWhiteSpace(VATNumber) && MatchNumberType == Convert.ToInt32(Enums.MatchNumberType.VATNumber))
+                        if (!String.IsNullOrWhiteSpace(VATNumber) && MatchNumberType == Convert.ToInt32(Enums.MatchNumberType.Btw))
                         {
                             // The VAT number is normalised before the lookup: dots, dashes,
                             // underscores and spaces are removed and lowercase "b" becomes "B".
@@ -1360,7 +1360,7 @@ namespace SELVINIA.Common.Model
                             CreditorNumber = Convert.ToString(KingDatabase.CheckVATNumberExists(_VATNumber.Replace(".", "").Replace("-", "").Replace("_", "").Replace(" ", "").Replace("b", "B")));
                         }
 
-                        if (!String.IsNullOrWhiteSpace(VATNumber) && MatchNumberType == Convert.ToInt32(Enums.MatchNumberType.KVKNumber))
+                        if (!String.IsNullOrWhiteSpace(VATNumber) && MatchNumberType == Convert.ToInt32(Enums.MatchNumberType.Kvk))
                         {
                             CreditorNumber = Convert.ToString(KingDatabase.GetCreditorBasedOnKvkNumber(_VATNumber));
                         }
@@ -1631,7 +1631,7 @@ namespace SELVINIA.Common.Model
                         // reads it outside this object.
                         CurrentInvoiceSingleton.Instance.JournalrowReferenceNumber = value;
                         string ledgerNumberInConfig="";
-                        if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportVerkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
+                        if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSalesInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMB)
                         {
                             ledgerNumberInConfig = KingConfigSingleton.Instance.LedgerMatchingLedgernumberSalesInvoice;
                         }
@@ -2153,7 +2153,7 @@ namespace SELVINIA.Common.Model
                 }
                 // Validated sales invoices use a separate update path, which does not take
                 // SkipSavingLedgerNumber.
-                if (changingInvoice.FactuurStatus == Enums.InvoiceStatus.GevalideerdVerkoop)
+                if (changingInvoice.FactuurStatus == Enums.InvoiceStatus.Valideren)
                 {
                     InvoiceDAL.UpdateInvoiceValidation(changingInvoice, UserEdited);
                 }
@@ -2377,7 +2377,7 @@ namespace SELVINIA.Common.Model
         /// </summary>
         private bool CheckForCreditBoeking()
         {
-            if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportInkoopfacturen || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMBSkipBarcode || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSplitFacturen)
+            if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMBSkipBarcode || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSplitFacturen)
                 return true;
             else
                 return false;

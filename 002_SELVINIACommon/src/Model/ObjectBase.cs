@@ -146,7 +146,7 @@ namespace SELVINIA.Common.Model
         /// <summary>
         /// Only null is missing here. Unlike the string overload, zero is an accepted amount.
         /// </summary>
-        public bool IsDecimalValid(string PropertyName, decimal? value, bool SkipInvoice, bool SplitRows)
+        public bool IsDecimalValid(string PropertyName, decimal? value, bool SkipInvoice, bool SplitRows = false)
         {
             var result = true;
             if (value == null)
@@ -162,7 +162,7 @@ namespace SELVINIA.Common.Model
 
         }
 
-        public bool IsNameValid(string PropertyName, string value, bool SkipInvoice, bool SplitRows, string ValueShouldBe)
+        public bool IsNameValid(string PropertyName, string value, bool SkipInvoice = false, bool SplitRows = false, string ValueShouldBe = null)
         {
             // With AllowBlockInvoices off, the web service and password settings are never
             // required, and their required-value message is cleared. This runs before cleanup and
@@ -875,7 +875,7 @@ namespace SELVINIA.Common.Model
             return result;
         }
 
-        public bool IsDateValid(string PropertyName, DateTime value, bool SkipInvoice, string InvoiceDate)
+        public bool IsDateValid(string PropertyName, DateTime value, bool SkipInvoice, string InvoiceDate = null)
         {
             if (SkipInvoice)
             {
@@ -1163,14 +1163,14 @@ namespace SELVINIA.Common.Model
                 else
                     if (!errors.ContainsKey("CreditorNumber") & !errors.ContainsKey("ExternalInvoiceID") & !errors.ContainsKey("ExternalCustomerID") & !errors.ContainsKey("InvoiceDate") & !errors.ContainsKey("InvoiceBookingDate") & !errors.ContainsKey("InvoiceCostBookingDate") & !errors.ContainsKey("InvoiceDueDate") & !errors.ContainsKey("InvoiceDescription") & !errors.ContainsKey("InvoiceTotal") & !errors.ContainsKey("InvoiceVATTotal") & !errors.ContainsKey("JournalRowDescription") & !errors.ContainsKey("KingVATCode") & !errors.ContainsKey("LedgerNumber") & !errors.ContainsKey("PaymentDescription") & !errors.ContainsKey("VATNumber") & !errors.ContainsKey("CurrencyCode"))
                     {
-                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKing || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingSalesInvoice) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true)
+                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKing || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportUBLSalesInvoice) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true)
                         {
                             if (errors.ContainsKey("ItemNumber"))
                             {
                                 return false;
                             }
                         }
-                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingPurchaseInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingCombined) && KingConfigSingleton.Instance.ManualItemNumber == true)
+                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingCombined) && KingConfigSingleton.Instance.ManualItemNumber == true)
                         {
                             if (errors.ContainsKey("ItemNumber"))
                             {
@@ -1200,14 +1200,14 @@ namespace SELVINIA.Common.Model
                 else
                     if (!errors.ContainsKey("CreditorNumber") & !errors.ContainsKey("ExternalInvoiceID") & !errors.ContainsKey("InvoiceDate") & !errors.ContainsKey("InvoiceBookingDate") & !errors.ContainsKey("InvoiceCostBookingDate") & !errors.ContainsKey("InvoiceDueDate") & !errors.ContainsKey("InvoiceDescription") & !errors.ContainsKey("InvoiceTotal") & !errors.ContainsKey("JournalRowDescription") & !errors.ContainsKey("PaymentDescription") & !errors.ContainsKey("VATNumber") & !errors.ContainsKey("LineKingVATCode") & !errors.ContainsKey("LineLedgerNumber") & !errors.ContainsKey("LineTotal") & !errors.ContainsKey("LineVATTarriff") & !errors.ContainsKey("LineVATTotal") & !errors.ContainsKey("RowDescription") & !errors.ContainsKey("LineInvoiceReference") & !errors.ContainsKey("LineCurrencyCode") & !errors.ContainsKey("CurrencyCode") & !errors.ContainsKey("RowBookingDate"))
                     {
-                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKing || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingSalesInvoice) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true)
+                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKing || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportUBLSalesInvoice) && KingConfigSingleton.Instance.ManualItemNumberSalesInvoices == true)
                         {
                             if (errors.ContainsKey("ItemNumber"))
                             {
                                 return false;
                             }
                         }
-                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingPurchaseInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingCombined) && KingConfigSingleton.Instance.ManualItemNumber == true)
+                        if ((ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == Enums.Enums.ImportProcessType.UBLToKingCombined) && KingConfigSingleton.Instance.ManualItemNumber == true)
                         {
                             if (errors.ContainsKey("ItemNumber"))
                             {

@@ -1,6 +1,5 @@
 using SELVINIA.DAL;
 using SELVINIA.Helpers;
-using SELVINIA.Common.Utils;
 using System;
 using System.ComponentModel;
 using System.Collections.Generic;

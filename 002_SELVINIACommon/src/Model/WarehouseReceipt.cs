@@ -3,7 +3,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data.SqlClient;
-using SELVINIA.Common.Utils;
 using SELVINIA.Enums;
 using SELVINIA.DAL;
 using SELVINIA.Common.Singletons;

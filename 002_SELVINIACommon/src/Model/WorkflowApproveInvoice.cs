@@ -1,4 +1,3 @@
-using DevExpress.Mvvm.POCO;
 using SELVINIA.Common.Singletons;
 using SELVINIA.DAL;
 using SELVINIA.Helpers;
@@ -48,7 +47,7 @@ namespace SELVINIA.Common.Model
                 // never triggers this reset.
                 if (_approverID != 0)
                 {
-                    ApprovalStatus = Enums.Enums.ApproveInvoiceStatus.Open;
+                    ApprovalStatus = Enums.Enums.ApproveInvoiceStatus.Nieuw;
                     // Clearing the comment here goes through the Comments setter, so the old
                     // comment is kept in OriginalComments.
                     Comments = "";
@@ -249,7 +248,7 @@ namespace SELVINIA.Common.Model
                 _activeForThisWorkflow = value;
                 if (value)
                 {
-                    ApprovalStatus = Enums.Enums.ApproveInvoiceStatus.Open;
+                    ApprovalStatus = Enums.Enums.ApproveInvoiceStatus.Nieuw;
                 }
                 else
                 {

@@ -170,7 +170,7 @@ namespace SELVINIA.Common.Model
             }
         }
 
-        public Helpers.FullyObservableCollection<WorkflowApproverGroup> WorkflowApproverGroupCollection { get; set; } 
+        public SELVINIA.Helpers.FullyObservableCollection<WorkflowApproverGroup> WorkflowApproverGroupCollection { get; set; } 
         public string ApproverGroupName { get; set; }
         public int ApproverGroupOrder { get; set; }
         public bool ActiveForThisWorkflow { get; set; }
@@ -299,7 +299,7 @@ namespace SELVINIA.Common.Model
             {
                 // Failures are logged only when error logging is enabled, and an empty list is
                 // returned in either case.
-                if (Helpers.Logging.IsErrorLoggingEnabled())
+                if (SELVINIA.Helpers.Logging.IsErrorLoggingEnabled())
                     _logger.Error("GetWorkflowApproversByRuleIDAndKingConfigID", ExceptionInfo);
             }
             return approverslist;

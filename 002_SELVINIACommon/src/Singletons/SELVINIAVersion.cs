@@ -69,7 +69,7 @@ namespace SELVINIA.Common.Singletons
             StartScreenTitleFontSize = 68;
             StartScreenVersionMargin = "390,-15,0,0";
 
-            Type = Enums.Enums.SELVINIAType.UBLAdmin;
+            Type = Enums.Enums.SELVINIAType.MU;
             DBType = Enums.Enums.DatabaseType.SQLServer;
             OldKingLicenseFile = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + @"\King\Factuur2King20\Factuur2King20MU.lic";
             KingLicenseFile = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + @"\King\Factuur2King20\Factuur2King20MU.lic";

@@ -1127,5 +1127,451 @@ namespace SELVINIA.DAL
 
             return NewField;
         }
+
+        /// <summary>
+        /// All rows of one invoice, archived and status 99 rows included, oldest first, with the
+        /// approver's name, email and GUID. HideDeleteUsers leaves out rows whose approver has no
+        /// user any more (deleting a user keeps its approver rows; the F2KADMIN placeholder has no
+        /// user either). ShowForwardingInComment adds "Doorgestuurd door" and the forwarding
+        /// approver's name to the comment of forwarded rows, the text the screens cut off again
+        /// before saving. PresentNice renumbers ApproveOrder through CalculateNiceApproveOrder.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetApproveInvoicesByInvoiceID(long InvoiceID, bool PresentNice, bool ShowForwardingInComment, long SELVINIAAdminID, bool HideDeleteUsers)
+        {
+            List<WorkflowApproveInvoiceDAL> query = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    query = (from x in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             join approver in m_DataContext.GetTable<SQL.Approver>()
+                             on x.ApproverID equals approver.ID
+                             where x.InvoiceID == InvoiceID
+                             && (!HideDeleteUsers || m_DataContext.GetTable<SQL.User>().Any(user => user.ID == approver.UserID))
+                             orderby x.ID
+                             select new WorkflowApproveInvoiceDAL
+                             {
+                                 ID = x.ID,
+                                 KingConfigID = approver.KingConfigID,
+                                 AddedDate = x.AddedDate,
+                                 ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                                 ApproveBeforeDate = x.ApproveBeforeDate,
+                                 ApproverID = x.ApproverID,
+                                 ApproverName = approver.Name,
+                                 ApproverEmail = approver.Email,
+                                 ApproverGUID = approver.ApproverGUID,
+                                 Comments = x.Comments,
+                                 InvoiceID = x.InvoiceID,
+                                 LastUpdated = x.LastUpdated,
+                                 ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                 PortalApprovalGUID = x.PortalApprovalGUID,
+                                 ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
+                                 DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
+                                 MatchingRules = x.MatchingRules.GetValueOrDefault(),
+                                 MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
+                                 InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                                 InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                                 SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                                 SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                                 ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                                 ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                                 Archived = x.Archived.GetValueOrDefault(false),
+                                 LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                                 SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                                 CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                                 CreatedByApproverComment = x.CreatedByApproverComment,
+                                 ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                                 ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                                 TemporaryPDFLocation = x.TemporaryPDFLocation
+                             }).ToList();
+                }
+                catch { throw; }
+            }
+
+            if (ShowForwardingInComment)
+            {
+                foreach (WorkflowApproveInvoiceDAL approveinvoice in query.Where(x => x.CreatedByApproverID > 0))
+                {
+                    approveinvoice.Comments = (approveinvoice.Comments + " Doorgestuurd door " + GetApproverName(approveinvoice.CreatedByApproverID)).Trim();
+                }
+            }
+
+            return PresentNice ? CalculateNiceApproveOrder(query, SELVINIAAdminID) : query;
+        }
+
+        /// <summary>
+        /// The rows of one portal invoice GUID that belong to the approver with that Azure account,
+        /// oldest first, so the portal's rows for the account can be matched by position.
+        /// </summary>
+        public static List<WorkflowApproveInvoiceDAL> GetApproveInvoicesByApproveInvoiceGUID(string ApproveInvoiceGUID, string AzureAccountName)
+        {
+            List<WorkflowApproveInvoiceDAL> query = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    query = (from x in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                             join approver in m_DataContext.GetTable<SQL.Approver>()
+                             on x.ApproverID equals approver.ID
+                             where x.ApproveInvoiceGUID == ApproveInvoiceGUID
+                             && approver.ApproverGUID == AzureAccountName
+                             orderby x.ID
+                             select new WorkflowApproveInvoiceDAL
+                             {
+                                 ID = x.ID,
+                                 KingConfigID = approver.KingConfigID,
+                                 AddedDate = x.AddedDate,
+                                 ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                                 ApproveBeforeDate = x.ApproveBeforeDate,
+                                 ApproverID = x.ApproverID,
+                                 ApproverName = approver.Name,
+                                 ApproverEmail = approver.Email,
+                                 ApproverGUID = approver.ApproverGUID,
+                                 Comments = x.Comments,
+                                 InvoiceID = x.InvoiceID,
+                                 LastUpdated = x.LastUpdated,
+                                 ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                                 PortalApprovalGUID = x.PortalApprovalGUID,
+                                 ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
+                                 DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
+                                 MatchingRules = x.MatchingRules.GetValueOrDefault(),
+                                 MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
+                                 InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                                 InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                                 SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                                 SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                                 ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                                 ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                                 Archived = x.Archived.GetValueOrDefault(false),
+                                 LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                                 SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                                 CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                                 CreatedByApproverComment = x.CreatedByApproverComment,
+                                 ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                                 ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                                 TemporaryPDFLocation = x.TemporaryPDFLocation
+                             }).ToList();
+                }
+                catch { throw; }
+            }
+
+            return query;
+        }
+
+        /// <summary>
+        /// Number of invoices of the configuration (CRED and UBL, the kinds the approval screen
+        /// loads) that the user can approve now: see GetOpenApprovalsByUserID.
+        /// </summary>
+        public static int GetApproveInvoiceByApproverIDByKingConfigID(long UserID, long KingConfigID)
+        {
+            return GetOpenApprovalsByUserID(UserID, "CRED", "UBL").Where(x => x.KingConfigID == KingConfigID).Select(x => x.InvoiceID).Distinct().Count();
+        }
+
+        /// <summary>
+        /// The same count for every configuration at once, one entry per configuration that has
+        /// invoices for the user.
+        /// </summary>
+        public static List<ToApproveCountDAL> GetApproveInvoiceByApproverIDCountByUserID(long UserID)
+        {
+            return GetOpenApprovalsByUserID(UserID, "CRED", "UBL").GroupBy(x => x.KingConfigID).Select(g => new ToApproveCountDAL
+            {
+                KingConfigID = g.Key.GetValueOrDefault(),
+                ToApproveInvoices = g.Select(x => x.InvoiceID).Distinct().Count()
+            }).ToList();
+        }
+
+        /// <summary>
+        /// Invoices of one type and configuration that the user can approve now (see
+        /// GetOpenApprovalsByUserID), loaded as by GetApproveInvoiceByInvoiceIDAndUserIDWherePreviousUserApprovedIt.
+        /// </summary>
+        public static List<InvoiceDAL> GetApproveInvoicesByKingConfigIDAndUserIDWherePreviousUserApprovedIt(long KingConfigID, long UserID, string InvoiceType)
+        {
+            return GetOpenApprovalsByUserID(UserID, InvoiceType).Where(x => x.KingConfigID == KingConfigID).Select(x => x.InvoiceID).Distinct()
+                .SelectMany(invoiceid => GetApproveInvoiceByInvoiceIDAndUserIDWherePreviousUserApprovedIt(invoiceid, UserID, false)).ToList();
+        }
+
+        /// <summary>
+        /// The invoice with all fields when the user has an active row on it (the newest one is
+        /// taken) and the approvers before the user let the user act (PreviousUserApprovedInvoice);
+        /// otherwise an empty list. The row's ID, status number (OriginalApprovalStatus) and
+        /// deadline are set on the invoice; ApprovalStatus is the invoice's overall status.
+        /// </summary>
+        public static List<InvoiceDAL> GetApproveInvoiceByInvoiceIDAndUserIDWherePreviousUserApprovedIt(long InvoiceID, long UserID, bool CheckForApproverEdited)
+        {
+            List<InvoiceDAL> queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    SQL.ApproveInvoice approval = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                                                   join approver in m_DataContext.GetTable<SQL.Approver>()
+                                                   on approveinvoice.ApproverID equals approver.ID
+                                                   where approveinvoice.InvoiceID == InvoiceID
+                                                   && approver.UserID == UserID
+                                                   && approveinvoice.ApprovalStatus != 99
+                                                   && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                                                   orderby approveinvoice.ID descending
+                                                   select approveinvoice).FirstOrDefault();
+
+                    if (approval == null || !PreviousUserApprovedInvoice(InvoiceID, approval.ApproverID))
+                        return queryapproveinvoices;
+
+                    queryapproveinvoices = GetInvoicesAllFields(m_DataContext, m_DataContext.GetTable<SQL.BatchScannedInvoice>().Where(invoice => invoice.ID == InvoiceID));
+                    foreach (InvoiceDAL invoice in queryapproveinvoices)
+                    {
+                        invoice.ApproveInvoiceID = approval.ID;
+                        invoice.OriginalApprovalStatus = Convert.ToString(approval.ApprovalStatus);
+                        invoice.ApproveBeforeDate = approval.ApproveBeforeDate;
+                        invoice.hasPreviousUserApprovedInvoice = true;
+                        if (CheckForApproverEdited)
+                            invoice.ApproverEdited = ApproverEdited(invoice.ID);
+                    }
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// The workflow dashboard list of one invoice type (see ToApproveInvoices), narrowed to the
+        /// invoices of one approver unless ApproverID is 0. ContainsApproverComments is always
+        /// filled; ApproverEdited only with UseSelverio (enterprise licence with the Dalvotor custom
+        /// development), the only case in which the screens show it.
+        /// </summary>
+        public static List<InvoiceDAL> GetToApproveInvoicesByKingConfigID(long KingConfigID, string InvoiceType, long ApproverID, bool UseSelverio)
+        {
+            List<InvoiceDAL> queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    queryapproveinvoices = GetInvoicesAllFields(m_DataContext, ToApproveInvoices(m_DataContext, KingConfigID, ApproverID).Where(invoice => invoice.InvoiceType == InvoiceType));
+                    foreach (InvoiceDAL invoice in queryapproveinvoices)
+                    {
+                        invoice.ContainsApproverComments = ContainsComments(invoice.ID);
+                        if (UseSelverio)
+                            invoice.ApproverEdited = ApproverEdited(invoice.ID);
+                    }
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// All invoices of the configuration still in the workflow (see ToApproveInvoices), every
+        /// type, with all fields and their approval status. The approver-edited check adds queries,
+        /// so it runs only on request.
+        /// </summary>
+        public static List<InvoiceDAL> GetToApproveInvoicesByKingConfigIDAllFields(long KingConfigID, bool CheckForApproverEdited)
+        {
+            List<InvoiceDAL> queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    queryapproveinvoices = GetInvoicesAllFields(m_DataContext, ToApproveInvoices(m_DataContext, KingConfigID, 0));
+                    if (CheckForApproverEdited)
+                    {
+                        foreach (InvoiceDAL invoice in queryapproveinvoices)
+                        {
+                            invoice.ApproverEdited = ApproverEdited(invoice.ID);
+                        }
+                    }
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// Invoices of one type and configuration whose workflow is finished (FactuurStatus 3 or 6,
+        /// the statuses ToApproveInvoices leaves out) and that have an active approval row, of the
+        /// given approver unless ApproverID is 0.
+        /// </summary>
+        public static List<InvoiceDAL> GetAllProcessedInvoicesByKingConfigID(string InvoiceType, long KingConfigID, long ApproverID)
+        {
+            List<InvoiceDAL> queryapproveinvoices = new List<InvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                try
+                {
+                    var approveinvs = m_DataContext.GetTable<SQL.ApproveInvoice>();
+                    queryapproveinvoices = GetInvoicesAllFields(m_DataContext, m_DataContext.GetTable<SQL.BatchScannedInvoice>().Where(invoice =>
+                        invoice.KingConfigID == KingConfigID
+                        && invoice.InvoiceType == InvoiceType
+                        && (invoice.FactuurStatus == 3 || invoice.FactuurStatus == 6)
+                        && approveinvs.Any(approveinvoice => approveinvoice.InvoiceID == invoice.ID
+                            && approveinvoice.ApprovalStatus != 99
+                            && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                            && (ApproverID == 0 || approveinvoice.ApproverID == ApproverID))));
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// Invoices of the configuration still in the workflow, as GetToApproveInvoicesByKingConfigIDForTiles
+        /// counts them: at least one active row (status below 50, not archived), of the given
+        /// approver unless ApproverID is 0, and FactuurStatus not 3, 6 (unblocked in King, the
+        /// finished status the portal methods use) or 99 (removed from the list).
+        /// </summary>
+        private static IQueryable<SQL.BatchScannedInvoice> ToApproveInvoices(DataContext m_DataContext, long KingConfigID, long ApproverID)
+        {
+            var approveinvs = m_DataContext.GetTable<SQL.ApproveInvoice>();
+            return m_DataContext.GetTable<SQL.BatchScannedInvoice>().Where(invoice =>
+                invoice.KingConfigID == KingConfigID
+                && invoice.FactuurStatus != 3 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 99
+                && approveinvs.Any(approveinvoice => approveinvoice.InvoiceID == invoice.ID
+                    && approveinvoice.ApprovalStatus < 50
+                    && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                    && (ApproverID == 0 || approveinvoice.ApproverID == ApproverID)));
+        }
+
+        /// <summary>
+        /// Loads the invoices with all fields and the administration code of their configuration
+        /// (an invoice without an existing configuration is left out), ordered by ID, and sets ApprovalStatus and ApproveBeforeDate from their active rows
+        /// (status not 99, not archived), read in one more query, as GetApprovalStatus does per
+        /// invoice.
+        /// </summary>
+        private static List<InvoiceDAL> GetInvoicesAllFields(DataContext m_DataContext, IQueryable<SQL.BatchScannedInvoice> invoices)
+        {
+            List<InvoiceDAL> queryapproveinvoices = (from invoice in invoices
+                                                     join kingconfig in m_DataContext.GetTable<SQL.KingConfig>()
+                                                     on invoice.KingConfigID equals (long?)kingconfig.ID
+                                                     orderby invoice.ID
+                                                     select new InvoiceDAL
+                                                     {
+                                                         ID = invoice.ID,
+                                                         CreditorNumber = invoice.CreditorNumber,
+                                                         CustomerName = invoice.CustomerName,
+                                                         ExternalCustomerID = invoice.ExternalCustomerID,
+                                                         ExternalInvoiceID = invoice.ExternalInvoiceID,
+                                                         FactuurStatus = (Enums.Enums.InvoiceStatus?)invoice.FactuurStatus,
+                                                         InvoiceBookingDate = invoice.InvoiceBookingDate,
+                                                         InvoiceCostBookingDate = invoice.InvoiceCostBookingDate,
+                                                         InvoiceDate = invoice.InvoiceDate,
+                                                         InvoiceDescription = invoice.InvoiceDescription,
+                                                         InvoiceDueDate = invoice.InvoiceDueDate,
+                                                         InvoiceTotal = ConvertDecimalField(invoice.Total, invoice.InvoiceTotal),
+                                                         InvoiceVATTarriff = ConvertDecimalField(invoice.VATTarriff, invoice.InvoiceVATTarriff),
+                                                         InvoiceVATTotal = ConvertDecimalField(invoice.VATTotal, invoice.InvoiceVATTotal),
+                                                         JournalRowDescription = invoice.JournalRowDescription,
+                                                         KingConfigID = invoice.KingConfigID,
+                                                         KingAdministratieCode = kingconfig.AdministratieCode,
+                                                         KingVATCode = invoice.KingVATCode,
+                                                         LedgerNumber = invoice.LedgerNumber,
+                                                         PaymentDescription = invoice.PaymentDescription,
+                                                         PDFLocation = invoice.PDFLocation,
+                                                         SkipInvoice = invoice.SkipInvoice,
+                                                         UseMiscCreditor = invoice.UseMiscCreditor,
+                                                         VATNumber = invoice.VATNumber,
+                                                         ImportUserID = invoice.ImportUserID,
+                                                         EditUserID = invoice.EditUserID,
+                                                         ApproveUserID = invoice.ApproveUserID,
+                                                         isUsed = invoice.isUsed,
+                                                         isUsedByID = invoice.isUsedByID,
+                                                         isApproved = invoice.isApproved,
+                                                         CustomXMLLocation = invoice.CustomXMLLocation,
+                                                         InvoiceType = invoice.InvoiceType,
+                                                         DAIngelezen = invoice.DAIngelezen,
+                                                         DAExternID = invoice.DAExternID,
+                                                         FAIngelezen = invoice.FAIngelezen,
+                                                         KingPDFLocation = invoice.KingPDFLocation,
+                                                         BlockInKing = invoice.BlockInKing,
+                                                         MatchNumberType = Convert.ToInt32(invoice.MatchNumberType),
+                                                         isReadyForExport = invoice.isReadyForExport,
+                                                         ItemNumber = invoice.ItemNumber,
+                                                         JournalrowReferenceNumber = invoice.JournalrowReferenceNumber,
+                                                         CurrencyCode = invoice.CurrencyCode,
+                                                         NotSureAboutVATCode = invoice.NotSureAboutVATCode,
+                                                         TemporaryPDFLocation = invoice.TemporaryPDFLocation,
+                                                         ProcessorQuestion = invoice.ProcessorQuestion,
+                                                         DirectDebitInvoice = invoice.DirectDebitInvoice,
+                                                         WarehouseCreditorNumber = invoice.WarehouseCreditorNumber,
+                                                         EditedByApproverID = invoice.EditedByApproverID.GetValueOrDefault(0),
+                                                         EditedFields = invoice.EditedFields,
+                                                         CustomPaymentConditionType = invoice.CustomPaymentConditionType.GetValueOrDefault(0)
+                                                     }).ToList();
+
+            List<SQL.ApproveInvoice> approvals = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                                                  join invoice in invoices
+                                                  on approveinvoice.InvoiceID equals invoice.ID
+                                                  where approveinvoice.ApprovalStatus != 99
+                                                  && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                                                  orderby approveinvoice.ID
+                                                  select approveinvoice).ToList();
+
+            foreach (InvoiceDAL invoice in queryapproveinvoices)
+            {
+                List<SQL.ApproveInvoice> approvelist = approvals.Where(x => x.InvoiceID == invoice.ID).ToList();
+                invoice.ApprovalStatus = GetApproveInvoiceStatus(approvelist);
+                invoice.ApproveBeforeDate = approvelist.Select(x => x.ApproveBeforeDate).FirstOrDefault();
+            }
+
+            return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// The user's own open rows (status Nieuw, not archived) on invoices of the given types
+        /// still in the workflow (FactuurStatus not 3, 6 or 99), with the invoice's configuration in
+        /// KingConfigID, kept only where PreviousUserApprovedInvoice lets the user act now.
+        /// </summary>
+        private static List<WorkflowApproveInvoiceDAL> GetOpenApprovalsByUserID(long UserID, params string[] InvoiceTypes)
+        {
+            List<WorkflowApproveInvoiceDAL> query = new List<WorkflowApproveInvoiceDAL>();
+
+            using (DataContext m_DataContext = DatabaseDAL.Context)
+            {
+                query = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
+                         join approver in m_DataContext.GetTable<SQL.Approver>()
+                         on approveinvoice.ApproverID equals approver.ID
+                         join invoice in m_DataContext.GetTable<SQL.BatchScannedInvoice>()
+                         on approveinvoice.InvoiceID equals invoice.ID
+                         where approver.UserID == UserID
+                         && approveinvoice.ApprovalStatus == (int)Enums.Enums.ApproveInvoiceStatus.Nieuw
+                         && (approveinvoice.Archived == false || approveinvoice.Archived == null)
+                         && invoice.FactuurStatus != 3 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 99
+                         && InvoiceTypes.Contains(invoice.InvoiceType)
+                         orderby approveinvoice.ID
+                         select new WorkflowApproveInvoiceDAL
+                         {
+                             ID = approveinvoice.ID,
+                             InvoiceID = approveinvoice.InvoiceID,
+                             ApproverID = approveinvoice.ApproverID,
+                             KingConfigID = invoice.KingConfigID
+                         }).ToList();
+            }
+
+            foreach (WorkflowApproveInvoiceDAL approval in query)
+            {
+                approval.hasPreviousUserApprovedInvoice = PreviousUserApprovedInvoice(approval.InvoiceID, approval.ApproverID);
+            }
+
+            return query.Where(x => x.hasPreviousUserApprovedInvoice).ToList();
+        }
     }
 }

@@ -414,5 +414,68 @@ namespace SELVINIA.DAL
                 }
             }
         }
+
+        /// <summary>
+        /// Active approvers of the configuration (isActive set, so the inactive F2KADMIN placeholder
+        /// is left out), sorted by name and with their group name; ActiveForThisWorkflow is the
+        /// approver's own isActive. The rule-bound values keep their defaults.
+        /// </summary>
+        public List<WorkflowApproverDAL> GetWorkflowApproversByKingConfigID(long KingConfigID)
+        {
+            var new_list = new List<WorkflowApproverDAL>();
+            using (var context = DatabaseDAL.Context)
+            {
+                try
+                {
+                    // Left join: an approver without a group (ApproverGroup "0") keeps a null group
+                    // name.
+                    new_list = (from approver in context.GetTable<SQL.Approver>()
+                                join approvergroup in context.GetTable<SQL.ApproverGroup>()
+                                on approver.ApproverGroup equals Convert.ToString(approvergroup.ID) into approvergroups
+                                from approvergroup in approvergroups.DefaultIfEmpty()
+                                where approver.KingConfigID == KingConfigID && approver.isActive == true
+                                orderby approver.Name
+                                select new WorkflowApproverDAL()
+                                {
+                                    ID = approver.ID,
+                                    ApproverGroup = Convert.ToInt32(approver.ApproverGroup),
+                                    ApproverGroupName = approvergroup.Name,
+                                    Email = approver.Email,
+                                    KingConfigID = approver.KingConfigID,
+                                    Name = approver.Name,
+                                    UserID = approver.UserID,
+                                    isActive = approver.isActive,
+                                    ActiveForThisWorkflow = approver.isActive,
+                                    ApproverGUID = approver.ApproverGUID
+                                }).ToList();
+                }
+                catch (Exception)
+                {
+                    throw;
+                }
+            }
+            return new_list;
+        }
+
+        /// <summary>
+        /// The same approvers as GetWorkflowApproversByKingConfigID, with the values of their
+        /// match on the rule: active flag (group match first), order, do-not-block flag, maximum
+        /// approval value, and the group's minimum approvers and group order. An approver without
+        /// a match row gets false and 0.
+        /// </summary>
+        public List<WorkflowApproverDAL> GetWorkflowApproversByRuleIDAndKingConfigID(long RuleID, long KingConfigID)
+        {
+            var new_list = GetWorkflowApproversByKingConfigID(KingConfigID);
+            foreach (WorkflowApproverDAL approver in new_list)
+            {
+                approver.ActiveForThisWorkflow = GetActive(RuleID, approver.ID, approver.ApproverGroup);
+                approver.ApproveOrder = GetApproveOrder(RuleID, approver.ID);
+                approver.DoNotBlickInvoice = GetDoNotBlockInvoice(RuleID, approver.ID);
+                approver.MaxApprovalValue = GetMaxApprovalValue(RuleID, approver.ID);
+                approver.MinimumApprovers = GetMinimumApprovers(RuleID, approver.ApproverGroup);
+                approver.ApproverGroupOrder = GetApproverGroupOrder(RuleID, approver.ApproverGroup);
+            }
+            return new_list;
+        }
     }
 }

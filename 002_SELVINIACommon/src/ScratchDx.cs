@@ -1,0 +1,1 @@
+namespace DevExpress.Mvvm { public interface IMessageBoxService{} public interface ISplashScreenService{} }
