@@ -36,3 +36,55 @@ namespace SELVINIA.Tests
         }
     }
 }
+
+namespace SELVINIA.Tests
+{
+    using System.Data.Odbc;
+    using SELVINIA.Common.Singletons;
+
+    /// <summary>
+    /// The King ERP database stand-in (stubs/KingDatabase, started by .ci/run): sets the ODBC
+    /// connection string as the program builds it for an administration, and fills its tables.
+    /// KINGDB_ADMIN names another instance's DSN.
+    /// </summary>
+    public static class KingTestDatabase
+    {
+        public static readonly string Admin = Environment.GetEnvironmentVariable("KINGDB_ADMIN") ?? "TEST";
+
+        public static readonly string ConnectionString =
+            $"Dsn=KingDataDigger_{Admin};uid=dba;databasename={Admin};servername=127.0.0.1;connectionname=KingDataDigger_{Admin};integrated=NO;debug=NO;encryption=NONE;disablemultirowfetch=NO;compress=NO;description=KingDataDigger_{Admin};isolationlevel=0;";
+
+        /// <summary>
+        /// Empties every table and points the program at the stand-in.
+        /// </summary>
+        public static void Use()
+        {
+            ODBCSingleton.Instance.ConnectionString = ConnectionString;
+            var tables = new System.Collections.Generic.List<string>();
+            using (var connection = new OdbcConnection(ConnectionString))
+            {
+                connection.Open();
+                using (var reader = new OdbcCommand("SELECT table_name FROM information_schema.tables WHERE table_schema = 'kingsystem' AND table_type = 'BASE TABLE'", connection).ExecuteReader())
+                    while (reader.Read())
+                        tables.Add(reader.GetString(0));
+                foreach (var table in tables)
+                    new OdbcCommand("DELETE FROM KingSystem." + table, connection).ExecuteNonQuery();
+            }
+        }
+
+        /// <summary>
+        /// Runs one statement with ? parameters.
+        /// </summary>
+        public static void Execute(string sql, params object[] values)
+        {
+            using (var connection = new OdbcConnection(ConnectionString))
+            {
+                connection.Open();
+                var command = new OdbcCommand(sql, connection);
+                foreach (var value in values)
+                    command.Parameters.AddWithValue("?", value ?? DBNull.Value);
+                command.ExecuteNonQuery();
+            }
+        }
+    }
+}
