@@ -22,6 +22,7 @@ namespace System.Data.SqlServerCe
         private static readonly Regex TopRx = new Regex(@"\bSELECT\s+(DISTINCT\s+)?TOP\s*(?:\(\s*([^()\s]+)\s*\)|(\d+))\s*", Options);
         private static readonly Regex ConvertRx = new Regex(@"\bCONVERT\s*\(", Options);
         private static readonly Regex TablesRx = new Regex(@"\binformation_schema\.tables\b", Options);
+        private static readonly Regex ApplyRx = new Regex(@"\s(?:OUTER|CROSS)\s+APPLY\s*\(", Options);
 
         internal static List<string> Translate(string sql, SqliteConnection connection)
         {
@@ -52,6 +53,7 @@ namespace System.Data.SqlServerCe
             }
             sql = ClusteredIndexRx.Replace(sql, "$1");
             sql = TablesRx.Replace(sql, "(SELECT name COLLATE NOCASE AS TABLE_NAME FROM sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite~_%' ESCAPE '~')");
+            sql = Apply(sql);
             sql = Top(sql);
             sql = Cast(sql);
             sql = sql.Replace("@@IDENTITY", "last_insert_rowid()");
@@ -104,6 +106,49 @@ namespace System.Data.SqlServerCe
                     + " LIMIT " + m.Groups[2].Value + m.Groups[3].Value + sql.Substring(end);
             }
             return sql;
+        }
+
+        // LINQ sends counts and sums per group as OUTER APPLY (SELECT COUNT(*) AS [value] FROM ...) AS
+        // [t3]; SQLite has no APPLY, so each [t3].[column] becomes the subquery for that column.
+        // These subqueries give one row (an aggregate) or none (NULL), as the APPLY did.
+        private static string Apply(string sql)
+        {
+            for (Match m; (m = ApplyRx.Match(sql)).Success;)
+            {
+                int open = m.Index + m.Length, close = Find(sql, open, ")");
+                Match alias = Regex.Match(sql.Substring(close + 1), @"^\s*AS\s*(\[\w+\])", Options);
+                string query = sql.Substring(open, close - open).Trim();
+                int from = FindKeyword(query, "FROM");
+                string rest = query.Substring(from);
+                var replaced = sql.Substring(0, m.Index) + sql.Substring(close + 1 + alias.Length);
+                for (int start = "SELECT".Length, end; start < from; start = end + 1)
+                {
+                    end = Math.Min(Find(query, start, ","), from);
+                    Match column = Regex.Match(query.Substring(start, end - start), @"^\s*(.*?)\s+AS\s+(\[\w+\])\s*$", Options);
+                    replaced = replaced.Replace(alias.Groups[1].Value + "." + column.Groups[2].Value, "(SELECT " + column.Groups[1].Value + " " + rest + ")");
+                }
+                sql = replaced;
+            }
+            return sql;
+        }
+
+        // The index of a keyword outside parentheses, quoted text and [names].
+        private static int FindKeyword(string sql, string keyword)
+        {
+            var rx = new Regex(@"\G\b" + keyword + @"\b", Options);
+            for (int i = 0, depth = 0; i < sql.Length; i++)
+            {
+                char c = sql[i];
+                if (c == '\'' || c == '[')
+                    i = sql.IndexOf(c == '[' ? ']' : c, i + 1);
+                else if (c == '(' || c == ')')
+                    depth += c == '(' ? 1 : -1;
+                else if (depth == 0 && rx.IsMatch(sql, i))
+                    return i;
+                if (i < 0)
+                    break;
+            }
+            return sql.Length;
         }
 
         // CONVERT(type, x[, style]) becomes CAST(x AS affinity) for text and numbers; a date keeps its
