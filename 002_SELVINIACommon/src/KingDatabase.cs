@@ -92,8 +92,8 @@ namespace SELVINIA.Common
                 // Both comparisons are evaluated because of '|'. Only the two purchase process
                 // types map to 1; every other process type, including any added later, is treated
                 // as sales.
-                if (process == ImportProcessType.PurchaseFTP |
-                   process == ImportProcessType.Excel_Inkoop)
+                if (process == ImportProcessType.ImportInvoice |
+                   process == ImportProcessType.ImportUBLInvoice)
                 {
                     btwsoort = 1;  // BtwSoort = 1 for purchase (inkoop).
                 }

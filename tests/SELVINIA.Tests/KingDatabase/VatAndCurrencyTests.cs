@@ -23,7 +23,7 @@ namespace SELVINIA.Tests.King
             KingRows.Vat(5, 19m, 2, 10, rubriek: 1);
             KingRows.Vat(6, 6m, 2, 10, rubriek: 2);
 
-            var purchase = KingDatabase.LoadKingVATCodes(ImportProcessType.PurchaseFTP);
+            var purchase = KingDatabase.LoadKingVATCodes(ImportProcessType.ImportInvoice);
             Assert.Equal(new[] { "NVT", "1", "3" }, purchase.Select(c => c.vatcode));
             Assert.Equal($"3 - {21.00m}% - Te vorderen BTW", purchase[2].description);
             Assert.Equal(new[] { "NVT", "6", "5" }, KingDatabase.LoadKingVATCodes(ImportProcessType.ImportSalesInvoice).Select(c => c.vatcode));
