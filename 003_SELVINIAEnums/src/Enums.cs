@@ -95,6 +95,7 @@ namespace SELVINIA.Enums
             Gearchiveerd = 8,
             Verwijderen = 9,
             Mislukt = 10,
+            Concern = 11,
             Geannuleerd = 99
         }
 

@@ -70,7 +70,7 @@ namespace SELVINIA.Workflow
         }
 
         /// <summary>
-        /// Copies an approval row into a fresh unarchived one with status None and portal-sent
+        /// Copies an approval row into a fresh unarchived one with status Nieuw and portal-sent
         /// flags reset, so the approver has to act on it again.
         /// </summary>
         private static void CreateNewWorkflowApproveInvoiceFromExample(WorkflowApproveInvoice lastrow,
@@ -81,7 +81,7 @@ namespace SELVINIA.Workflow
                 Archived = false,
                 ActiveForThisWorkflow = lastrow.ActiveForThisWorkflow,
                 AddedDate = DateTime.Now,
-                ApprovalStatus = Enums.Enums.ApproveInvoiceStatus.None,
+                ApprovalStatus = Enums.Enums.ApproveInvoiceStatus.Nieuw,
                 ApproveBeforeDate = lastrow.ApproveBeforeDate,
                 ApproveOrder = ApproveOrder,
                 ApproverEmail = lastrow.ApproverEmail,

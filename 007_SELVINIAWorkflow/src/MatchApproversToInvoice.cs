@@ -46,7 +46,7 @@ namespace SELVINIA.Workflow
                 // records start deactivated, so the rule match only has to switch them on.
                 if (invoiceApprovers.FirstOrDefault(x => x.ApproverID == approver.ID) == null)
                 {
-                    dynamic approveinvoice = new WorkflowApproveInvoice { ApproverID = approver.ID, InvoiceID = InvoiceID, ApprovalStatus = ApproveInvoiceStatus.Deactivated };
+                    dynamic approveinvoice = new WorkflowApproveInvoice { ApproverID = approver.ID, InvoiceID = InvoiceID, ApprovalStatus = ApproveInvoiceStatus.Geannuleerd };
                     SaveOrUpdateWorkflowApproveInvoice(approveinvoice);
                 }
                 if (Logging.IsLoggingEnabled())
@@ -68,7 +68,7 @@ namespace SELVINIA.Workflow
                 // than deleted.
                 if (workflowapprovers.FirstOrDefault(x => x.ID == approveinvoice.ApproverID) == null)
                 {
-                    approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Deactivated;
+                    approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Geannuleerd;
                     SaveOrUpdateWorkflowApproveInvoice(approveinvoice);
                 }
             }
@@ -96,8 +96,8 @@ namespace SELVINIA.Workflow
             
             // load invoice 
             if (invoice.FactuurStatus == InvoiceStatus.Concern ||
-                invoice.FactuurStatus == InvoiceStatus.Default ||
-                invoice.FactuurStatus == InvoiceStatus.New)
+                invoice.FactuurStatus == InvoiceStatus.Geimporteerd ||
+                invoice.FactuurStatus == InvoiceStatus.Ingelezen)
             {
                 //read approvers list for extracted invoice
                 invoice.ApproveInvoiceCollection = LoadApproversList(invoice.ID, Convert.ToInt32(KingConfiguration.ID));
@@ -143,7 +143,7 @@ namespace SELVINIA.Workflow
                 {
                     if (matchedrule.ActiveForThisWorkflow)
                     {
-                        approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Todo;
+                        approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Nieuw;
                         approveinvoice.ApproveOrder = matchedrule.ApproveOrder;
                         approveinvoice.MatchingRules = matchedrule.MatchingRules;
                         // Once any approver in the set blocks the invoice, that approver and every
@@ -171,7 +171,7 @@ namespace SELVINIA.Workflow
                     {
                         // Inactive approvers are saved with order and match count reset, so
                         // CalculateApprovalOrder does not rank them.
-                        approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Deactivated;
+                        approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Geannuleerd;
                         approveinvoice.ApproveOrder = 0;
                         approveinvoice.MatchingRules = 0;
                     }
@@ -235,14 +235,14 @@ namespace SELVINIA.Workflow
                 // ApproveOrder as its position and is marked as user-edited.
                 // CheckIfApproversNeedToRemainSelected later reads this flag to pick
                 // CalculatedApprovalOrder.
-                if (approveinvoice.ApprovalStatus != ApproveInvoiceStatus.Deactivated && approveinvoice.MatchingRules == 0 && rulesmatched != false)
+                if (approveinvoice.ApprovalStatus != ApproveInvoiceStatus.Geannuleerd && approveinvoice.MatchingRules == 0 && rulesmatched != false)
                 {
                     approveinvoice.UserEditedOrder = true;
                     approveinvoice.CalculatedApprovalOrder = approveinvoice.ApproveOrder;
                 }
                 else
                 {
-                    if (approveinvoice.ApprovalStatus != ApproveInvoiceStatus.Deactivated)
+                    if (approveinvoice.ApprovalStatus != ApproveInvoiceStatus.Geannuleerd)
                     {
                         if (rulesmatched)
                         {
@@ -296,23 +296,24 @@ namespace SELVINIA.Workflow
                     _logger.Info("     Matching rules reset to 0 for: " + workflowapprover.WorkflowApproverName);
                 }
             }
-            foreach (WorkflowRule rule in WorkflowRule.GetActiveWorkflowRulesByKingConfigID(KingConfigID))
+            List<WorkflowRule> rules = WorkflowRule.GetActiveWorkflowRulesByKingConfigID(KingConfigID);
+            foreach (WorkflowRule rule in rules)
             {
                 List<WorkflowApprover> addWorkflowApproverCollection = CheckRuleAgainstInvoiceAndGetApprovers(rule, invoice, KingConfigID, SplitInvoiceCollection, WorkflowApproverCollectionWorkingSet);
-                // The returned list is the working set itself, so it is empty only when the
-                // working set was empty and no rule matched. In that case every approver of the
-                // configuration is added, using the database copy of its active flag.
-                if (addWorkflowApproverCollection.Any())
+                foreach (WorkflowApprover workflowapprover in addWorkflowApproverCollection)
                 {
-                    foreach (WorkflowApprover workflowapprover in addWorkflowApproverCollection)
+                    if (!WorkflowApproverCollectionWorkingSet.Contains(workflowapprover))
                     {
-                        if (!WorkflowApproverCollectionWorkingSet.Contains(workflowapprover))
-                        {
-                            WorkflowApproverCollectionWorkingSet.Add(workflowapprover);
-                        }
+                        WorkflowApproverCollectionWorkingSet.Add(workflowapprover);
                     }
-                    continue;
                 }
+            }
+            // The returned list is the working set itself, so it is still empty after the loop
+            // only when no rule matched. In that case every approver of the configuration is
+            // added, using the database copy of its active flag. Checked once after all rules, so
+            // a rule that does not match cannot switch on approvers of a rule that does.
+            if (rules.Any() && !WorkflowApproverCollectionWorkingSet.Any())
+            {
                 foreach (WorkflowApprover workflowapprover in WorkflowApprover.GetWorkflowApproversByKingConfigID(KingConfigID)) 
                 {
                     if (!WorkflowApproverCollectionWorkingSet.Contains(workflowapprover))

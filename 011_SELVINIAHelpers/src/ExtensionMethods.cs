@@ -9,12 +9,12 @@ namespace SELVINIA.Helpers
     public static class ExtensionMethods
     {
         /// <summary>
-        /// The first length characters, or the whole text when it is shorter. Throws on null, so
-        /// callers must pass a value.
+        /// The first length characters, or the whole text when it is shorter; null stays null (the
+        /// models and the data layer pass optional texts, such as an approval row's comments).
         /// </summary>
         public static string Left(this string value, int length)
         {
-            return value.Length <= length ? value : value.Substring(0, length);
+            return value == null || value.Length <= length ? value : value.Substring(0, length);
         }
 
         /// <summary>
