@@ -1,14 +1,7 @@
-// Stand-in for DevExpress DevExpress.Mvvm.POCO and DevExpress.Mvvm.UI: C# callers name these namespaces in using
-// directives but call nothing in them here (the views' services of Mvvm.UI come with the WPF controls), so each holds
-// only this marker, which lets those using directives compile.
+// Stand-in for DevExpress DevExpress.Mvvm.POCO: C# callers name this namespace in using directives but call nothing in
+// it here, so it holds only this marker, which lets those using directives compile. (DevExpress.Mvvm.UI holds the
+// views' services, in UI.cs.)
 namespace DevExpress.Mvvm.POCO
-{
-    internal static class NamespaceMarker
-    {
-    }
-}
-
-namespace DevExpress.Mvvm.UI
 {
     internal static class NamespaceMarker
     {
