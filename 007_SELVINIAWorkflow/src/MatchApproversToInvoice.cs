@@ -413,22 +413,22 @@ namespace SELVINIA.Workflow
                         }
                     }
                 }
-                else if (FirstInvoiceLoad && emptyatstart == false && WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ID) == null)
+                else if (FirstInvoiceLoad && emptyatstart == false && WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ApproverID) == null)
                 {
                     // On first load, a record missing from the set is loaded from the database and
                     // keeps the invoice's active flag.
-                    WorkflowApprover workflowapprover = WorkflowApprover.GetWorkflowApproverByID(approveinvoice.ID);
+                    WorkflowApprover workflowapprover = WorkflowApprover.GetWorkflowApproverByID(approveinvoice.ApproverID);
                     workflowapprover.ActiveForThisWorkflow = approveinvoice.ActiveForThisWorkflow;
                     if (!WorkflowApproverCollectionWorkingSet.Contains(workflowapprover))
                     {
                         WorkflowApproverCollectionWorkingSet.Add(workflowapprover);
                     }
                 }
-                else if (WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ID) != null)
+                else if (WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ApproverID) != null)
                 {
                     // On first load, a difference between the rule result and the stored state
                     // keeps the stored state without asking.
-                    if (FirstInvoiceLoad && WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ID).ActiveForThisWorkflow != approveinvoice.ActiveForThisWorkflow)
+                    if (FirstInvoiceLoad && WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ApproverID).ActiveForThisWorkflow != approveinvoice.ActiveForThisWorkflow)
                     {
                         if (Logging.IsLoggingEnabled())
                         {
@@ -438,7 +438,7 @@ namespace SELVINIA.Workflow
                     }
                     if (!FirstInvoiceLoad && approveinvoice.ActiveForThisWorkflow)
                     {
-                        if (WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ID).ActiveForThisWorkflow == false)
+                        if (WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ApproverID).ActiveForThisWorkflow == false)
                         {
                             if (kingconfiguserright.EditInvoiceApproverList == true)
                             {
@@ -468,7 +468,7 @@ namespace SELVINIA.Workflow
                     }
                     if (removeextraapprovers == true)
                     {
-                        WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ID).ActiveForThisWorkflow = approveinvoice.ActiveForThisWorkflow;
+                        WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ApproverID).ActiveForThisWorkflow = approveinvoice.ActiveForThisWorkflow;
                         if (approveinvoice.UserEditedOrder)
                         {
                             WorkflowApproverCollectionWorkingSet.FirstOrDefault(x => x.ID == approveinvoice.ApproverID).ApproveOrder = approveinvoice.CalculatedApprovalOrder;
