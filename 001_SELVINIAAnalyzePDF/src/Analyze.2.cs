@@ -59,7 +59,7 @@ namespace SELVINIA.AnalyzePDF
                 PaymentDescription = "",
                 JournalRowDescription = "",
                 ItemNumber = "",
-                MatchNumberType = Convert.ToInt32(MatchNumberType.VATnumber)
+                MatchNumberType = Convert.ToInt32(MatchNumberType.Btw)
             };
 
             // A missing file returns the default invoice with only PDFLocation filled.
@@ -80,7 +80,7 @@ namespace SELVINIA.AnalyzePDF
                 }
                 if (xmlinvoice != null)
                 {
-                    if (process == ImportProcessType.PURCHASEINVOICEUBL)
+                    if (process == ImportProcessType.ImportUBLInvoice)
                     {
                         //Get CreditorNumber from the IBAN
                         if (string.IsNullOrWhiteSpace(invoice.CreditorNumber))
@@ -106,7 +106,7 @@ namespace SELVINIA.AnalyzePDF
                             invoice.VATNumber = GetXElementValueOrEmptyString(xmlinvoice.Element(cacNamespace + "AccountingSupplierParty")?.Element(cacNamespace + "Party")?.Element(cacNamespace + "PartyLegalEntity"), "CompanyID", cbcNamespace);
                             //Get CreditorNumber from the KvK number
                             invoice.CreditorNumber = KingDatabase.GetCreditorBasedOnKvkNumber(invoice.VATNumber);
-                            invoice.MatchNumberType = Convert.ToInt32(MatchNumberType.KvKnumber);
+                            invoice.MatchNumberType = Convert.ToInt32(MatchNumberType.Kvk);
                         }
                         if (string.IsNullOrWhiteSpace(invoice.CreditorNumber))
                         {
@@ -115,12 +115,12 @@ namespace SELVINIA.AnalyzePDF
                             invoice.VATNumber = GetXElementValueOrEmptyString(xmlinvoice.Element(cacNamespace + "AccountingSupplierParty")?.Element(cacNamespace + "Party")?.Element(cacNamespace + "PartyTaxScheme"), "CompanyID", cbcNamespace)?.Replace(".", "")?.Replace(" ", ""); ;
                             //Get CreditorNumber from the VAT number
                             invoice.CreditorNumber = KingDatabase.CheckVATNumberExists(CleanUpVATNumber(invoice.VATNumber));
-                            invoice.MatchNumberType = Convert.ToInt32(MatchNumberType.VATnumber);
+                            invoice.MatchNumberType = Convert.ToInt32(MatchNumberType.Btw);
                         }
                     }
                     XElement customer = xmlinvoice.Element(cacNamespace + "AccountingCustomerParty");
                     // Get ExternalCustomerId
-                    if (process == ImportProcessType.PURCHASEINVOICEUBL)
+                    if (process == ImportProcessType.ImportUBLInvoice)
                     {
                         invoice.ExternalCustomerID = GetXElementValueOrEmptyString(customer, "CustomerAssignedAccountID", cbcNamespace);
                         if (string.IsNullOrWhiteSpace(invoice.ExternalCustomerID))
@@ -142,7 +142,7 @@ namespace SELVINIA.AnalyzePDF
                             }
                         }
                     }
-                    else if (process == ImportProcessType.SALESINVOICEUBL)
+                    else if (process == ImportProcessType.ImportUBLSalesInvoice)
                     {
                         // For sales invoices CreditorNumber is taken directly from the customer
                         // party's account identifiers, with no database lookup. The same three
@@ -172,11 +172,11 @@ namespace SELVINIA.AnalyzePDF
                         }
                         else
                         {
-                            if (process == ImportProcessType.PURCHASEINVOICEUBL && kingconfig.SetDefaultTegenrekening == true)
+                            if (process == ImportProcessType.ImportUBLInvoice && kingconfig.SetDefaultTegenrekening == true)
                             {
                                 invoice.LedgerNumber = kingconfig.DefaultTegenrekening;
                             }
-                            if (process == ImportProcessType.SALESINVOICEUBL && kingconfig.SetDefaultTegenrekeningSalesInvoice == true)
+                            if (process == ImportProcessType.ImportUBLSalesInvoice && kingconfig.SetDefaultTegenrekeningSalesInvoice == true)
                             {
                                 invoice.LedgerNumber = kingconfig.DefaultTegenrekeningSalesInvoice;
                             }

@@ -1,7 +1,7 @@
 using SELVINIA.Common;
 using SELVINIA.Common.Model;
 using SELVINIA.Helpers;
-using SELVINIA.Enums.Enums;
+using static SELVINIA.Enums.Enums;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -505,7 +505,7 @@ namespace SELVINIA.AnalyzePDF
                 {
                     // The month-name patterns here come before the numeric formats, so "3 march
                     // 2024" wins over a numeric date that appears later in the document.
-                    Regex rx_spaces = new Regex(@"[0-9]{1,2}(st|nd|rd|th){0,2}[-./\s](jan(uari|uary|uar|vier)?|feb(uari|ruary|ruar)?|février|mar(aart|ch|s)?|märz|apr(il)?|avril|(mei|may|mai)|jun(i|e)?|jul(i|y)?|juin|aug(ustus|ust)?|août|sep(tember|tembre)?|oktober|oct(ober|obre)?|nov(ember|embre)?|dec(ember)?|dezember|décembre)[-./\s](20[0-9]{2})", RegexOptions.IgnoreCase);
+                    Regex rx_spaces = new Regex(@"[0-9]{1,2}(st|nd|rd|th){0,2}[-./\s](jan(uari|uary|uar|vier)?|feb(ruari|ruary|ruar)?|février|(maart|mar(ch|s)?)|märz|apr(il)?|avril|(mei|may|mai)|jun(i|e)?|jul(i|y)?|juin|aug(ustus|ust)?|août|sep(tember|tembre)?|oktober|oct(ober|obre)?|nov(ember|embre)?|dec(ember)?|dezember|décembre)[-./\s](20[0-9]{2})", RegexOptions.IgnoreCase);
                     Match match_spaces = rx_spaces.Match(textline);
                     if (match_spaces.Success && DateSentenceDoesNotContainExcludedWords(textline))
                     {
@@ -551,7 +551,7 @@ namespace SELVINIA.AnalyzePDF
 
                     // Without a year, the current year is assumed, and the one-month-ahead rule
                     // applies.
-                    Regex rx = new Regex(@"[0-9]{1,2}(st|nd|rd|th){0,2}[-./\s]{0,2}(jan(uari|uary|uar|vier)?|feb(uari|ruary|ruar)?|février|mar(aart|ch|s)?|märz|apr(il)?|avril|(mei|may|märz|mai)|jun(i|e)?|jul(i|y)?|juin|aug(ustus|ust)?|août|sep(tember|tembre)?|oktober|oct(ober|obre)?|nov(ember|embre)?|dec(ember)?|dezember|décembre)", RegexOptions.IgnoreCase);
+                    Regex rx = new Regex(@"[0-9]{1,2}(st|nd|rd|th){0,2}[-./\s]{0,2}(jan(uari|uary|uar|vier)?|feb(ruari|ruary|ruar)?|février|(maart|mar(ch|s)?)|märz|apr(il)?|avril|(mei|may|märz|mai)|jun(i|e)?|jul(i|y)?|juin|aug(ustus|ust)?|août|sep(tember|tembre)?|oktober|oct(ober|obre)?|nov(ember|embre)?|dec(ember)?|dezember|décembre)", RegexOptions.IgnoreCase);
                     Match match = rx.Match(textline);
                     if (match.Success && DateSentenceDoesNotContainExcludedWords(textline))
                     {

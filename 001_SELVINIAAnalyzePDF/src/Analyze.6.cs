@@ -33,7 +33,7 @@ namespace SELVINIA.AnalyzePDF
         private static void FindCreditorAndVATNumber(ref Invoice invoice, string[] SplitInvoiceLines)
         {
             invoice.VATNumber = "";
-            invoice.MatchNumberType = Convert.ToInt32(SELVINIA.Enums.Enums.MatchNumberType.Vat);
+            invoice.MatchNumberType = Convert.ToInt32(SELVINIA.Enums.Enums.MatchNumberType.Btw);
             ////CHECK IF FOR SOME REASON THE VAT NUMBER IS IN THE UNIFORM PATTERN BUT WITHOUT SAYING VAT OR BTW
             foreach (var line in SplitInvoiceLines)
             {
@@ -316,7 +316,7 @@ namespace SELVINIA.AnalyzePDF
                             // The matched chamber of commerce number is stored in VATNumber.
                             // MatchNumberType on the next line records which kind of number it is.
                             invoice.VATNumber = Creditor.kvk;
-                            invoice.MatchNumberType = Convert.ToInt32(SELVINIA.Enums.Enums.MatchNumberType.KvK);
+                            invoice.MatchNumberType = Convert.ToInt32(SELVINIA.Enums.Enums.MatchNumberType.Kvk);
                             invoice.ExternalCustomerID = Creditor.externalcustomerid;
                             // When the creditor has no default ledger, the configured fallback is
                             // used only if SetDefaultTegenrekening is on. Otherwise LedgerNumber

@@ -1,5 +1,4 @@
 using SELVINIA.Common;
-using SELVINIA.Common.ExactOnline;
 using SELVINIA.Common.Interfaces;
 using SELVINIA.Common.Model;
 using SELVINIA.Common.Singletons;

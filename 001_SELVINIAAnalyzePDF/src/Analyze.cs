@@ -5,7 +5,7 @@ using System.IO;
 using System.Linq;
 using SELVINIA.Common;
 using SELVINIA.Common.Model;
-using SELVINIA.Common.Model.PaymentConditionDalvotor;
+using static SELVINIA.Common.Model.PaymentConditionDalvotor;
 using SELVINIA.Common.Singletons;
 using SELVINIA.Enums;
 using SELVINIA.Helpers;
@@ -202,7 +202,7 @@ namespace SELVINIA.AnalyzePDF
                 // Purchase invoices look up the supplier by IBAN, then Chamber of Commerce number,
                 // then VAT number, then a database lookup of the VAT number. Each lookup runs only
                 // while no creditor has been found.
-                if (process != ImportProcessType.CreditInvoice)
+                if (process != ImportProcessType.ImportSalesInvoice)
                 {
                     if (string.IsNullOrWhiteSpace(invoice.CreditorNumber))
                     {
@@ -251,7 +251,7 @@ namespace SELVINIA.AnalyzePDF
                 }
           
                 //check debtor number for sales invoice
-                if (process == ImportProcessType.CreditInvoice)
+                if (process == ImportProcessType.ImportSalesInvoice)
                 {
                     try
                     {
@@ -281,7 +281,7 @@ namespace SELVINIA.AnalyzePDF
                 }
 
                 //find external customer id
-                if (process != ImportProcessType.CreditInvoice)
+                if (process != ImportProcessType.ImportSalesInvoice)
                 {
                     if (!string.IsNullOrWhiteSpace(invoice.CreditorNumber))
                     {
@@ -301,7 +301,7 @@ namespace SELVINIA.AnalyzePDF
                 //if invoiceid gave more hits than customer
                 if (hitssizeexid >= hitssizeexcid)
                 {
-                    if (process != ImportProcessType.CreditInvoice)
+                    if (process != ImportProcessType.ImportSalesInvoice)
                     {
                         if(string.IsNullOrWhiteSpace(invoice.ExternalCustomerID))
                         {
@@ -319,7 +319,7 @@ namespace SELVINIA.AnalyzePDF
                     {
                         FindExternalInvoiceID(ref invoice, SplitInvoiceLines, false);
                     }
-                    if (process != ImportProcessType.CreditInvoice)
+                    if (process != ImportProcessType.ImportSalesInvoice)
                     {
                         if (string.IsNullOrWhiteSpace(invoice.ExternalCustomerID))
                         {
@@ -348,7 +348,7 @@ namespace SELVINIA.AnalyzePDF
                 }
                 catch {}
 
-                if (process != ImportProcessType.CreditInvoice)
+                if (process != ImportProcessType.ImportSalesInvoice)
                 {
                     var kingvatcode = _kingdatabase.GetKingVATCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfiguration.NoneVATCompany));
                

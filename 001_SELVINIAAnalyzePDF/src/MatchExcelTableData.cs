@@ -270,39 +270,39 @@ namespace SELVINIA.AnalyzePDF
                 foreach (SplitRowColumn column in results[0].Columns) {
                     if (column.Value.ToLower().Contains("code") || column.Value.ToLower().Contains("artikel") || column.Value.ToLower().Contains("artikelnummer") || column.Value.ToLower().Contains("onderdeel") || column.Value.ToLower().Contains("tariefcode") || column.Value.ToLower().Contains("artcode") || column.Value.ToLower().Contains("artikelnr") || column.Value.ToLower().Contains("part number")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.SellersItemIdentification);
-                        splitrow.SupplierArticleNumber = column.Value;
+                        splitrow.SupplierArticleNumber = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("aantal") || column.Value.ToLower().Contains("aan-tal") || column.Value.ToLower().Contains("aan- tal") || column.Value.ToLower().Contains("uren") || column.Value.ToLower().Contains("quantity")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.InvoicedQuantity);
-                        splitrow.InvoiceQuantity = column.Value;
+                        splitrow.InvoiceQuantity = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("prijs") || column.Value.ToLower().Contains("eenheidsprijs") || column.Value.ToLower().Contains("artikel bedrag") || column.Value.ToLower().Contains("tarief") || column.Value.ToLower().Contains("unit price") || column.Value.ToLower().Contains("price")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.PriceAmount);
-                        splitrow.InvoiceCost = column.Value;
+                        splitrow.InvoiceCost = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("totaal") || column.Value.ToLower().Contains("subtotaal") || column.Value.ToLower().Contains("totaal bedrag") || column.Value.ToLower().Contains("netto-bedrag") || column.Value.ToLower().Contains("bedrag") || column.Value.ToLower().Contains("nettobedrag") || column.Value.ToLower().Contains("extended price") || column.Value.ToLower().Contains("waarde") || column.Value.ToLower().Contains("total")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.LineExtensionAmount);
-                        splitrow.LineAmount = column.Value;
+                        splitrow.LineAmount = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("btw") || column.Value.ToLower().Contains("vat")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.ItemTaxPercentage);
-                        splitrow.VATPercentage = column.Value;
+                        splitrow.VATPercentage = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("omschrijving")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.SellersItemDescription);
-                        splitrow.LineDescription = column.Value;
+                        splitrow.LineDescription = column.Id;
                         dontCountFirstRow = true;
                     }
                     // This test uses the same word as the description test, so a description
                     // column ends typed as TaxAmount and VATTotal holds the same header.
                     if (column.Value.ToLower().Contains("omschrijving")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.TaxAmount);
-                        splitrow.VATTotal = column.Value;
+                        splitrow.VATTotal = column.Id;
                         dontCountFirstRow = true;
                     }
                 }

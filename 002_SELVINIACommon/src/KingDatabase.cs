@@ -89,10 +89,11 @@ namespace SELVINIA.Common
             {
                 // Determine BtwSoort (1=Purchase / 2=Sale).
                 int btwsoort = 0;
-                // Both comparisons are evaluated because of '|'. Only the two purchase process
-                // types map to 1; every other process type, including any added later, is treated
-                // as sales.
-                if (process == ImportProcessType.PurchaseFTP |
+                // All comparisons are evaluated because of '|'. Only the purchase process types
+                // map to 1; every other process type, including any added later, is treated as
+                // sales.
+                if (process == ImportProcessType.ImportInvoice |
+                   process == ImportProcessType.PurchaseFTP |
                    process == ImportProcessType.Excel_Inkoop)
                 {
                     btwsoort = 1;  // BtwSoort = 1 for purchase (inkoop).

@@ -51,7 +51,6 @@ namespace SELVINIA.Enums
             ImportUBLSalesInvoice = 7,
             EditWorkflowInvoice = 8,
             ChangeDocumentType = 9,
-            CreditInvoice = 10,
             Customers = 11,
             DeleteOPForBSInvoices = 12,
             Excel_Inkoop = 13,

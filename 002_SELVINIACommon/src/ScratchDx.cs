@@ -1,1 +1,0 @@
-namespace DevExpress.Mvvm { public interface IMessageBoxService{} public interface ISplashScreenService{} }

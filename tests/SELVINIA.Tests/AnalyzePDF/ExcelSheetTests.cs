@@ -1,0 +1,58 @@
+using System.IO;
+using System.Linq;
+using SELVINIA.AnalyzePDF;
+using SELVINIA.Common.Model;
+using Xunit;
+
+namespace SELVINIA.Tests.AnalyzePDF
+{
+    /// <summary>
+    /// A supplier's Excel sheet with its item table below a header block.
+    /// </summary>
+    public class ExcelSheetTests : AnalyzeFiles
+    {
+        private string Sheet()
+        {
+            return Xlsx(
+                new object[] { "Factuur", "240457" },
+                new object[] { "Klantnummer", "88123" },
+                new object[] { "Artikel", "Omschrijving", "Aantal", "Prijs", "Totaal" },
+                new object[] { "A-100", "Schroeven", 10, 0.5, 5 },
+                new object[] { "B-200", "Bouten", 4, 1.25, 5 },
+                new object[] { "Factuurtotaal", null, null, null, 10 });
+        }
+
+        [Fact]
+        public void TheSheetGivesItsItemLinesAndColumnNames()
+        {
+            string sheet = Sheet();
+
+            var lines = MatchExcelTableData.GetItemLinesfromExcel(sheet, "1001", "INV");
+
+            Assert.Equal(new[] { "1 A-100 10 0,5 5", "2 B-200 4 1,25 5" },
+                lines.Select(l => $"{l.LineID} {l.SellersItemIdentification} {l.InvoicedQuantity} {l.PriceAmount} {l.LineExtensionAmount}"));
+            Assert.Equal(new[] { "0 Artikel", "1 Omschrijving", "2 Aantal", "3 Prijs", "4 Totaal" },
+                MatchExcelTableData.GetColumnNamesfromExcel(sheet).Columns.Select(c => c.Id + " " + c.Value));
+        }
+
+        [Fact]
+        public void TheColumnsGuessedForASupplierAreKeptForItsNextSheet()
+        {
+            MatchExcelTableData.GetItemLinesfromExcel(Sheet(), "1001", "INV");
+
+            var saved = SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode("T7", "1001", "INV", "EXL");
+            Assert.Equal(("Artikel", "Aantal", "Prijs", "Totaal"), (saved.SupplierArticleNumber, saved.InvoiceQuantity, saved.InvoiceCost, saved.LineAmount));
+            Assert.Equal(new[] { "A-100", "B-200" }, MatchExcelTableData.GetItemLinesfromExcel(Sheet(), "1001", "INV").Select(l => l.SellersItemIdentification));
+        }
+
+        [Fact]
+        public void AnUnreadableFileOrASheetWithoutATableIsReported()
+        {
+            string notExcel = Write("lijst.xlsx", new byte[] { 1, 2, 3 });
+            Assert.StartsWith("Het excelbestand bevat niet", Assert.Throws<InvalidDataException>(() => MatchExcelTableData.GetItemLinesfromExcel(notExcel, "1001", "INV")).Message);
+
+            string noTable = Xlsx(new object[] { "Alleen een notitie" });
+            Assert.StartsWith("Geen tabel", Assert.Throws<InvalidDataException>(() => MatchExcelTableData.GetColumnNamesfromExcel(noTable)).Message);
+        }
+    }
+}
