@@ -186,7 +186,7 @@ namespace SELVINIA.ViewModel
                 }
                 // KINGIMPORT requires an approver whenever workflow is on, even if
                 // RequireMinimumOneApprover is off.
-                if ((processType == ImportProcessType.Normal ||
+                if ((processType == ImportProcessType.ImportInvoice ||
                      processType == ImportProcessType.KINGIMPORT) &&
                     KingConfiguration.EnableWorkflow == true &&
                     (KingConfiguration.RequireMinimumOneApprover == true || processType == ImportProcessType.KINGIMPORT))

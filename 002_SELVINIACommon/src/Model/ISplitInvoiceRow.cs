@@ -40,7 +40,7 @@ namespace SELVINIA.Common.Model
         /// The collection is passed by ref, so the method may replace the caller's instance. Pass a
         /// local variable or field, because properties cannot be passed by ref.
         /// </summary>
-        SplitInvoiceRow AddNewSplitInvoiceRow(Invoice invoice, ref FullyObservableCollection<SplitInvoiceRow> splitinvoicecollection, bool SavedInvoiceRow, bool VATIncluded, string LineType, bool? SetRememberForThisCreditor, long InvoiceID, bool CalculateWithoutVAT, bool KeywordMatched);
+        SplitInvoiceRow AddNewSplitInvoiceRow(Invoice invoice, ref FullyObservableCollection<SplitInvoiceRow> splitinvoicecollection, bool SavedInvoiceRow, bool VATIncluded, string LineType, bool? SetRememberForThisCreditor = null, long InvoiceID = 0, bool CalculateWithoutVAT = false, bool KeywordMatched = false);
         SplitInvoiceRow CreateSplitInvoiceRow(SplitInvoiceRow splitrow);
         bool DeleteSplitInvoiceRow(long splitinvoicerowid);
         /// <summary>

@@ -423,7 +423,7 @@ namespace SELVINIA.Common.Model
         }
 
         public SplitInvoiceRow AddNewSplitInvoiceRow(Invoice invoice, ref FullyObservableCollection<SplitInvoiceRow> splitinvoicecollection, bool SavedInvoiceRow, bool VATIncluded, 
-                    string LineType, bool? SetRememberForThisCreditor, Int64 InvoiceID, bool CalculateWithoutVAT, bool KeywordMatched)
+                    string LineType, bool? SetRememberForThisCreditor = null, Int64 InvoiceID = 0, bool CalculateWithoutVAT = false, bool KeywordMatched = false)
         {
             #region Rounding Issues
             //Prevent problem with Rounding Note: Line type not in row types to be splitted, fixed amouts on order to export to king or codepointement invoice!
