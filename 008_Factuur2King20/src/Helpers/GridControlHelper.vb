@@ -1,7 +1,7 @@
 Imports System.Windows.Controls
 Imports DevExpress.Xpf.Grid
 
-Namespace Helpers
+Namespace Global.SELVINIA.Helpers
     Public Class GridControlHelper
         Public Shared Function GetScrollViewerGrid(ByVal gridControl As GridControl) As ScrollViewer
             ' Nothing when the named part is absent or is not a ScrollViewer.

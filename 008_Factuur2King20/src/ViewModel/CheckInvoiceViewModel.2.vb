@@ -53,8 +53,6 @@ Partial Public Class CheckInvoiceViewModel
     Public Property ContentRendered As Boolean
 
 
-    Public Property IsBusy() As Boolean
-
     Public Property CancelLoad() As Boolean
 
     Public Property CancelLoadErrorHeader() As String

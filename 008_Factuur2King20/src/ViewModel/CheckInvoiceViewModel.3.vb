@@ -16,9 +16,6 @@ Namespace ViewModel
         Inherits NavigationViewModelBase
 
 #Region "Properties"
-        Public Overridable Property SplitInvoiceCollection As FullyObservableCollection(Of SplitInvoiceRow)
-        Public Property InvoiceCollectionView As CollectionViewSource
-        Public Property KingConfiguration As KingConfig
 
         Public Property ShowControls As Boolean
             Get
@@ -113,12 +110,6 @@ Namespace ViewModel
                 RaisePropertyChanged("ShowProjectColumns")
             End Set
         End Property
-
-        ''' <summary>
-        ''' This is set only as a side effect of reading WarehouseReceiptTotal. It raises no change
-        ''' notification of its own.
-        ''' </summary>
-        Public Property WarehouseReceiptTotalIsVisible As Boolean
 
         ''' <summary>
         ''' Reading this getter has side effects. It resets WarehouseReceiptTotalDifference,

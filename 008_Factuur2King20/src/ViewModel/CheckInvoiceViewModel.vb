@@ -62,7 +62,6 @@ Namespace ViewModel
         Public WithEvents CustomPaymentConditionCollection As New FullyObservableCollection(Of CustomPaymentCondition)
         Public WithEvents ApproversInvoiceCollection As New FullyObservableCollection(Of WorkflowApproveInvoice)
 
-        Private Property KingConfiguration As KingConfig
         Private _CurrentPosition As String
         Private _ShowControls As Boolean = False
         Private _HideBecauseNoneVATCompany As Boolean = False

@@ -4,7 +4,7 @@ Imports DevExpress.Data.Filtering
 Imports DevExpress.Mvvm
 Imports SELVINIA.Common.Model
 Imports SELVINIA.Common.Singletons
-Imports SELVINIA.Common.WinPath
+Imports Factuur2King20.RegistrySettings
 Imports SELVINIA.Enums.Enums
 Imports SELVINIA.Licensing
 

@@ -3,7 +3,7 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports SELVINIA.Common.Model
 Imports SELVINIA.Common.Singletons
-Imports SELVINIA.Common.WinPath
+Imports Factuur2King20.RegistrySettings
 Imports SELVINIA.Enums.Enums
 Imports SELVINIA.Licensing
 

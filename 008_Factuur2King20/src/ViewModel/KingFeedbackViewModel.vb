@@ -900,7 +900,7 @@ Namespace ViewModel
                 invoice.isUsedByID = Nothing
             End If
             invoice.ExportUserID = LoggedInUser.Instance.UserID
-            invoice.FactuurStatus = InvoiceStatus.Geexporteerd 'niet meer bewerkbaar maken, en factuurstatus op geexporteerd zetten
+            invoice.FactuurStatus = SELVINIA.Enums.Enums.InvoiceStatus.Geexporteerd 'niet meer bewerkbaar maken, en factuurstatus op geexporteerd zetten
             invoice.UpdateInvoice(invoice, True, False, False, Nothing)
             Return invoice
         End Function

@@ -1600,7 +1600,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
     Private Sub AddTotalToProcessToListBox()
         Dim listboxvalues As New FullyObservableCollection(Of AdmiFileCount)
         Try
-            For Each config In (From x In KingConfigCollection Order By x.TotalToProcess Descending)
+            For Each config As KingConfig In (From x In KingConfigCollection Order By x.TotalToProcess Descending)
 
                 If config.TotalToProcess > 0 Then
                     listboxvalues.Add(New AdmiFileCount With {.KingAdministratiecode = config.AdministratieCode, .TotalToProcess = config.TotalToProcess})
@@ -1635,7 +1635,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
     Private Sub AddTotalToApproveToListBox()
         Dim listboxvalues As New FullyObservableCollection(Of AdmiFileCount)
         Try
-            For Each config In (From x In KingConfigCollection Order By x.TotalToApprove Descending)
+            For Each config As KingConfig In (From x In KingConfigCollection Order By x.TotalToApprove Descending)
 
                 If config.TotalToApprove > 0 AndAlso config.EnableWorkflow = True Then
                     listboxvalues.Add(New AdmiFileCount With {.KingAdministratiecode = config.AdministratieCode, .TotalToProcess = config.TotalToApprove})
@@ -1836,7 +1836,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
     Private Sub GetDatabaseTotals()
         ''//Get db totals
 
-        For Each config In GetInvoiceCountGroupedByTypeAndKingConfigID(CustomDevSingleton.Instance.IsJaguarCustomDevActive)
+        For Each config As ToProcessCount In GetInvoiceCountGroupedByTypeAndKingConfigID(CustomDevSingleton.Instance.IsJaguarCustomDevActive)
 
             If KingConfigCollection.Count(Function(x) x.ID = config.KingConfigID) > 0 Then
                 KingConfigCollection.FirstOrDefault(Function(x) x.ID = config.KingConfigID).ToProcessInvoicesAvailable = config.Invoices
