@@ -12,7 +12,6 @@ Imports SELVINIA.Enums.Enums
 Imports SELVINIA.Helpers.ExtensionMethods
 Imports SELVINIA.Helpers.Logging
 Imports SELVINIAMapper
-Imports SELVINIA = SELVINIA.Common.Model
 Imports SELVINIA.Workflow
 Imports log4net
 Imports System.Managed.Adb

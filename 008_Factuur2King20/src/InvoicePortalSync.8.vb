@@ -47,7 +47,7 @@ Partial Public Class InvoicePortalSync
 
                 ' One user without an Azure AD account stops the whole count with -3. That user is
                 ' not skipped.
-                For Each portalUser As User In From u In User.GetUsers() Where u.KingAdministratieCode = KingAdministratieCode
+                For Each portalUser As User In From u In User.GetUsers() Where u.PortalCustomerKingAdministratieCode = KingAdministratieCode
 
                     If Not String.IsNullOrWhiteSpace(portalUser.AzureADAccount) Then
 

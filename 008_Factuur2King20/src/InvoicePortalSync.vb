@@ -256,7 +256,7 @@ Partial Public Class InvoicePortalSync
             Dim portalsplitrowcollection As New List(Of PortalModel.PortalSplitRow)
             If splitrowlist.Count > 0 Then
                 For Each splititem In splitrowlist
-                    Dim vatcode = vatcodelist.FirstOrDefault(Function(v) v.ID = splititem.LineVATKingID)
+                    Dim vatcode = vatcodelist.FirstOrDefault(Function(v) v.vatcode = splititem.LineKingVATCode)
                     Dim VATCodeDescription As String = ""
                     ' Descriptions are split on "-". With "NVT" the second segment is used,
                     ' otherwise the third, so "a - b - c" gives "c". A missing code or too few
@@ -268,10 +268,10 @@ Partial Public Class InvoicePortalSync
                     End If
                     Dim ledgerdescription As String = ""
 
-                    If ledgerlist.FirstOrDefault(Function(v) v.number = splititem.LedgerNumber) Is Nothing Then
+                    If ledgerlist.FirstOrDefault(Function(v) v.rksnummer = splititem.LineLedgerNumber) Is Nothing Then
                         ledgerdescription = splititem.RowDescription 'If combined ledger no longer exists return description
                     Else
-                        ledgerdescription = (ledgerlist.FirstOrDefault(Function(v) v.number = splititem.LedgerNumber)).combined
+                        ledgerdescription = (ledgerlist.FirstOrDefault(Function(v) v.rksnummer = splititem.LineLedgerNumber)).combined
                     End If
 
                     portalsplitrowcollection.Add(New PortalModel.PortalSplitRow With {.LineInvoiceReference = splititem.LineInvoiceReference,
@@ -286,15 +286,14 @@ Partial Public Class InvoicePortalSync
                 Next
             End If
 
-            ' The match is on the whole composite string. A VATCode written any other way leaves
-            ' vatcodeselected as Nothing.
-            Dim vatcodeselected = vatcodelist.FirstOrDefault(Function(c) c.invoicecrediteurwaarde = "0|twinfieldCode|" + invoiceInProgress.VATCode)
+            ' An invoice VAT code that is not in the list leaves vatcodeselected as Nothing.
+            Dim vatcodeselected = vatcodelist.FirstOrDefault(Function(c) c.vatcode = invoiceInProgress.KingVATCode)
 
             Dim ledgerdescr As String = ""
             ' A ledger number containing "o.a." is not looked up; the record points to the split
             ' lines instead. An unknown ledger number yields Nothing.
             If Not invoiceInProgress.LedgerNumber.Contains("o.a.") Then
-                ledgerdescr = ledgerlist.FirstOrDefault(Function(l) l.number = invoiceInProgress.LedgerNumber)?.combined
+                ledgerdescr = ledgerlist.FirstOrDefault(Function(l) l.rksnummer = invoiceInProgress.LedgerNumber)?.combined
             Else
                 ledgerdescr = "<< zie verdeelregels"
             End If
@@ -365,7 +364,7 @@ Partial Public Class InvoicePortalSync
             Dim setLastUpdatedDate As DateTime
             For Each approver In syncresult.ApproverGUIDCollection
                 'Retrieve the correct approve invoice record
-                Dim approveinvoice = approveinvoiceList.FirstOrDefault(Function(a) a.WorkflowApproverTypeID = approver.ID)
+                Dim approveinvoice = approveinvoiceList.FirstOrDefault(Function(a) a.ID = approver.SELVINIAApproveInvoiceID)
                 If approveinvoice IsNot Nothing Then 'Null check needed when approver has been deleted in Online Portal
                     If Logging.IsLoggingEnabled Then _logger.Info($"      Original lastupdate time: {approveinvoice.LastUpdated}")
                     ' For an archived record this original value is what gets passed on, so its

@@ -295,7 +295,7 @@ Public NotInheritable Class Licensing
                     Exit While
                 End Try
 
-            Catch ex As LicenseExpiredException
+            Catch ex As Factuur2KingService.LicenseExpiredException
                 Try
                     ' newFloatingLicense is still Nothing when GetLicense throws, so formatting
                     ' fails here and the plain message below is used.

@@ -124,7 +124,7 @@ Public Class LoadKingConfiguration
                             Return Nothing
                         End If
                     End If
-                Catch ex As Odbc.OdbcException
+                Catch ex As System.Data.Odbc.OdbcException
                     _splashScreenService.HideSplashScreen()
                     MessageBoxServicePlatformExtensions.Show(_messageBoxService, String.Format("De ODBC verbinding met Administratie ""{1}"" kan niet worden opgezet in verband met de volgende foutmelding:{0}{2}.{0}{0}" &
                                                         "Controleer op deze PC de Externe Toegang instelling voor deze administratie in King en laat King de{0}gebruikersnaam en wachtwoord opslaan als hierom wordt gevraagd.", Environment.NewLine, .AdministratieCode, ex.Message), "Geen ODBC verbinding mogelijk", MessageBoxButton.OK, MessageBoxImage.Error)

@@ -231,7 +231,7 @@ Public Class ProcessInvoices
             SplashScreenService.SetSplashScreenProgress(count, pdfscancount)
             SplashScreenService.SetSplashScreenState("Inlezen " & pdffile.Name)
             ' This adds 0.3 s per file; 100 files take at least 30 s.
-            Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
+            System.Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
 
             ImportInProgress.SetImportInProgress(kingconfiguration)
 
@@ -523,7 +523,7 @@ Public Class ProcessInvoices
             Dim selectedFile As String = sXMLFile
             Dim xmlfile As FileInfo = dir.EnumerateFiles.Where(Function(x) x.Name = selectedFile).FirstOrDefault
             SplashScreenService.SetSplashScreenState($"Inlezen ZENNEDEX XML ""{xmlfile.Name}""")
-            Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
+            System.Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
 
             '--BEGIN XML IMPORT ZENNEDEX
             Dim newlocation As String = Nothing
@@ -664,7 +664,7 @@ Public Class ProcessInvoices
                 ' Progress counts journal posts within the current file, so it restarts for each
                 ' XML file.
                 SplashScreenService.SetSplashScreenProgress(journaalnummer, journaalcount)
-                Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
+                System.Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
             Next
             '--EIND XML IMPORT ZENNEDEX
 

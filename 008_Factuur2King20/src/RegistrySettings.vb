@@ -41,23 +41,23 @@ Public Class RegistrySettings
 
         If String.IsNullOrWhiteSpace(connString) Then
             'Registry Empty but are there still settings? -> Copy them to the registry and then clear them (also the ConnectionString)
-            If Not String.IsNullOrWhiteSpace(My.MySettings.Default.ConnectionString) Then
+            If Not String.IsNullOrWhiteSpace(My.Settings.ConnectionString) Then
 
                 ' Only SQL Server stores server, name, user, password and license address, while
                 ' SQL CE needs just the connection string. Any other type writes nothing here, yet
                 ' its settings are still cleared below.
                 If Singletons.SELVINIAVersion.Instance.DBType = Enums.Enums.DatabaseType.SQLServer Then
                     'Save all my settings to the registry and reset to the default values that are (hopefully) standard
-                    SaveRegistrySetting("DatabaseName", My.MySettings.Default.DatabaseName)
-                    SaveRegistrySetting("DatabaseServer", My.MySettings.Default.DatabaseServer)
-                    SaveRegistrySetting("DatabaseUserName", My.MySettings.Default.DatabaseUserName)
+                    SaveRegistrySetting("DatabaseName", My.Settings.DatabaseName)
+                    SaveRegistrySetting("DatabaseServer", My.Settings.DatabaseServer)
+                    SaveRegistrySetting("DatabaseUserName", My.Settings.DatabaseUserName)
                     ' The password and connection string are stored encrypted, so readers must
                     ' pass them through Decryptvalue.
-                    SaveRegistrySetting("DatabasePassword", EncryptValue(My.MySettings.Default.DatabasePassword))
-                    SaveRegistrySetting("LicenseServerAddress", My.MySettings.Default.LicenseServerAddress)
-                    SaveRegistrySetting("ConnectionString", EncryptValue(My.MySettings.Default.ConnectionString))
+                    SaveRegistrySetting("DatabasePassword", EncryptValue(My.Settings.DatabasePassword))
+                    SaveRegistrySetting("LicenseServerAddress", My.Settings.LicenseServerAddress)
+                    SaveRegistrySetting("ConnectionString", EncryptValue(My.Settings.ConnectionString))
                 ElseIf Singletons.SELVINIAVersion.Instance.DBType = Enums.Enums.DatabaseType.SQLCeCompact Then
-                    SaveRegistrySetting("ConnectionString", EncryptValue(My.MySettings.Default.ConnectionString))
+                    SaveRegistrySetting("ConnectionString", EncryptValue(My.Settings.ConnectionString))
                 End If
 
             Else
@@ -77,18 +77,18 @@ Public Class RegistrySettings
             End If
 
             'reset the settings
-            My.MySettings.Default.DatabaseName = ""
-            My.MySettings.Default.DatabaseServer = ""
-            My.MySettings.Default.DatabaseUserName = ""
-            My.MySettings.Default.DatabasePassword = ""
-            My.MySettings.Default.LicenseServerAddress = ""
-            My.MySettings.Default.ConnectionString = ""
+            My.Settings.DatabaseName = ""
+            My.Settings.DatabaseServer = ""
+            My.Settings.DatabaseUserName = ""
+            My.Settings.DatabasePassword = ""
+            My.Settings.LicenseServerAddress = ""
+            My.Settings.ConnectionString = ""
             ' The branch choice above reads DBType from the SELVINIAVersion singleton, not from this
             ' setting.
-            My.MySettings.Default.DBType = 0
+            My.Settings.DBType = 0
             ' Without Save the cleared values would not persist, and the old settings would be
             ' loaded again on the next start.
-            My.MySettings.Default.Save()
+            My.Settings.Save()
         End If
 
         Return String.Empty

@@ -1838,7 +1838,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
 
         For Each config As ToProcessCount In GetInvoiceCountGroupedByTypeAndKingConfigID(CustomDevSingleton.Instance.IsJaguarCustomDevActive)
 
-            If KingConfigCollection.Count(Function(x) x.ID = config.KingConfigID) > 0 Then
+            If KingConfigCollection.Where(Function(x) x.ID = config.KingConfigID).Count > 0 Then
                 KingConfigCollection.FirstOrDefault(Function(x) x.ID = config.KingConfigID).ToProcessInvoicesAvailable = config.Invoices
                 If KingConfigCollection.FirstOrDefault(Function(x) x.ID = config.KingConfigID).ProcessSalesInvoices = True Then
                     KingConfigCollection.FirstOrDefault(Function(x) x.ID = config.KingConfigID).ToProcessSalesInvoicesAvailable = config.Salesinvoices
@@ -1858,8 +1858,8 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
     End Sub
 
     Private Sub GetDatabaseToApproveTotals()
-        For Each config In GetApproveInvoiceByApproverIDCountByUserID(LoggedInUser.Instance.UserID)
-            If KingConfigCollection.Count(Function(x) x.ID = config.KingConfigID) > 0 Then
+        For Each config As ToApproveCount In GetApproveInvoiceByApproverIDCountByUserID(LoggedInUser.Instance.UserID)
+            If KingConfigCollection.Where(Function(x) x.ID = config.KingConfigID).Count > 0 Then
                 KingConfigCollection.FirstOrDefault(Function(x) x.ID = config.KingConfigID).ToApproveInvoices = config.ToApproveInvoices
             End If
         Next
@@ -2206,7 +2206,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
         ''//filter kingconfig collection to include only those where enableworkflow is true
         Dim validkingconfigs As New FullyObservableCollection(Of KingConfig)
         Dim configslist As List(Of KingConfig) = (From x In KingConfigCollection Where x.EnableWorkflow = True).ToList
-        For Each config In configslist
+        For Each config As KingConfig In configslist
             ''//Check if user has workflow management rights for config then add it to the collection
             Dim configright As New KingConfigUserRight
             configright = configright.GetConfigUserRightsByID(LoggedInUser.Instance.UserID, config.ID)
