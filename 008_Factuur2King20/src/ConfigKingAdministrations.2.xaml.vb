@@ -2,6 +2,7 @@ Imports DevExpress.Xpf.Core
 Imports System.Windows
 Imports System.Windows.Controls
 Imports SELVINIA.Common
+Imports SELVINIA
 
 Partial Public Class ConfigKingAdministrations
     Inherits System.Windows.Controls.UserControl

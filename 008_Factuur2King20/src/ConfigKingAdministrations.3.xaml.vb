@@ -334,8 +334,6 @@ Partial Public Class ConfigKingAdministrations
         Return True
     End Function
 
-    Public Property unloadedHandled As Boolean
-
     ''' <summary>
     ''' Each load starts on the overview grid, not in the edit panel. The first ODBC entry is
     ''' preselected only when nothing is selected. With an empty KingODBCCollection, FirstOrDefault

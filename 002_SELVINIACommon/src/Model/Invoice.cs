@@ -1532,6 +1532,14 @@ namespace SELVINIA.Common.Model
                 OnPropertyChanged("ApproveInvoiceID");
             }
         }
+        /// <summary>
+        /// The invoice portal's GUID of this invoice, which all its approval rows share once it is
+        /// synced with the portal. Read from those rows; null while none of them has one.
+        /// </summary>
+        public string ApproveInvoiceGUID
+        {
+            get { return WorkflowApproveInvoiceDAL.GetApproveInvoicesByInvoiceID(ID, false, false, 0, false).Select(x => x.ApproveInvoiceGUID).FirstOrDefault(guid => !string.IsNullOrWhiteSpace(guid)); }
+        }
         public string OriginalApprovalStatus
         {
             get { return _OriginalApprovalStatus; }

@@ -18,7 +18,7 @@ Namespace ViewModel
         Private Async Function PrepareAndSendUpdatedApproveInvoiceToPortalAsync(InvoiceID As Long, ApproveInvoiceGUID As String) As Task(Of SyncInvoiceResult)
             ' haal recentste update op uit database
             Dim SELVINIAAdminID = WorkflowService.GetSELVINIAAdminID(SelectedConfiguration.ID)
-            Dim workflowapproveinvoicelist = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(InvoiceID, True, True, SELVINIAAdminID, False).Where(Function(x) Not x.ArchiefWorkflow).ToList
+            Dim workflowapproveinvoicelist = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(InvoiceID, True, True, SELVINIAAdminID, False).Where(Function(x) Not x.Archived).ToList
             Dim result As SyncInvoiceResult = Nothing
             'aanpassing voor portal: bij fiatteer kan enkel nog input invoice status op "fiatteren", dus doorsturen kan alleen nog geannuleerd zijn
             For Each _approveinvoice In workflowapproveinvoicelist

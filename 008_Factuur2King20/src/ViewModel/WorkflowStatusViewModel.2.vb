@@ -116,7 +116,7 @@ Namespace ViewModel
             ' The shared ODBC connection is closed before leaving this screen, only when it exists
             ' and is open.
             If Not ODBCSingleton.Instance.KingODBCConnection Is Nothing Then
-                If ODBCSingleton.Instance.KingODBCConnection.State = Data.ConnectionState.Open Then
+                If ODBCSingleton.Instance.KingODBCConnection.State = System.Data.ConnectionState.Open Then
                     ODBCSingleton.Instance.KingODBCConnection.Close()
                 End If
 
@@ -127,7 +127,7 @@ Namespace ViewModel
 
         Public Sub WorkflowMainTileCommand_Execute(arg As Object)
             If Not ODBCSingleton.Instance.KingODBCConnection Is Nothing Then
-                If ODBCSingleton.Instance.KingODBCConnection.State = Data.ConnectionState.Open Then
+                If ODBCSingleton.Instance.KingODBCConnection.State = System.Data.ConnectionState.Open Then
                     ODBCSingleton.Instance.KingODBCConnection.Close()
                 End If
 
@@ -142,7 +142,7 @@ Namespace ViewModel
 
         Public Sub WorkflowRulesTileCommand_Execute(arg As Object)
             If Not ODBCSingleton.Instance.KingODBCConnection Is Nothing Then
-                If ODBCSingleton.Instance.KingODBCConnection.State = Data.ConnectionState.Open Then
+                If ODBCSingleton.Instance.KingODBCConnection.State = System.Data.ConnectionState.Open Then
                     ODBCSingleton.Instance.KingODBCConnection.Close()
                 End If
 
@@ -358,7 +358,7 @@ Namespace ViewModel
                 ' The list is cleared before refilling so repeated loads do not duplicate
                 ' administrations.
                 Me.KingConfigCollection.Clear()
-                For Each config In LoadWorkflow.Instance.admincollection
+                For Each config As KingConfig In LoadWorkflow.Instance.admincollection
                     Me.KingConfigCollection.Add(config)
                 Next
 

@@ -202,6 +202,8 @@ Namespace ViewModel
             ' The filter list gets a blank entry with ID 0 at the top.
             WorkflowApproverFilterCollection.Insert(0, New WorkflowApprover With {.ID = 0, .WorkflowApproverName = ""})
         End Sub
+        Private _DeleteApproverRowCommand As Commands.DelegateCommand(Of Object)
+        Private _SaveApproverRowCommand As Commands.DelegateCommand(Of Object)
         Public ReadOnly Property DeleteApproverRowCommand() As Commands.DelegateCommand(Of Object)
             Get
                 Return _DeleteApproverRowCommand

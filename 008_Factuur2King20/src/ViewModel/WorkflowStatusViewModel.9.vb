@@ -248,7 +248,7 @@ Namespace ViewModel
             Try
                 ' The status is set before any portal update. If anything in this Try throws, the
                 ' remaining approval rows are skipped and the error is shown.
-                ApprovedInvoice.UpdateInvoiceStatus(ApprovedInvoice.ID, InvoiceStatusType.GoedgekeurdEnBetaalbaarGesteld)
+                ApprovedInvoice.UpdateInvoiceStatus(ApprovedInvoice.ID, InvoiceStatus.GedeblokkeerdInKing)
 
                 'Set invoice status completed in Approve invoice(s) po web
                 Dim SELVINIAAdminID = WorkflowService.GetSELVINIAAdminID(CInt(SelectedConfiguration.ID))

@@ -171,7 +171,7 @@ Partial Public Class WorkflowStatusViewModel : Inherits NavigationViewModelBase
             End If
 
             If ODBCSingleton.Instance.KingODBCConnection Is Nothing Then
-                ODBCSingleton.Instance.KingODBCConnection = New Odbc.OdbcConnection(ODBCSingleton.Instance.ConnectionString & "autostop=YES;")
+                ODBCSingleton.Instance.KingODBCConnection = New System.Data.Odbc.OdbcConnection(ODBCSingleton.Instance.ConnectionString & "autostop=YES;")
             Else
                 ' Setting the string on a connection that is not closed throws
                 ' InvalidOperationException. Closing it and retrying once handles that case.
