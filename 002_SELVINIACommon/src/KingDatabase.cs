@@ -226,7 +226,7 @@ namespace SELVINIA.Common
         /// Unlike the two methods above, this has no outer catch. Only ODBC and invalid-operation
         /// errors are swallowed; any other exception reaches the caller.
         /// </summary>
-        public static List<Creditor> LoadCreditors(bool shortform)
+        public static List<Creditor> LoadCreditors(bool shortform = false)
         {
             List<Creditor> creditors = new List<Creditor>();
 
@@ -295,7 +295,7 @@ namespace SELVINIA.Common
         /// This is an instance method, unlike the static loaders around it, so callers need an
         /// IKingDatabase instance.
         /// </summary>
-        public List<Debtor> LoadDebtors(bool shortform)
+        public List<Debtor> LoadDebtors(bool shortform = false)
         {
             List<Debtor> debtors = new List<Debtor>();
 
@@ -371,7 +371,7 @@ namespace SELVINIA.Common
         /// 6. "GREK" needs a creditor number whose free field named by GAccountVRName is filled in.
         /// Any other value runs no query, and only the blank entry is returned.
         /// </summary>
-        public static List<Ledger> LoadLedgerNumbers(string ValueType, string LedgerNumber, string CreditorNumber)
+        public static List<Ledger> LoadLedgerNumbers(string ValueType, string LedgerNumber = null, string CreditorNumber = null)
         {
             List<Ledger> ledgers = new List<Ledger>();
 

@@ -42,4 +42,14 @@ namespace SELVINIA.Common.Model
             }
         }
     }
+
+    /// <summary>
+    /// One choice of the Dalvotor payment condition list on the check screen: the condition and
+    /// the text shown for it.
+    /// </summary>
+    public class CustomPaymentCondition
+    {
+        public PaymentConditionDalvotor.DalvotorPaymentConditionType ConditionCode { get; set; }
+        public string Description { get; set; }
+    }
 }

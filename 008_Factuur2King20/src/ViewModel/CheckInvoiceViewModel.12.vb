@@ -23,7 +23,7 @@ Namespace ViewModel
                 If SELVINIAVersion.Instance.Type = SELVINIAType.MU AndAlso KingConfiguration.EnableWorkflow AndAlso (_processType = ImportProcessType.ImportInvoice OrElse _processType = ImportProcessType.ImportUBLInvoice OrElse _processType = ImportProcessType.EditWorkflowInvoice) AndAlso CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing Then
                     Try
                         If CType(InvoiceCollectionView.View.CurrentItem, Invoice) IsNot Nothing Then
-                            If Not CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Nieuw AndAlso Not CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geexporteerd Then
+                            If Not CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd AndAlso Not CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geexporteerd Then
                                 ' Rematching is throttled to at most once per half second.
                                 ' lastchecked is Shared, so the throttle spans every instance of
                                 ' this screen. The Finally block resets it on every call, so
@@ -345,7 +345,7 @@ Namespace ViewModel
         Private Function InvoiceNeedToBeSentToApprover() As Boolean
             ' Forwarding requires AllowForwarding, a nonzero target approver and a decision other
             ' than None.
-            If AllowForwarding AndAlso ForwardToApproverID <> 0 AndAlso ApprovalStatus <> ApproveInvoiceStatus.None Then
+            If AllowForwarding AndAlso ForwardToApproverID <> 0 AndAlso ApprovalStatus <> ApproveInvoiceStatus.Nieuw Then
                 Return True
             Else
                 Return False

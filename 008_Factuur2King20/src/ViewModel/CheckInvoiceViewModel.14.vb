@@ -233,7 +233,7 @@ Partial Public Class CheckInvoiceViewModel
             If File.Exists(filelocation) Then
                 Try
                     'Clean up any usage of the file
-                    CleanUp.ReleaseFromAdobe()
+                    SELVINIA.Helpers.CleanUp.ReleaseFromAdobe()
 
                     'Try to delete file for 5 seconds
                     DeleteFileWithRetries(filelocation)
@@ -262,7 +262,7 @@ Partial Public Class CheckInvoiceViewModel
                 Catch e As IOException
                     If retry >= 0 Then
                         retry -= 100
-                        Threading.Thread.Sleep(100)
+                        System.Threading.Thread.Sleep(100)
 
                         Continue While
                     Else

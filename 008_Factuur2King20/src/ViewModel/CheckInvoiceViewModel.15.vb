@@ -153,7 +153,7 @@ Partial Public Class CheckInvoiceViewModel
             creditornumber = DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice)?.CreditorNumber
         End If
 
-        WarehouseReceiptCacheList.Remove(WarehouseReceiptCacheList.Where(Function(c) c.WarehouseCreditorNumber = creditornumber).FirstOrDefault)
+        WarehouseReceiptCacheList.Remove(WarehouseReceiptCacheList.Where(Function(c) c.CreditorNumber = creditornumber).FirstOrDefault)
 
         SetWarehouseReceiptsToProcess(DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice), DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).CreditorNumber, KingConfigSingleton.Instance.WarehouseReceiptSettings.PurchasesLedgerNumber)
 

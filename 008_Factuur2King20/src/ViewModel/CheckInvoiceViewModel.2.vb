@@ -4,6 +4,7 @@ Imports DevExpress.Xpf.Core
 Imports DevExpress.Xpf.Docking
 Imports SELVINIA.Common.Model
 Imports SELVINIA.Enums
+Imports SELVINIA.Enums.Enums
 Imports SELVINIA.Helpers
 Imports SELVINIA.Views
 Imports DevExpress.Mvvm.ViewModelBase
@@ -19,9 +20,9 @@ Partial Public Class CheckInvoiceViewModel
 #Region "Declarations"
 
 
-    Public Property ApproveOrderCollection As List(Of Integer)
+    Public Property ApproveOrderCollection As New List(Of Integer)
 
-    Private Property WarehouseReceiptCacheList As List(Of WarehouseReceiptCache)
+    Private Property WarehouseReceiptCacheList As New List(Of WarehouseReceiptCache)
 
 
 #Region "Collections"
@@ -32,17 +33,17 @@ Partial Public Class CheckInvoiceViewModel
     ''' </summary>
     Public Property InvoiceCollectionView As CollectionViewSource
 
-    Public Property CreditorCollection As FullyObservableCollection(Of Creditor)
-    Public Property DebtorCollection As FullyObservableCollection(Of Debtor)
-    Public Property KingVATCodeCollection As FullyObservableCollection(Of KingVATCode)
-    Public Property LedgerCollection As FullyObservableCollection(Of Ledger)
-    Public Property LedgerCollection_GAccount As FullyObservableCollection(Of Ledger)
-    Public Property LedgerCollection_NVT As FullyObservableCollection(Of Ledger)
-    Public Property CurrencyCollection As FullyObservableCollection(Of Currency)
-    Public Property WorkflowApproverCollection As FullyObservableCollection(Of WorkflowApprover)
-    Public Property InvoiceBulkActionCollection As FullyObservableCollection(Of InvoiceBulkAction)
-    Public Property JournalRowCollection As FullyObservableCollection(Of JournalRow)
-    Public Property MatchTypeCollection As FullyObservableCollection(Of MatchType)
+    Public Property CreditorCollection As New FullyObservableCollection(Of Creditor)
+    Public Property DebtorCollection As New FullyObservableCollection(Of Debtor)
+    Public Property KingVATCodeCollection As New FullyObservableCollection(Of KingVATCode)
+    Public Property LedgerCollection As New FullyObservableCollection(Of Ledger)
+    Public Property LedgerCollection_GAccount As New FullyObservableCollection(Of Ledger)
+    Public Property LedgerCollection_NVT As New FullyObservableCollection(Of Ledger)
+    Public Property CurrencyCollection As New FullyObservableCollection(Of Currency)
+    Public Property WorkflowApproverCollection As New FullyObservableCollection(Of WorkflowApprover)
+    Public Property InvoiceBulkActionCollection As New FullyObservableCollection(Of InvoiceBulkAction)
+    Public Property JournalRowCollection As New FullyObservableCollection(Of JournalRow)
+    Public Property MatchTypeCollection As New FullyObservableCollection(Of MatchType)
     Public Property WorkflowApproverFieldRightsCollection As FullyObservableCollection(Of WorkflowApproverFieldRights)
 
 #End Region

@@ -504,7 +504,7 @@ Namespace ViewModel
           ' this block. So CurrentItem is an Invoice.
           DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = False
           ' New invoices are processed on load, except UBL purchase and UBL sales invoices.
-          If DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Nieuw _
+          If DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd _
              AndAlso Not _processType = ImportProcessType.ImportUBLInvoice _
              AndAlso Not _processType = ImportProcessType.ImportUBLSalesInvoice Then
             ProcessNewInvoice(_processType)
@@ -514,7 +514,7 @@ Namespace ViewModel
           ' AndAlso binds tighter than OrElse, so this runs for a new UBL purchase invoice or for
           ' any EditWorkflowInvoice, whatever its status. Changes are saved before LoadInvoice
           ' shows the invoice.
-          If _processType = ImportProcessType.ImportUBLInvoice AndAlso DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Nieuw _
+          If _processType = ImportProcessType.ImportUBLInvoice AndAlso DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd _
             OrElse _processType = ImportProcessType.EditWorkflowInvoice Then
             ValueOfInterestToWorkflowChanged()
             SaveChanges(False)

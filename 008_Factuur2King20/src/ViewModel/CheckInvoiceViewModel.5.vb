@@ -263,14 +263,14 @@ Namespace ViewModel
                 End If
 
                 'Als de opdracht gegeven is om een factuur af te stempelen, dan deze methode niet aanroepen (indien ProcessNewInvoice() gebeurde in CheckIfLastPage() )
-                If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.InvoiceStatus_Scanned And Not _processType = ImportProcessType.ImportUBLInvoice And Not _processType = ImportProcessType.ImportUBLSalesInvoice Then
+                If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd And Not _processType = ImportProcessType.ImportUBLInvoice And Not _processType = ImportProcessType.ImportUBLSalesInvoice Then
                     ' New processing only runs for invoices still in Scanned status, and never for
                     ' UBL purchase or UBL sales imports.
                     ProcessNewInvoice(Me._processType)
                 End If
 
                 'Bij workflow weer opslaan en opnieuw ophalen. TFS 4225, Namens klant gewijzigd waardes niet zien
-                If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.InvoiceStatus_Scanned And _processType = ImportProcessType.ImportUBLInvoice Then
+                If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd And _processType = ImportProcessType.ImportUBLInvoice Then
                     ' For UBL purchase imports in Scanned status, the workflow change is signalled
                     ' and then saved with False.
                     ValueOfInterestToWorkflowChanged()
@@ -323,14 +323,14 @@ Namespace ViewModel
             InvoiceCollectionView.View.MoveCurrentTo(invoice)
 
             'Als de opdracht gegeven is om een factuur af te stempelen, dan deze methode wel aanroepen (hoeft nu niet meer geweigerd te worden vanuit CheckIfLastPage() )
-            If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.InvoiceStatus_Scanned And Not _processType = ImportProcessType.ImportUBLInvoice And Not _processType = ImportProcessType.ImportUBLSalesInvoice Then
+            If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd And Not _processType = ImportProcessType.ImportUBLInvoice And Not _processType = ImportProcessType.ImportUBLSalesInvoice Then
                 ProcessNewInvoice(Me._processType)
 
             End If
 
             'Bij workflow weer opslaan en opnieuw ophalen. TFS 4225, Namens klant gewijzigd waardes niet zien
             'Wanneer het import proces van de factuur volledig is afgerond dan de simulate change opslaan, om evt. vervolgacties uit te kunnen voeren.
-            If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.InvoiceStatus_Scanned And _processType = ImportProcessType.ImportUBLInvoice Then
+            If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd And _processType = ImportProcessType.ImportUBLInvoice Then
                 ValueOfInterestToWorkflowChanged()
                 If Logging.IsLoggingEnabled Then _logger.Info("     Save changes")
                 SaveChanges(False)

@@ -236,7 +236,7 @@ Partial Public Class CheckInvoiceViewModel
     End Property
 
 
-    Private _splitrowColumns As FullyObservableCollection(Of SplitRowColumn)
+    Private _splitrowColumns As New FullyObservableCollection(Of SplitRowColumn)
     Public Property splitrowColumns As FullyObservableCollection(Of SplitRowColumn)
         Get
             Return _splitrowColumns

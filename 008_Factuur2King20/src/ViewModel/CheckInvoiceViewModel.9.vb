@@ -320,9 +320,9 @@ Partial Public Class CheckInvoiceViewModel
         If Not String.IsNullOrWhiteSpace(tempKeyword.LedgerNumber) Then tempinvoice.LedgerNumber = tempKeyword.LedgerNumber Else tempinvoice.LedgerNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).LedgerNumber
         If tempKeyword.SetVATCode Then
             tempinvoice.KingVATCode = tempKeyword.KingVATCode
-            ' The tariff comes from the first VAT code whose rekeningen list holds the keyword's
-            ' code. If none matches, the tariff is set to Nothing.
-            tempinvoice.InvoiceVATTarriff = KingVATCodeCollection.FirstOrDefault(Function(x) x.rekeningen.Any(Function(xx) xx = tempKeyword.KingVATCode))?.vatpercentage
+            ' The tariff comes from the first VAT code that is the keyword's code. If none
+            ' matches, the tariff is set to Nothing.
+            tempinvoice.InvoiceVATTarriff = KingVATCodeCollection.FirstOrDefault(Function(x) x.vatcode = tempKeyword.KingVATCode)?.vatpercentage
         End If
     End Sub
     ''' <summary>

@@ -183,6 +183,11 @@ Namespace ViewModel
         Private _UseMiscCreditorCommand As ICommand
         Private _ExportToKingCommand As ICommand
         Private _StopEditCommand As ICommand
+        Private _DeleteInvoiceCommand As Commands.DelegateCommand(Of Object)
+        Private _WarehouseReceiptCommand As Commands.DelegateCommand(Of Object)
+        Private _KeywordMatchingCommand As Commands.DelegateCommand(Of Object)
+        Private _ProjectMatchCommand As Commands.DelegateCommand(Of Object)
+        Private _DeleteKeywordRowCommand As Commands.DelegateCommand(Of Object)
 
         Private tempcredWindow As CreateNewValueScreen
         Private templedgerWindow As CreateNewValueScreen

@@ -105,7 +105,7 @@ Namespace ViewModel
         ''' retry a failed block.
         ''' </summary>
         Private Function UpdateCommentAndBlockStatus(invoice As Invoice) As Boolean
-            Dim WorkflowApproveInvoice = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, Nothing, Nothing, Nothing, Nothing)
+            Dim WorkflowApproveInvoice = SELVINIA.Common.Model.WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, Nothing, Nothing, Nothing, Nothing)
 
             ' This value goes into the BlockInvoiceInKing parameter of
             ' UpdateCommentAndBlockInvoiceInKing. It is True by default and False as soon as any
@@ -719,7 +719,7 @@ Namespace ViewModel
                     ' worker thread. It uses the Pridevik custom connection string and the
                     ' KingConfigCollection entry whose AdministratieCode matches
                     ' CustomDev_AdmiCode.
-                    Application.Current.Dispatcher.Invoke(Sub() KingConfigForExtraExport = (New LoadKingConfiguration(MessageBoxService, SplashScreenService)).loadConfiguration(ExportToKingConfig.Instance.KingConfigCollection.FirstOrDefault(Function(x) x.AdministratieCode = KingConfiguration.CustomDev_AdmiCode), ImportProcessType.ImportInvoice,,, False, ODBCSingleton.Instance.PridevikCustomDevConnectionString))
+                    Application.Current.Dispatcher.Invoke(Sub() KingConfigForExtraExport = (New LoadKingConfiguration(MessageBoxService, SplashScreenService)).loadConfiguration(ExportToKingConfig.Instance.KingConfigCollection.FirstOrDefault(Function(x) x.AdministratieCode = KingConfiguration.CustomDev_AdmiCode), ImportProcessType.ImportInvoice, False, False, False, ODBCSingleton.Instance.PridevikCustomDevConnectionString))
                     ' This overwrites the shared KingConfigSingleton setting for the rest of the
                     ' session. UpdateCommentAndBlockStatus later reads it when it picks the
                     ' journal code for MAGFAC, MAGTUS and MAGGRP invoices.
@@ -1062,7 +1062,7 @@ Namespace ViewModel
             Dim BlockInvoiceInKing As Boolean
             BlockInvoiceInKing = invoice.BlockInKing
 
-            Dim WorkflowApproveInvoice = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, Nothing, Nothing, Nothing, Nothing)
+            Dim WorkflowApproveInvoice = SELVINIA.Common.Model.WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, Nothing, Nothing, Nothing, Nothing)
 
             If WorkflowApproveInvoice?.Any(Function(x) x.DoNotBlockInvoice) Then BlockInvoiceInKing = False
 
@@ -1126,7 +1126,7 @@ Namespace ViewModel
 
                 'Als een van de facturen in King is vastgelegd dan ophalen
                 Dim WorkflowApproveInvoices As New FullyObservableCollection(Of WorkflowApproveInvoice)
-                For Each WorkflowApproveInvoice In WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, Nothing, Nothing, Nothing, Nothing).Where(Function(x) x.ApprovalStatus <> ApproveInvoiceStatus.Geannuleerd)
+                For Each WorkflowApproveInvoice In SELVINIA.Common.Model.WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, Nothing, Nothing, Nothing, Nothing).Where(Function(x) x.ApprovalStatus <> ApproveInvoiceStatus.Geannuleerd)
                     WorkflowApproveInvoices.Add(WorkflowApproveInvoice)
                 Next
                 If WorkflowApproveInvoices.Any Then
