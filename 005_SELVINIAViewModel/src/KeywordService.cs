@@ -146,6 +146,8 @@ namespace SELVINIA.ViewModel
                                                                                                               "FAC",
                                                                                                               false,
                                                                                                               invoice.ID,
+                                                                                                              true,
+                                                                                                              // The row takes the keyword's ledger and VAT code, which the check above looks for.
                                                                                                               true));
                                         }
                                     }
@@ -211,6 +213,8 @@ namespace SELVINIA.ViewModel
                                                                                                               "FAC",
                                                                                                               false,
                                                                                                               invoice.ID,
+                                                                                                              true,
+                                                                                                              // The row takes the keyword's ledger and VAT code, which the check above looks for.
                                                                                                               true));
                                         }
                                     }

@@ -161,6 +161,9 @@ namespace SELVINIA.Common.Model
             }
             else
             {
+                // Ids are stored, also for a "WAR" mapping that asked for names, so they are read back
+                // as ids.
+                db.UseColumnId = true;
                 db.InvoiceCost = excelcolumn.InvoiceCost;
                 db.InvoiceQuantity = excelcolumn.InvoiceQuantity;
                 db.SupplierArticleNumber = excelcolumn.SupplierArticleNumber;

@@ -1,0 +1,349 @@
+using DevExpress.Mvvm;
+using log4net;
+using SELVINIA.AnalyzePDF;
+using SELVINIA.Common.Model;
+using SELVINIA.Common.Singletons;
+using SELVINIA.Helpers;
+using SELVINIA.MatchWarehouse;
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Input;
+using ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType;
+
+namespace SELVINIA.ViewModel
+{
+    /// <summary>
+    /// The warehouse receipt matching screen for the invoice that the invoice screen put in
+    /// ProcessWarehouseReceipt: one result per receipt of its creditor, the rows of the receipts
+    /// chosen with WorkWithThisReceipt, and the Excel column mapping ("WAR") that reads the invoiced
+    /// quantities and prices from the invoice's Excel sheet.
+    /// </summary>
+    public class WarehouseReceiptMatchingViewModel : ViewModelBase
+    {
+        private static readonly ILog _logger = LogManager.GetLogger(typeof(WarehouseReceiptMatchingViewModel));
+
+        // Fields, because the view passes them by ref to MatchWarehouseReceipt.ManageCollections. They
+        // are filled in place, so the grids and the view's ItemPropertyChanged handler stay attached.
+        public FullyObservableCollection<WarehouseReceiptResult> WarehouseReceiptResultCollection = new FullyObservableCollection<WarehouseReceiptResult>();
+        public FullyObservableCollection<WarehouseReceipt> WarehouseReceiptWorkingCollection = new FullyObservableCollection<WarehouseReceipt>();
+
+        // Null until the Excel sheet is read; the UBL invoice's lines take precedence over it.
+        private List<InvoiceItemLine> excelLines;
+        private ICommand _LoadedCommand;
+        private ICommand _SaveSplitRowConfigCommand;
+        private bool closeWindow;
+
+        public FullyObservableCollection<WarehouseReceiptResult> ReceiptResultCollection
+        {
+            get { return WarehouseReceiptResultCollection; }
+        }
+
+        public FullyObservableCollection<WarehouseReceipt> ReceiptWorkingCollection
+        {
+            get { return WarehouseReceiptWorkingCollection; }
+        }
+
+        public WarehouseReceiptResult SelectedWarehouseReceipt
+        {
+            get { return GetProperty(() => SelectedWarehouseReceipt); }
+            set { SetProperty(() => SelectedWarehouseReceipt, value); }
+        }
+
+        /// <summary>
+        /// False when a workflow invoice is shown or approved: the screen then only shows the
+        /// receipts booked with it ("Toon" on the invoice screen instead of "Koppelen").
+        /// </summary>
+        public bool Enabled
+        {
+            get { return GetProperty(() => Enabled); }
+            set { SetProperty(() => Enabled, value); }
+        }
+
+        /// <summary>
+        /// The matching window closes when this turns true.
+        /// </summary>
+        public bool CloseWindow
+        {
+            get { return closeWindow; }
+            set
+            {
+                closeWindow = value;
+                RaisePropertyChanged("CloseWindow");
+            }
+        }
+
+        /// <summary>
+        /// The columns of the Excel sheet for the mapping boxes, after a blank entry with Id "-1" for
+        /// "no column".
+        /// </summary>
+        public FullyObservableCollection<SplitRowColumn> SplitRowColumns { get; } = new FullyObservableCollection<SplitRowColumn>();
+
+        public string SplitRowConfig_CreditorNumber
+        {
+            get { return GetProperty(() => SplitRowConfig_CreditorNumber); }
+            set { SetProperty(() => SplitRowConfig_CreditorNumber, value); }
+        }
+
+        public string SplitRowConfig_SupplierArticleNumber
+        {
+            get { return GetProperty(() => SplitRowConfig_SupplierArticleNumber); }
+            set { SetProperty(() => SplitRowConfig_SupplierArticleNumber, value); }
+        }
+
+        public string SplitRowConfig_VATPercentage
+        {
+            get { return GetProperty(() => SplitRowConfig_VATPercentage); }
+            set { SetProperty(() => SplitRowConfig_VATPercentage, value); }
+        }
+
+        public string SplitRowConfig_InvoiceQuantity
+        {
+            get { return GetProperty(() => SplitRowConfig_InvoiceQuantity); }
+            set { SetProperty(() => SplitRowConfig_InvoiceQuantity, value); }
+        }
+
+        public string SplitRowConfig_InvoiceCost
+        {
+            get { return GetProperty(() => SplitRowConfig_InvoiceCost); }
+            set { SetProperty(() => SplitRowConfig_InvoiceCost, value); }
+        }
+
+        public WarehouseReceiptMatchingViewModel()
+        {
+            Enabled = ProcessType.Instance.ImportProcessType != ImportProcessType.ApproveInvoice &&
+                      ProcessType.Instance.ImportProcessType != ImportProcessType.ShowWorkflowInvoice;
+        }
+
+        public ICommand LoadedCommand
+        {
+            get
+            {
+                if (_LoadedCommand == null)
+                {
+                    _LoadedCommand = new DelegateCommand(LoadedCommand_Execute);
+                }
+                return _LoadedCommand;
+            }
+        }
+
+        public ICommand SaveSplitRowConfigCommand
+        {
+            get
+            {
+                if (_SaveSplitRowConfigCommand == null)
+                {
+                    _SaveSplitRowConfigCommand = new DelegateCommand(SaveSplitRowConfigCommand_Execute);
+                }
+                return _SaveSplitRowConfigCommand;
+            }
+        }
+
+        /// <summary>
+        /// Builds one result per receipt from ProcessWarehouseReceipt.WarehouseReceipts, matches its
+        /// rows with the invoice lines and chooses the receipts to work with: those chosen before in
+        /// this screen, else those booked with this invoice, else the one with most rows found on the
+        /// invoice (fewest missing on a tie), else GEENMATCH.
+        /// </summary>
+        public void LoadedCommand_Execute()
+        {
+            if (excelLines == null)
+            {
+                LoadExcelSheetData();
+            }
+            var lines = excelLines;
+            if (!string.IsNullOrWhiteSpace(ProcessWarehouseReceipt.Instance.UBLLocation))
+            {
+                try
+                {
+                    lines = Analyze.GetItemLinesFromUBL(ProcessWarehouseReceipt.Instance.UBLLocation);
+                }
+                catch (Exception ex)
+                {
+                    if (Logging.IsErrorLoggingEnabled()) _logger.Error("LoadedCommand_Execute - GetItemLinesFromUBL", ex);
+                }
+            }
+
+            var chosen = WarehouseReceiptResultCollection.Where(x => x.WorkWithThisReceipt).Select(x => x.ReceiptNumber).ToList();
+            if (!chosen.Any())
+            {
+                chosen = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(ProcessWarehouseReceipt.Instance.ScannedInvoiceID);
+            }
+
+            WarehouseReceiptResultCollection.Clear();
+            foreach (var receipt in (ProcessWarehouseReceipt.Instance.WarehouseReceipts ?? new List<WarehouseReceipt>()).GroupBy(x => x.WareHouseReceiptID))
+            {
+                var rows = receipt.ToList();
+                MatchRowsWithInvoiceLines(rows, lines);
+                var first = rows.First();
+                WarehouseReceiptResultCollection.Add(new WarehouseReceiptResult
+                {
+                    ReceiptNumber = receipt.Key,
+                    ReceiptType = first.WareHouseReceiptType,
+                    Created = first.ReceivedDate,
+                    ExternalWarehouseReceiptNumber = first.DeliveryNoteNumber,
+                    InvoiceReferenceNumber = first.InvoiceReferenceNumber,
+                    OrderNumber = first.OrderNumber.ToString(),
+                    OrderReference = first.OrderReference,
+                    WarehouseReceipt = rows,
+                    TotalRows = rows.Count,
+                    FoundMatches = rows.Count(x => x.FoundOnInvoice),
+                    MissingMatches = rows.Count(x => !x.FoundOnInvoice),
+                    StillToProcess = first.StillToProcess,
+                    AlreadyBooked = first.AlreadyBooked,
+                    CurrencyCode = first.CurrencyCode
+                });
+            }
+
+            var choice = WarehouseReceiptResultCollection.Where(x => chosen.Contains(x.ReceiptNumber)).ToList();
+            if (!choice.Any())
+            {
+                choice.Add(WarehouseReceiptResultCollection.Where(x => x.FoundMatches > 0).OrderByDescending(x => x.FoundMatches).ThenBy(x => x.MissingMatches).FirstOrDefault()
+                           ?? WarehouseReceiptResultCollection.FirstOrDefault(x => x.ReceiptNumber == "GEENMATCH"));
+            }
+            foreach (var result in choice.Where(x => x != null))
+            {
+                result.WorkWithThisReceipt = true;
+            }
+            MatchWarehouseReceipt.ManageCollections(ref WarehouseReceiptResultCollection, ref WarehouseReceiptWorkingCollection, Enabled);
+            SelectedWarehouseReceipt = WarehouseReceiptResultCollection.FirstOrDefault(x => x.WorkWithThisReceipt);
+        }
+
+        /// <summary>
+        /// Without invoice lines each row is taken as invoiced as received, at its buying price,
+        /// unless the administration has the user enter the quantities. With lines, a row is found
+        /// when its supplier's article code equals the line's seller code or its own article code
+        /// the buyer's code; the invoiced quantity of all lines with those codes fills the found rows
+        /// in order, each up to what it received, at the line's price. For example rows of 6 and 4
+        /// against 8 invoiced get 6 and 2.
+        /// </summary>
+        private static void MatchRowsWithInvoiceLines(List<WarehouseReceipt> rows, List<InvoiceItemLine> lines)
+        {
+            foreach (var row in rows)
+            {
+                row.FoundOnInvoice = false;
+                if (lines == null || !lines.Any())
+                {
+                    if (KingConfigSingleton.Instance.WarehouseEnterQuantities != true)
+                    {
+                        row.InvoicedStock = row.ReceivedStock;
+                        row.InvoicedPrice = row.BuyingPrice;
+                    }
+                }
+                else
+                {
+                    row.InvoicedStock = 0;
+                    row.InvoicedPrice = 0;
+                }
+            }
+            foreach (var line in lines ?? new List<InvoiceItemLine>())
+            {
+                Func<WarehouseReceipt, bool> sameArticle = x =>
+                    (!string.IsNullOrWhiteSpace(line.SellersItemIdentification) &&
+                     (x.ItemCodeWithSupplier == line.SellersItemIdentification || x.SupplierInformation?.ItemCodeAtSupplier == line.SellersItemIdentification)) ||
+                    (!string.IsNullOrWhiteSpace(line.BuyersItemIdentification) && x.ItemCode == line.BuyersItemIdentification);
+                var found = rows.Where(x => !x.FoundOnInvoice).Where(sameArticle).ToList();
+                var quantity = lines.Where(l => (!string.IsNullOrWhiteSpace(l.SellersItemIdentification) && l.SellersItemIdentification == line.SellersItemIdentification) ||
+                                                (!string.IsNullOrWhiteSpace(l.BuyersItemIdentification) && l.BuyersItemIdentification == line.BuyersItemIdentification))
+                                    .Sum(l => l.InvoicedQuantity);
+                foreach (var row in found)
+                {
+                    row.FoundOnInvoice = true;
+                    row.InvoicedStock = Math.Min(quantity, row.ReceivedStock);
+                    row.InvoicedPrice = line.PriceAmount;
+                    quantity -= row.InvoicedStock;
+                }
+            }
+        }
+
+        /// <summary>
+        /// Reads the invoice's Excel sheet: its columns and the mapping saved for this creditor
+        /// ("WAR", "EXL", stored as column ids) for the mapping panel, and its item lines for the
+        /// matching. Without an Excel file there are no lines; an unreadable one is reported.
+        /// </summary>
+        public void LoadExcelSheetData()
+        {
+            excelLines = new List<InvoiceItemLine>();
+            SplitRowColumns.Clear();
+            SplitRowColumns.Add(new SplitRowColumn { Id = "-1", Type = ColumnType.Unknown, Value = "" });
+            string excel = ProcessWarehouseReceipt.Instance.ExcelLocation;
+            if (string.IsNullOrWhiteSpace(excel))
+            {
+                return;
+            }
+            SplitRowConfig_CreditorNumber = ProcessWarehouseReceipt.Instance.CreditorNumber;
+            try
+            {
+                foreach (var column in MatchExcelTableData.GetColumnNamesfromExcel(excel).Columns ?? new FullyObservableCollection<SplitRowColumn>())
+                {
+                    SplitRowColumns.Add(column);
+                }
+                // Reading the lines stores a guessed mapping when the creditor has none yet, so the
+                // saved mapping is read after it.
+                excelLines = MatchExcelTableData.GetItemLinesfromExcel(excel, SplitRowConfig_CreditorNumber, "WAR");
+                var saved = SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode(KingConfigSingleton.Instance.AdministratieCode, SplitRowConfig_CreditorNumber, "WAR", "EXL");
+                SplitRowConfig_SupplierArticleNumber = saved?.SupplierArticleNumber;
+                SplitRowConfig_VATPercentage = saved?.VATPercentage;
+                SplitRowConfig_InvoiceQuantity = saved?.InvoiceQuantity;
+                SplitRowConfig_InvoiceCost = saved?.InvoiceCost;
+            }
+            catch (Exception ex)
+            {
+                if (Logging.IsErrorLoggingEnabled()) _logger.Error("LoadExcelSheetData", ex);
+                GetService<IMessageBoxService>()?.ShowMessage($"Er was een probleem bij het uitlezen van het Excel bestand{Environment.NewLine}{excel}{Environment.NewLine}{Environment.NewLine}Foutmelding: {ex.Message}",
+                                                              "Uitlezen Excel bestand mislukt", MessageButton.OK, MessageIcon.Error);
+            }
+        }
+
+        /// <summary>
+        /// Saves the column mapping of the panel for its creditor (a new one, or over the saved
+        /// one); warehouse mappings are stored as the column ids.
+        /// </summary>
+        public void SaveSplitRowConfigCommand_Execute()
+        {
+            if (string.IsNullOrWhiteSpace(SplitRowConfig_CreditorNumber))
+            {
+                return;
+            }
+            try
+            {
+                var config = SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode(KingConfigSingleton.Instance.AdministratieCode, SplitRowConfig_CreditorNumber, "WAR", "EXL")
+                             ?? new SplitRowConfig { AdministratieCode = KingConfigSingleton.Instance.AdministratieCode, CreditorNumber = SplitRowConfig_CreditorNumber, MatchType = "WAR", FileType = "EXL", Enabled = true };
+                config.SupplierArticleNumber = SplitRowConfig_SupplierArticleNumber;
+                config.VATPercentage = SplitRowConfig_VATPercentage;
+                config.InvoiceQuantity = SplitRowConfig_InvoiceQuantity;
+                config.InvoiceCost = SplitRowConfig_InvoiceCost;
+                if (config.ID > 0)
+                {
+                    SplitRowConfig.UpdateSplitRowConfig(config, SplitRowColumns);
+                }
+                else
+                {
+                    SplitRowConfig.SaveSplitRowConfig(config, SplitRowColumns);
+                }
+            }
+            catch (Exception ex)
+            {
+                if (Logging.IsErrorLoggingEnabled()) _logger.Error("SaveSplitRowConfigCommand_Execute", ex);
+            }
+        }
+
+        /// <summary>
+        /// The text of a receipt's group in the working grid, e.g. "Ontvangst 501 van 03-03-2026,
+        /// pakbon P-77, referentie F501". A number that is no receipt here is shown as it is.
+        /// </summary>
+        public string GenerateWarehouseReceiptHeader(string ReceiptNumber)
+        {
+            if (ReceiptNumber == "GEENMATCH")
+            {
+                return "Geen ontvangst";
+            }
+            var result = WarehouseReceiptResultCollection.FirstOrDefault(x => x.ReceiptNumber == ReceiptNumber);
+            if (result == null)
+            {
+                return ReceiptNumber;
+            }
+            return $"{(result.ReceiptType == "LEV" ? "Levering" : "Ontvangst")} {ReceiptNumber} van {result.Created:dd-MM-yyyy}, pakbon {result.ExternalWarehouseReceiptNumber}, referentie {result.InvoiceReferenceNumber}";
+        }
+    }
+}

@@ -1,0 +1,165 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using SELVINIA.Common;
+using SELVINIA.Common.Model;
+using SELVINIA.Common.Singletons;
+using SELVINIA.Helpers;
+using SELVINIA.MatchWarehouse;
+using SELVINIA.Tests.AnalyzePDF;
+using SELVINIA.Tests.King;
+using SELVINIA.ViewModel;
+using Xunit;
+using static SELVINIA.Enums.Enums;
+
+namespace SELVINIA.Tests.ViewModel
+{
+    /// <summary>
+    /// Job 3: matching an invoice's Excel sheet with its creditor's warehouse receipts in King.
+    /// </summary>
+    public class WarehouseReceiptMatchingTests : AnalyzeFiles
+    {
+        private static void Receipt(int number, params (string article, decimal quantity)[] rows)
+        {
+            KingRows.Add("tabMagazijnOntvangstHistKop", "MohkGid, MohkNummer, MohkOntvangstDatum, MohkFactuurnummer, MohkPakbonnummerLeverancier, MohkValCode",
+                number, number, new DateTime(2026, 3, 3), $"F{number}", $"P-{number}", "EUR");
+            KingRows.Add("tabMagazijnOntvangstHistAdres", "MohaGid, MohaMohkGid, MohaNawFilNummer", number, number, "1001");
+            for (int i = 0; i < rows.Length; i++)
+                KingRows.Add("tabMagazijnOntvangstHistRegel", "MohrMohkGid, MohrRegelnr, MohrArtCode, MohrArtCodeBijLeverancier, MohrAantal, MohrInkoopprijs, MohrInkoopprijsPer, MohrOpbrGrpNummer",
+                    number, i + 1, "K" + rows[i].article, rows[i].article, rows[i].quantity, 1m, 1, 4);
+        }
+
+        private string Sheet() => Xlsx(
+            new object[] { "Factuur", "240457" },
+            new object[] { "Klantnummer", "88123" },
+            new object[] { "Artikel", "Omschrijving", "Aantal", "Prijs", "Netto" },
+            new object[] { "A-100", "Bouten", 8, 1.5, 1.25 },
+            new object[] { "C-300", "Moeren", 1, 2, 2 },
+            new object[] { "Factuurtotaal", null, null, null, 12 });
+
+        public WarehouseReceiptMatchingTests()
+        {
+            KingConfigSingleton.Instance.WarehouseReceiptMonths = 12;
+            KingConfigSingleton.Instance.WarehouseEnterQuantities = false;
+            Receipt(501, ("A-100", 6m), ("A-100", 4m), ("B-200", 2m));
+            Receipt(502, ("C-300", 1m));
+        }
+
+        /// <summary>
+        /// What the invoice screen does before it opens the matching screen (CheckInvoiceViewModel20b).
+        /// </summary>
+        private static void Open(string excel, long invoiceID = 0)
+        {
+            var ledgers = KingDatabase.GetBuyingLedgers(KingTestDatabase.ConnectionString);
+            ProcessWarehouseReceipt.Instance.WarehouseReceipts = new KingDatabase().GetWareHouseReceipts("1001", "1600", ledgers, KingTestDatabase.ConnectionString, new List<string>());
+            ProcessWarehouseReceipt.Instance.ScannedInvoiceID = invoiceID;
+            ProcessWarehouseReceipt.Instance.CreditorNumber = "1001";
+            ProcessWarehouseReceipt.Instance.UBLLocation = null;
+            ProcessWarehouseReceipt.Instance.ExcelLocation = excel;
+            ProcessWarehouseReceipt.Instance.InvoiceCostBookingDate = DateTime.MinValue;
+            ProcessWarehouseReceipt.Instance.PriceDecimals = 2;
+        }
+
+        /// <summary>
+        /// The view model with the view's handler (WarehouseReceiptMatching.xaml.cs), loaded.
+        /// </summary>
+        private static WarehouseReceiptMatchingViewModel Screen()
+        {
+            var screen = new WarehouseReceiptMatchingViewModel();
+            int previous = 0;
+            screen.ReceiptResultCollection.ItemPropertyChanged += (sender, e) =>
+            {
+                var results = (FullyObservableCollection<WarehouseReceiptResult>)sender;
+                if (e.PropertyName != "WorkWithThisReceipt")
+                    return;
+                if (results.Count(x => x.WorkWithThisReceipt) != previous)
+                    MatchWarehouseReceipt.ManageCollections(ref screen.WarehouseReceiptResultCollection, ref screen.WarehouseReceiptWorkingCollection, screen.Enabled);
+                previous = results.Count(x => x.WorkWithThisReceipt);
+            };
+            screen.LoadedCommand_Execute();
+            return screen;
+        }
+
+        private static string Rows(WarehouseReceiptMatchingViewModel screen) =>
+            string.Join(" | ", screen.ReceiptWorkingCollection.Select(r => $"{r.WareHouseReceiptID} {r.ItemCodeWithSupplier} {r.InvoicedStock:0.##} {r.InvoicedPrice:0.##}"));
+
+        [Fact]
+        public void TheReceiptsOfTheInvoiceAreMatchedChosenAndTheColumnMappingSaved()
+        {
+            Open(Sheet());
+            var screen = Screen();
+
+            Assert.Equal(new[] { "GEENMATCH 0 1 False", "501 2 1 True", "502 1 0 False" },
+                screen.ReceiptResultCollection.Select(r => $"{r.ReceiptNumber} {r.FoundMatches} {r.MissingMatches} {r.WorkWithThisReceipt}"));
+            Assert.Equal("501", screen.SelectedWarehouseReceipt.ReceiptNumber);
+            // The 8 invoiced fill the rows of the article in order; the other article is not invoiced.
+            Assert.Equal("501 A-100 6 1,5 | 501 A-100 2 1,5 | 501 B-200 0 0", Rows(screen));
+            Assert.Equal("Ontvangst 501 van 03-03-2026, pakbon P-501, referentie F501", screen.GenerateWarehouseReceiptHeader("501"));
+
+            screen.ReceiptResultCollection.Single(r => r.ReceiptNumber == "502").WorkWithThisReceipt = true;
+            Assert.EndsWith("| 502 C-300 1 2", Rows(screen));
+
+            // The mapping panel shows the columns the sheet was read with; the user takes the net price.
+            Assert.Equal(new[] { "", "Artikel", "Omschrijving", "Aantal", "Prijs", "Netto" }, screen.SplitRowColumns.Select(c => c.Value));
+            Assert.Equal(("0", "2", "3"), (screen.SplitRowConfig_SupplierArticleNumber, screen.SplitRowConfig_InvoiceQuantity, screen.SplitRowConfig_InvoiceCost));
+            screen.SplitRowConfig_InvoiceCost = "4";
+            screen.SaveSplitRowConfigCommand_Execute();
+            screen.LoadExcelSheetData();
+            screen.LoadedCommand_Execute();
+
+            Assert.Equal("4", SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode("T7", "1001", "WAR", "EXL").InvoiceCost);
+            Assert.Equal("501 A-100 6 1,25 | 501 A-100 2 1,25 | 501 B-200 0 0 | 502 C-300 1 2", Rows(screen));
+        }
+
+        [Fact]
+        public void ASheetIsReadWithTheGuessedColumnsAgainInALaterSession()
+        {
+            string sheet = Sheet();
+            Open(sheet);
+            Screen();
+            Open(sheet);
+
+            Assert.Equal("501 A-100 6 1,5 | 501 A-100 2 1,5 | 501 B-200 0 0", Rows(Screen()));
+        }
+
+        [Fact]
+        public void WithoutInvoiceLinesNoReceiptIsChosenAndEveryRowCountsAsInvoicedAsReceived()
+        {
+            Open(null);
+            var screen = Screen();
+
+            Assert.Equal("GEENMATCH", screen.SelectedWarehouseReceipt.ReceiptNumber);
+            Assert.Empty(screen.ReceiptWorkingCollection);
+            Assert.Equal("Geen ontvangst", screen.GenerateWarehouseReceiptHeader("GEENMATCH"));
+
+            screen.ReceiptResultCollection.Single(r => r.ReceiptNumber == "502").WorkWithThisReceipt = true;
+            Assert.Equal("502 C-300 1 1", Rows(screen));
+
+            // An administration where the user enters the quantities leaves them empty.
+            KingConfigSingleton.Instance.WarehouseEnterQuantities = true;
+            Open(null);
+            screen = Screen();
+            screen.ReceiptResultCollection.Single(r => r.ReceiptNumber == "502").WorkWithThisReceipt = true;
+            Assert.Equal("502 C-300 0 0", Rows(screen));
+        }
+
+        [Fact]
+        public void ReceiptsBookedWithTheInvoiceAreChosenAndOnlyShownWhenTheInvoiceIsApproved()
+        {
+            long invoiceID = new Invoice().SaveInvoice(Common.InvoiceModelTests.Imported(new KingConfig().CreateAdminConfiguration(0, "T7").ID));
+            ProcessedWarehouseReceipt.SaveProcessedWarehouseReceipt(new ProcessedWarehouseReceipt { ScannedInvoiceID = invoiceID, ReceiptNumber = "502", ArticleNumber = "KC-300", RowNumber = "001", InvoiceStock = 1m, InvoicePrice = 2m });
+            Open(Sheet(), invoiceID);
+
+            Assert.Equal(new[] { "502" }, Screen().ReceiptResultCollection.Where(r => r.WorkWithThisReceipt).Select(r => r.ReceiptNumber));
+
+            // Approving shows the receipts that the invoice screen loaded (those booked with it)
+            // and cannot change the choice.
+            ProcessType.Instance.ImportProcessType = ImportProcessType.ApproveInvoice;
+            ProcessWarehouseReceipt.Instance.WarehouseReceipts.RemoveAll(r => r.WareHouseReceiptID != "502");
+            var screen = Screen();
+            Assert.False(screen.Enabled);
+            screen.ReceiptResultCollection.Single().WorkWithThisReceipt = false;
+            Assert.Equal("502 C-300 1 2", Rows(screen));
+        }
+    }
+}
