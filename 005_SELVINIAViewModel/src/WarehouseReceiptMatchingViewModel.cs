@@ -28,7 +28,8 @@ namespace SELVINIA.ViewModel
         public FullyObservableCollection<WarehouseReceiptResult> WarehouseReceiptResultCollection = new FullyObservableCollection<WarehouseReceiptResult>();
         public FullyObservableCollection<WarehouseReceipt> WarehouseReceiptWorkingCollection = new FullyObservableCollection<WarehouseReceipt>();
 
-        // Null until the Excel sheet is read; the UBL invoice's lines take precedence over it.
+        // Null until the Excel sheet is read; its lines take precedence over the UBL invoice's, as
+        // the matching takes the invoiced quantities from an Excel sheet only.
         private List<InvoiceItemLine> excelLines;
         private ICommand _LoadedCommand;
         private ICommand _SaveSplitRowConfigCommand;
@@ -140,10 +141,16 @@ namespace SELVINIA.ViewModel
         }
 
         /// <summary>
-        /// Builds one result per receipt from ProcessWarehouseReceipt.WarehouseReceipts, matches its
-        /// rows with the invoice lines and chooses the receipts to work with: those chosen before in
-        /// this screen, else those booked with this invoice, else the one with most rows found on the
-        /// invoice (fewest missing on a tie), else GEENMATCH.
+        /// The program's matching of the invoice (its PDF and item lines) with its creditor's receipts:
+        /// one result per receipt, the best one chosen (MatchWarehouseReceipt.FindBestMatchingWarehouseReceipt,
+        /// handed in by the program when it opens the matching screen).
+        /// </summary>
+        public static Func<string, List<WarehouseReceipt>, List<InvoiceItemLine>, List<WarehouseReceiptResult>> FindBestMatchingWarehouseReceipt;
+
+        /// <summary>
+        /// Matches the receipts in ProcessWarehouseReceipt with the invoice's UBL or Excel lines and
+        /// works with the receipts chosen before in this screen, else those booked with this invoice,
+        /// else the one the matching chose.
         /// </summary>
         public void LoadedCommand_Execute()
         {
@@ -152,7 +159,7 @@ namespace SELVINIA.ViewModel
                 LoadExcelSheetData();
             }
             var lines = excelLines;
-            if (!string.IsNullOrWhiteSpace(ProcessWarehouseReceipt.Instance.UBLLocation))
+            if (!string.IsNullOrWhiteSpace(ProcessWarehouseReceipt.Instance.UBLLocation) && string.IsNullOrWhiteSpace(ProcessWarehouseReceipt.Instance.ExcelLocation))
             {
                 try
                 {
@@ -171,89 +178,21 @@ namespace SELVINIA.ViewModel
             }
 
             WarehouseReceiptResultCollection.Clear();
-            foreach (var receipt in (ProcessWarehouseReceipt.Instance.WarehouseReceipts ?? new List<WarehouseReceipt>()).GroupBy(x => x.WareHouseReceiptID))
+            foreach (var result in FindBestMatchingWarehouseReceipt(ProcessWarehouseReceipt.Instance.PDFLocation, ProcessWarehouseReceipt.Instance.WarehouseReceipts ?? new List<WarehouseReceipt>(), lines ?? new List<InvoiceItemLine>()))
             {
-                var rows = receipt.ToList();
-                MatchRowsWithInvoiceLines(rows, lines);
-                var first = rows.First();
-                WarehouseReceiptResultCollection.Add(new WarehouseReceiptResult
+                var first = result.WarehouseReceipt.FirstOrDefault();
+                result.ReceiptType = first?.WareHouseReceiptType;
+                result.OrderNumber = first?.OrderNumber.ToString();
+                result.OrderReference = first?.OrderReference;
+                result.CurrencyCode = first?.CurrencyCode;
+                if (chosen.Any())
                 {
-                    ReceiptNumber = receipt.Key,
-                    ReceiptType = first.WareHouseReceiptType,
-                    Created = first.ReceivedDate,
-                    ExternalWarehouseReceiptNumber = first.DeliveryNoteNumber,
-                    InvoiceReferenceNumber = first.InvoiceReferenceNumber,
-                    OrderNumber = first.OrderNumber.ToString(),
-                    OrderReference = first.OrderReference,
-                    WarehouseReceipt = rows,
-                    TotalRows = rows.Count,
-                    FoundMatches = rows.Count(x => x.FoundOnInvoice),
-                    MissingMatches = rows.Count(x => !x.FoundOnInvoice),
-                    StillToProcess = first.StillToProcess,
-                    AlreadyBooked = first.AlreadyBooked,
-                    CurrencyCode = first.CurrencyCode
-                });
-            }
-
-            var choice = WarehouseReceiptResultCollection.Where(x => chosen.Contains(x.ReceiptNumber)).ToList();
-            if (!choice.Any())
-            {
-                choice.Add(WarehouseReceiptResultCollection.Where(x => x.FoundMatches > 0).OrderByDescending(x => x.FoundMatches).ThenBy(x => x.MissingMatches).FirstOrDefault()
-                           ?? WarehouseReceiptResultCollection.FirstOrDefault(x => x.ReceiptNumber == "GEENMATCH"));
-            }
-            foreach (var result in choice.Where(x => x != null))
-            {
-                result.WorkWithThisReceipt = true;
+                    result.WorkWithThisReceipt = chosen.Contains(result.ReceiptNumber);
+                }
+                WarehouseReceiptResultCollection.Add(result);
             }
             MatchWarehouseReceipt.ManageCollections(ref WarehouseReceiptResultCollection, ref WarehouseReceiptWorkingCollection, Enabled);
             SelectedWarehouseReceipt = WarehouseReceiptResultCollection.FirstOrDefault(x => x.WorkWithThisReceipt);
-        }
-
-        /// <summary>
-        /// Without invoice lines each row is taken as invoiced as received, at its buying price,
-        /// unless the administration has the user enter the quantities. With lines, a row is found
-        /// when its supplier's article code equals the line's seller code or its own article code
-        /// the buyer's code; the invoiced quantity of all lines with those codes fills the found rows
-        /// in order, each up to what it received, at the line's price. For example rows of 6 and 4
-        /// against 8 invoiced get 6 and 2.
-        /// </summary>
-        private static void MatchRowsWithInvoiceLines(List<WarehouseReceipt> rows, List<InvoiceItemLine> lines)
-        {
-            foreach (var row in rows)
-            {
-                row.FoundOnInvoice = false;
-                if (lines == null || !lines.Any())
-                {
-                    if (KingConfigSingleton.Instance.WarehouseEnterQuantities != true)
-                    {
-                        row.InvoicedStock = row.ReceivedStock;
-                        row.InvoicedPrice = row.BuyingPrice;
-                    }
-                }
-                else
-                {
-                    row.InvoicedStock = 0;
-                    row.InvoicedPrice = 0;
-                }
-            }
-            foreach (var line in lines ?? new List<InvoiceItemLine>())
-            {
-                Func<WarehouseReceipt, bool> sameArticle = x =>
-                    (!string.IsNullOrWhiteSpace(line.SellersItemIdentification) &&
-                     (x.ItemCodeWithSupplier == line.SellersItemIdentification || x.SupplierInformation?.ItemCodeAtSupplier == line.SellersItemIdentification)) ||
-                    (!string.IsNullOrWhiteSpace(line.BuyersItemIdentification) && x.ItemCode == line.BuyersItemIdentification);
-                var found = rows.Where(x => !x.FoundOnInvoice).Where(sameArticle).ToList();
-                var quantity = lines.Where(l => (!string.IsNullOrWhiteSpace(l.SellersItemIdentification) && l.SellersItemIdentification == line.SellersItemIdentification) ||
-                                                (!string.IsNullOrWhiteSpace(l.BuyersItemIdentification) && l.BuyersItemIdentification == line.BuyersItemIdentification))
-                                    .Sum(l => l.InvoicedQuantity);
-                foreach (var row in found)
-                {
-                    row.FoundOnInvoice = true;
-                    row.InvoicedStock = Math.Min(quantity, row.ReceivedStock);
-                    row.InvoicedPrice = line.PriceAmount;
-                    quantity -= row.InvoicedStock;
-                }
-            }
         }
 
         /// <summary>

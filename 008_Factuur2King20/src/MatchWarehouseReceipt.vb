@@ -180,8 +180,8 @@ Public Class MatchWarehouseReceipt
                 ' UBLLocation is always set at this point, so only ExcelLocation decides this.
                 ' Without it, invoicedstock equals foundstock and the stock difference is 0.
                 If Not String.IsNullOrWhiteSpace(Singletons.ProcessWarehouseReceipt.Instance.UBLLocation) AndAlso Not String.IsNullOrWhiteSpace(Singletons.ProcessWarehouseReceipt.Instance.ExcelLocation) Then
-                    invoicedstock = invoicelines.Where(Function(x) x.SellersItemIdentification = sellersitemidentification Or
-                                                                        x.BuyersItemIdentification = buyersitemidentification).Sum(Function(x) x.InvoicedQuantity)
+                    invoicedstock = invoicelines.Where(Function(x) (Not String.IsNullOrWhiteSpace(x.SellersItemIdentification) AndAlso x.SellersItemIdentification = sellersitemidentification) Or
+                                                                        (Not String.IsNullOrWhiteSpace(x.BuyersItemIdentification) AndAlso x.BuyersItemIdentification = buyersitemidentification)).Sum(Function(x) x.InvoicedQuantity)
                 Else
                     invoicedstock = foundstock
                 End If

@@ -48,13 +48,13 @@ namespace SELVINIA.Tests.ViewModel
         /// <summary>
         /// What the invoice screen does before it opens the matching screen (CheckInvoiceViewModel20b).
         /// </summary>
-        private static void Open(string excel, long invoiceID = 0)
+        private static void Open(string ubl, string excel, long invoiceID = 0)
         {
             var ledgers = KingDatabase.GetBuyingLedgers(KingTestDatabase.ConnectionString);
             ProcessWarehouseReceipt.Instance.WarehouseReceipts = new KingDatabase().GetWareHouseReceipts("1001", "1600", ledgers, KingTestDatabase.ConnectionString, new List<string>());
             ProcessWarehouseReceipt.Instance.ScannedInvoiceID = invoiceID;
             ProcessWarehouseReceipt.Instance.CreditorNumber = "1001";
-            ProcessWarehouseReceipt.Instance.UBLLocation = null;
+            ProcessWarehouseReceipt.Instance.UBLLocation = ubl;
             ProcessWarehouseReceipt.Instance.ExcelLocation = excel;
             ProcessWarehouseReceipt.Instance.InvoiceCostBookingDate = DateTime.MinValue;
             ProcessWarehouseReceipt.Instance.PriceDecimals = 2;
@@ -65,6 +65,8 @@ namespace SELVINIA.Tests.ViewModel
         /// </summary>
         private static WarehouseReceiptMatchingViewModel Screen()
         {
+            // As the program's matching screen (CreateNewMatchingScreen) hands it in.
+            WarehouseReceiptMatchingViewModel.FindBestMatchingWarehouseReceipt = Factuur2King20.MatchWarehouseReceipt.FindBestMatchingWarehouseReceipt;
             var screen = new WarehouseReceiptMatchingViewModel();
             int previous = 0;
             screen.ReceiptResultCollection.ItemPropertyChanged += (sender, e) =>
@@ -86,18 +88,20 @@ namespace SELVINIA.Tests.ViewModel
         [Fact]
         public void TheReceiptsOfTheInvoiceAreMatchedChosenAndTheColumnMappingSaved()
         {
-            Open(Sheet());
+            Open(Ubl(""), Sheet());
             var screen = Screen();
 
-            Assert.Equal(new[] { "GEENMATCH 0 1 False", "501 2 1 True", "502 1 0 False" },
+            // A match found, the GEENMATCH receipt is dropped.
+            Assert.Equal(new[] { "501 2 2 True", "502 1 1 False" },
                 screen.ReceiptResultCollection.Select(r => $"{r.ReceiptNumber} {r.FoundMatches} {r.MissingMatches} {r.WorkWithThisReceipt}"));
             Assert.Equal("501", screen.SelectedWarehouseReceipt.ReceiptNumber);
-            // The 8 invoiced fill the rows of the article in order; the other article is not invoiced.
-            Assert.Equal("501 A-100 6 1,5 | 501 A-100 2 1,5 | 501 B-200 0 0", Rows(screen));
+            // The 8 invoiced fill the rows of the article in order; the other article is not invoiced;
+            // the invoice's article that is not on the receipt is added to it.
+            Assert.Equal("501 A-100 6 1,5 | 501 A-100 2 1,5 | 501 B-200 0 0 |  C-300 1 2", Rows(screen));
             Assert.Equal("Ontvangst 501 van 03-03-2026, pakbon P-501, referentie F501", screen.GenerateWarehouseReceiptHeader("501"));
 
             screen.ReceiptResultCollection.Single(r => r.ReceiptNumber == "502").WorkWithThisReceipt = true;
-            Assert.EndsWith("| 502 C-300 1 2", Rows(screen));
+            Assert.EndsWith("| 502 C-300 1 2 |  A-100 8 1,5", Rows(screen));
 
             // The mapping panel shows the columns the sheet was read with; the user takes the net price.
             Assert.Equal(new[] { "", "Artikel", "Omschrijving", "Aantal", "Prijs", "Netto" }, screen.SplitRowColumns.Select(c => c.Value));
@@ -108,24 +112,24 @@ namespace SELVINIA.Tests.ViewModel
             screen.LoadedCommand_Execute();
 
             Assert.Equal("4", SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode("T7", "1001", "WAR", "EXL").InvoiceCost);
-            Assert.Equal("501 A-100 6 1,25 | 501 A-100 2 1,25 | 501 B-200 0 0 | 502 C-300 1 2", Rows(screen));
+            Assert.Equal("501 A-100 6 1,25 | 501 A-100 2 1,25 | 501 B-200 0 0 |  C-300 1 2 | 502 C-300 1 2 |  A-100 8 1,25", Rows(screen));
         }
 
         [Fact]
         public void ASheetIsReadWithTheGuessedColumnsAgainInALaterSession()
         {
             string sheet = Sheet();
-            Open(sheet);
+            Open(Ubl(""), sheet);
             Screen();
-            Open(sheet);
+            Open(Ubl(""), sheet);
 
-            Assert.Equal("501 A-100 6 1,5 | 501 A-100 2 1,5 | 501 B-200 0 0", Rows(Screen()));
+            Assert.Equal("501 A-100 6 1,5 | 501 A-100 2 1,5 | 501 B-200 0 0 |  C-300 1 2", Rows(Screen()));
         }
 
         [Fact]
         public void WithoutInvoiceLinesNoReceiptIsChosenAndEveryRowCountsAsInvoicedAsReceived()
         {
-            Open(null);
+            Open(null, null);
             var screen = Screen();
 
             Assert.Equal("GEENMATCH", screen.SelectedWarehouseReceipt.ReceiptNumber);
@@ -137,7 +141,7 @@ namespace SELVINIA.Tests.ViewModel
 
             // An administration where the user enters the quantities leaves them empty.
             KingConfigSingleton.Instance.WarehouseEnterQuantities = true;
-            Open(null);
+            Open(null, null);
             screen = Screen();
             screen.ReceiptResultCollection.Single(r => r.ReceiptNumber == "502").WorkWithThisReceipt = true;
             Assert.Equal("502 C-300 0 0", Rows(screen));
@@ -148,7 +152,7 @@ namespace SELVINIA.Tests.ViewModel
         {
             long invoiceID = new Invoice().SaveInvoice(Common.InvoiceModelTests.Imported(new KingConfig().CreateAdminConfiguration(0, "T7").ID));
             ProcessedWarehouseReceipt.SaveProcessedWarehouseReceipt(new ProcessedWarehouseReceipt { ScannedInvoiceID = invoiceID, ReceiptNumber = "502", ArticleNumber = "KC-300", RowNumber = "001", InvoiceStock = 1m, InvoicePrice = 2m });
-            Open(Sheet(), invoiceID);
+            Open(Ubl(""), Sheet(), invoiceID);
 
             Assert.Equal(new[] { "502" }, Screen().ReceiptResultCollection.Where(r => r.WorkWithThisReceipt).Select(r => r.ReceiptNumber));
 
@@ -159,7 +163,7 @@ namespace SELVINIA.Tests.ViewModel
             var screen = Screen();
             Assert.False(screen.Enabled);
             screen.ReceiptResultCollection.Single().WorkWithThisReceipt = false;
-            Assert.Equal("502 C-300 1 2", Rows(screen));
+            Assert.Equal("502 C-300 1 2 |  A-100 8 1,5", Rows(screen));
         }
     }
 }

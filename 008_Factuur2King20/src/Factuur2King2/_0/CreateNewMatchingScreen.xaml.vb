@@ -11,6 +11,7 @@ Public Class CreateNewMatchingScreen
 
     Sub New()
         InitializeComponent()
+        WarehouseReceiptMatchingViewModel.FindBestMatchingWarehouseReceipt = AddressOf MatchWarehouseReceipt.FindBestMatchingWarehouseReceipt
         Me.Title = SELVINIAVersion.Instance.SELVINIAName & " - Ontvangsten/leveringen matchen aan factuur"
         ReceiptMatchingColumn.Content = New SELVINIA.Views.WarehouseReceiptMatching
 
