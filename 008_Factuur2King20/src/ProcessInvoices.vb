@@ -352,7 +352,7 @@ Public Class ProcessInvoices
                 ElseIf CurrentProcess = ImportProcessType.ImportSalesInvoice Then
                     Return String.Format($"De opslaglocatie {kingconfiguration.LocatiePDFScanBestandenVerkoopfacturen}{vbCrLf}kan niet worden gevonden of is niet bereikbaar.")
                 ElseIf CurrentProcess = ImportProcessType.ValidateZENNEDEXInvoice Then
-                    Return String.Format($"De opslaglocatie {kingconfiguration.CustomDev_PDFLocation1}{vbCrLf}kan niet worden gevonden of is niet bereikbaar.")
+                    Return String.Format($"De opslaglocatie {kingconfiguration.CustomDev_XMLLocation1}{vbCrLf}kan niet worden gevonden of is niet bereikbaar.")
                 ElseIf CurrentProcess = ImportProcessType.ImportUBLInvoice Then
                     Return String.Format($"De opslaglocatie {kingconfiguration.UBLInvoiceLocation}{vbCrLf}kan niet worden gevonden of is niet bereikbaar.")
                 ElseIf CurrentProcess = ImportProcessType.ImportUBLSalesInvoice Then
