@@ -146,7 +146,7 @@ Public Class LoadInvoices
                         ' Copies the first non-blank CustomDev found in the shared collection; if
                         ' none is found or an exception is thrown, the selected configuration
                         ' keeps its own value.
-                        Dim kingConfigsQuery = From x In KingConfigCollection
+                        Dim kingConfigsQuery = From x In ExportToKingConfig.Instance.KingConfigCollection
                                                 Where Not String.IsNullOrWhiteSpace(x.CustomDev)
 
                         For Each kingConfig In kingConfigsQuery.Distinct.ToList

@@ -59,7 +59,7 @@ Public Class ProcessInvoices
                 ' With a temp location set, the file goes under it, followed by invoiceslocation
                 ' with its drive or share root removed, then "\processing". Only spaces are
                 ' replaced in the name on this branch.
-                newlocation = $"{tempinvoicelocation.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)}{invoiceslocation.Replace(Path.GetPathRoot(Invoice), "")}\processing\{newfilename.Replace(" ", "_")}".Replace("\\processing", "\processing")
+                newlocation = $"{tempinvoicelocation.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)}{invoiceslocation.Replace(Path.GetPathRoot(Invoice).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar), "")}\processing\{newfilename.Replace(" ", "_")}".Replace("\\processing", "\processing")
                 Directory.CreateDirectory(Path.GetDirectoryName(newlocation))
             End If
 
@@ -759,7 +759,7 @@ Public Class ProcessInvoices
                     ProcessedInvoice.UserIsEditing = True
                     ProcessedInvoice.InvoiceDate = tempprocessedinvoice.InvoiceDate
                     If tempprocessedinvoice.InvoiceCostBookingDate <> Nothing Then ProcessedInvoice.InvoiceCostBookingDate = tempprocessedinvoice.InvoiceCostBookingDate
-                    If tempprocessedinvoice.InvoiceBookingDate <> Nothing Then ProcessedInvoice.InvoiceCostBookingDate = tempprocessedinvoice.InvoiceBookingDate
+                    If tempprocessedinvoice.InvoiceBookingDate <> Nothing Then ProcessedInvoice.InvoiceBookingDate = tempprocessedinvoice.InvoiceBookingDate
                     If tempprocessedinvoice.InvoiceDueDate <> Nothing Then ProcessedInvoice.InvoiceDueDate = tempprocessedinvoice.InvoiceDueDate
                     ProcessedInvoice.UserIsEditing = False
                     ProcessedInvoice.InvoiceTotal = tempprocessedinvoice.InvoiceTotal
