@@ -1144,47 +1144,8 @@ namespace SELVINIA.DAL
             {
                 try
                 {
-                    query = (from x in m_DataContext.GetTable<SQL.ApproveInvoice>()
-                             join approver in m_DataContext.GetTable<SQL.Approver>()
-                             on x.ApproverID equals approver.ID
-                             where x.InvoiceID == InvoiceID
-                             && (!HideDeleteUsers || m_DataContext.GetTable<SQL.User>().Any(user => user.ID == approver.UserID))
-                             orderby x.ID
-                             select new WorkflowApproveInvoiceDAL
-                             {
-                                 ID = x.ID,
-                                 KingConfigID = approver.KingConfigID,
-                                 AddedDate = x.AddedDate,
-                                 ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
-                                 ApproveBeforeDate = x.ApproveBeforeDate,
-                                 ApproverID = x.ApproverID,
-                                 ApproverName = approver.Name,
-                                 ApproverEmail = approver.Email,
-                                 ApproverGUID = approver.ApproverGUID,
-                                 Comments = x.Comments,
-                                 InvoiceID = x.InvoiceID,
-                                 LastUpdated = x.LastUpdated,
-                                 ApproveInvoiceGUID = x.ApproveInvoiceGUID,
-                                 PortalApprovalGUID = x.PortalApprovalGUID,
-                                 ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
-                                 DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
-                                 MatchingRules = x.MatchingRules.GetValueOrDefault(),
-                                 MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
-                                 InvoicePortalAddedDate = x.InvoicePortalAddedDate,
-                                 InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
-                                 SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
-                                 SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
-                                 ApproverGroup = Convert.ToInt32(x.ApproverGroup),
-                                 ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
-                                 Archived = x.Archived.GetValueOrDefault(false),
-                                 LockForwarding = x.LockForwarding.GetValueOrDefault(false),
-                                 SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
-                                 CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
-                                 CreatedByApproverComment = x.CreatedByApproverComment,
-                                 ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
-                                 ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
-                                 TemporaryPDFLocation = x.TemporaryPDFLocation
-                             }).ToList();
+                    query = GetApproveInvoicesWithApprover(m_DataContext.GetTable<SQL.ApproveInvoice>().Where(x => x.InvoiceID == InvoiceID),
+                                                           m_DataContext.GetTable<SQL.Approver>().Where(approver => !HideDeleteUsers || m_DataContext.GetTable<SQL.User>().Any(user => user.ID == approver.UserID)));
                 }
                 catch { throw; }
             }
@@ -1212,47 +1173,8 @@ namespace SELVINIA.DAL
             {
                 try
                 {
-                    query = (from x in m_DataContext.GetTable<SQL.ApproveInvoice>()
-                             join approver in m_DataContext.GetTable<SQL.Approver>()
-                             on x.ApproverID equals approver.ID
-                             where x.ApproveInvoiceGUID == ApproveInvoiceGUID
-                             && approver.ApproverGUID == AzureAccountName
-                             orderby x.ID
-                             select new WorkflowApproveInvoiceDAL
-                             {
-                                 ID = x.ID,
-                                 KingConfigID = approver.KingConfigID,
-                                 AddedDate = x.AddedDate,
-                                 ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
-                                 ApproveBeforeDate = x.ApproveBeforeDate,
-                                 ApproverID = x.ApproverID,
-                                 ApproverName = approver.Name,
-                                 ApproverEmail = approver.Email,
-                                 ApproverGUID = approver.ApproverGUID,
-                                 Comments = x.Comments,
-                                 InvoiceID = x.InvoiceID,
-                                 LastUpdated = x.LastUpdated,
-                                 ApproveInvoiceGUID = x.ApproveInvoiceGUID,
-                                 PortalApprovalGUID = x.PortalApprovalGUID,
-                                 ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
-                                 DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
-                                 MatchingRules = x.MatchingRules.GetValueOrDefault(),
-                                 MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
-                                 InvoicePortalAddedDate = x.InvoicePortalAddedDate,
-                                 InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
-                                 SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
-                                 SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
-                                 ApproverGroup = Convert.ToInt32(x.ApproverGroup),
-                                 ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
-                                 Archived = x.Archived.GetValueOrDefault(false),
-                                 LockForwarding = x.LockForwarding.GetValueOrDefault(false),
-                                 SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
-                                 CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
-                                 CreatedByApproverComment = x.CreatedByApproverComment,
-                                 ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
-                                 ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
-                                 TemporaryPDFLocation = x.TemporaryPDFLocation
-                             }).ToList();
+                    query = GetApproveInvoicesWithApprover(m_DataContext.GetTable<SQL.ApproveInvoice>().Where(x => x.ApproveInvoiceGUID == ApproveInvoiceGUID),
+                                                           m_DataContext.GetTable<SQL.Approver>().Where(approver => approver.ApproverGUID == AzureAccountName));
                 }
                 catch { throw; }
             }
@@ -1533,6 +1455,52 @@ namespace SELVINIA.DAL
             }
 
             return queryapproveinvoices;
+        }
+
+        /// <summary>
+        /// The rows with their approver's administration, name, email and GUID, oldest first.
+        /// </summary>
+        private static List<WorkflowApproveInvoiceDAL> GetApproveInvoicesWithApprover(IQueryable<SQL.ApproveInvoice> approveinvoices, IQueryable<SQL.Approver> approvers)
+        {
+            return (from x in approveinvoices
+                    join approver in approvers
+                    on x.ApproverID equals approver.ID
+                    orderby x.ID
+                    select new WorkflowApproveInvoiceDAL
+                    {
+                        ID = x.ID,
+                        KingConfigID = approver.KingConfigID,
+                        AddedDate = x.AddedDate,
+                        ApprovalStatus = (Enums.Enums.ApproveInvoiceStatus)x.ApprovalStatus,
+                        ApproveBeforeDate = x.ApproveBeforeDate,
+                        ApproverID = x.ApproverID,
+                        ApproverName = approver.Name,
+                        ApproverEmail = approver.Email,
+                        ApproverGUID = approver.ApproverGUID,
+                        Comments = x.Comments,
+                        InvoiceID = x.InvoiceID,
+                        LastUpdated = x.LastUpdated,
+                        ApproveInvoiceGUID = x.ApproveInvoiceGUID,
+                        PortalApprovalGUID = x.PortalApprovalGUID,
+                        ApproveOrder = x.ApproveOrder.GetValueOrDefault(),
+                        DoNotBlockInvoice = x.DoNotBlockInvoice.GetValueOrDefault(),
+                        MatchingRules = x.MatchingRules.GetValueOrDefault(),
+                        MinimumApprovers = x.MinimumApprovers.GetValueOrDefault(),
+                        InvoicePortalAddedDate = x.InvoicePortalAddedDate,
+                        InvoicePortalLastUpdated = x.InvoicePortalLastUpdated,
+                        SentDeletedToPortal = x.SentDeletedToPortal.GetValueOrDefault(false),
+                        SentFinishedToPortal = x.SentFinishedToPortal.GetValueOrDefault(false),
+                        ApproverGroup = Convert.ToInt32(x.ApproverGroup),
+                        ApproverGroupOrder = x.ApproverGroupOrder.GetValueOrDefault(0),
+                        Archived = x.Archived.GetValueOrDefault(false),
+                        LockForwarding = x.LockForwarding.GetValueOrDefault(false),
+                        SyncToPortal = x.SyncToPortal.GetValueOrDefault(false),
+                        CreatedByApproverID = x.CreateByApproverID.GetValueOrDefault(0),
+                        CreatedByApproverComment = x.CreatedByApproverComment,
+                        ApproverCommentForNextApprover = x.ApproverCommentForNextApprover,
+                        ForwardToApproverID = x.ForwardToApproverID.GetValueOrDefault(0),
+                        TemporaryPDFLocation = x.TemporaryPDFLocation
+                    }).ToList();
         }
 
         /// <summary>
