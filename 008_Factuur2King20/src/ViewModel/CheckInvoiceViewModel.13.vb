@@ -107,6 +107,9 @@ Partial Public Class CheckInvoiceViewModel
                     If Logging.IsLoggingEnabled() Then
                         _logger.Info("     Check for keywords that have been set up")
                     End If
+                    ' The keyword rows are saved for the opened invoice and the creditor's remembered rows read under its administration.
+                    processedinvoice.ID = DirectCast(InvoiceCollectionView.View.CurrentItem, Model.Invoice).ID
+                    processedinvoice.KingConfigID = DirectCast(InvoiceCollectionView.View.CurrentItem, Model.Invoice).KingConfigID
                     If processtype = ImportProcessType.ImportInvoice OrElse processtype = ImportProcessType.ImportUBLInvoice OrElse processtype = ImportProcessType.EditWorkflowInvoice Then ' Check Corrections
                         CheckKeywordsForCorrections(processedinvoice, KingAdministratieCode, False, "CRED")
                     ElseIf processtype = ImportProcessType.ImportSalesInvoice OrElse processtype = ImportProcessType.ImportUBLSalesInvoice Then

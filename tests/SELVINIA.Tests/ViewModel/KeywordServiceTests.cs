@@ -103,6 +103,32 @@ namespace SELVINIA.Tests.ViewModel
         }
 
         [Fact]
+        public void ANewInvoiceGetsTheRowsOfTwoKeywordsAndItsCreditorsRememberedRowSavedWithIt()
+        {
+            Save("INV", "BEVAT", "huur", k => { k.GenerateSplitRow = true; k.SetLedger = true; k.LedgerNumber = "4100"; k.SetVATCode = true; k.KingVATCode = "2"; });
+            Save("INV", "EXACT", "schoonmaak", k => { k.GenerateSplitRow = true; k.SetLedger = true; k.LedgerNumber = "4200"; k.SetVATCode = true; k.KingVATCode = "1"; });
+            var opened = new Invoice().GetInvoiceByID(invoiceID);
+            var earlier = Common.InvoiceModelTests.Imported(opened.KingConfigID.Value);
+            earlier.CreditorNumber = "1001";
+            long earlierID = new Invoice().SaveInvoice(earlier);
+            new SplitInvoiceRow().UpdateOrCreateSplitInvoice(new SplitInvoiceRow { DoNotPerformKingChecks = true, ScannedInvoiceID = earlierID, LineType = "FAC", LineLedgerNumber = "4900", LineKingVATCode = "1", RememberForThisCreditor = true, RowDescription = "" }, false, 0);
+
+            // The analysed invoice as the check screen hands it to the service (ProcessNewInvoice):
+            // with the opened invoice's ID and administration; a new invoice has no rows yet.
+            var analysed = NewInvoice();
+            analysed.KingConfigID = opened.KingConfigID;
+            var lines = new[] { "Huur maart", "Schoonmaak kantoor" };
+            ISplashScreenService splash = screen;
+            service.CheckKeywordsForCorrections(ref analysed, ref lines, ref rows, false, "T7", "CRED", ref splash, new FullyObservableCollection<Ledger>());
+            // Saved as SaveChanges saves them.
+            foreach (var row in rows)
+                new SplitInvoiceRow().UpdateOrCreateSplitInvoice(row, false, 0);
+
+            Assert.Equal(new[] { "4900 1", "4100 2", "4200 1" },
+                new SplitInvoiceRow().GetSplitInvoicesByInvoiceID(invoiceID, false, false, true).Select(r => $"{r.LineLedgerNumber} {r.LineKingVATCode}"));
+        }
+
+        [Fact]
         public void ASplitRowKeywordAddsItsRowOnce()
         {
             Save("INV", "BEVAT", "servicekosten", k => { k.GenerateSplitRow = true; k.LedgerNumber = "4100"; k.SetVATCode = true; k.KingVATCode = "2"; });
