@@ -268,6 +268,53 @@ namespace SELVINIA.ViewModel
         }
 
         /// <summary>
+        /// Hands the match back to the invoice screen as its matching window closes
+        /// (CreateNewMatchingScreen), which books it (ProcessWarehouseReceiptMatch): from the
+        /// working rows of the chosen receipts one MAGFAC row of the invoiced total with its VAT;
+        /// per receipt a MAGTUS row of the invoiced quantities at the received buying price on the
+        /// purchases interim account, named and referenced as the receipt, as King finds the
+        /// receipt's bookings; per revenue group a MAGGRP row of the price difference on its
+        /// price-difference account. The rows are stored as processed with the invoice. A screen
+        /// that may not change the match hands nothing back.
+        /// </summary>
+        public void HandBackMatch()
+        {
+            var chosen = WarehouseReceiptResultCollection.Where(x => x.WorkWithThisReceipt && x.ReceiptNumber != "GEENMATCH").Select(x => x.ReceiptNumber).ToList();
+            var rows = WarehouseReceiptWorkingCollection.Where(x => chosen.Contains(x.WareHouseReceiptID)).ToList();
+            if (!Enabled || !rows.Any())
+            {
+                return;
+            }
+            string interim = KingConfigSingleton.Instance.WarehouseReceiptSettings?.PurchasesLedgerNumber ?? "";
+            var result = WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection;
+            result.Add(new SplitInvoiceRow { LineType = "MAGFAC", LineLedgerNumber = interim, LineKingVATCode = rows[0].KingVATCode, LineTotal = rows.Sum(x => x.RowTotalInvoice), LineVATTotal = rows.Sum(x => x.RowVATTotal), LineCurrencyCode = rows[0].CurrencyCode, VATIncluded = false });
+            foreach (var receipt in rows.GroupBy(x => x.WareHouseReceiptID))
+            {
+                result.Add(BookingRow("MAGTUS", interim, receipt.Sum(x => x.RowTotalStock), GenerateWarehouseReceiptHeader(receipt.Key), receipt.First()));
+                foreach (var group in receipt.GroupBy(x => x.BuyingledgerNumber).Where(g => g.Sum(x => x.RowTotalInvoice - x.RowTotalStock) != 0))
+                {
+                    result.Add(BookingRow("MAGGRP", group.Key, group.Sum(x => x.RowTotalInvoice - x.RowTotalStock), "Prijsverschil", receipt.First()));
+                }
+            }
+            ProcessedWarehouseReceipt.DeleteProcessedWarehouseReceiptByScannedInvoiceID(ProcessWarehouseReceipt.Instance.ScannedInvoiceID);
+            foreach (var row in rows)
+            {
+                ProcessedWarehouseReceipt.SaveProcessedWarehouseReceipt(new ProcessedWarehouseReceipt { ScannedInvoiceID = ProcessWarehouseReceipt.Instance.ScannedInvoiceID, ReceiptNumber = row.WareHouseReceiptID, ArticleNumber = row.ItemCode, RowNumber = row.RowNumber, InvoiceStock = row.InvoicedStock, InvoicePrice = row.InvoicedPrice });
+            }
+        }
+
+        /// <summary>
+        /// A row of the receipt without VAT, as the invoice screen's own price-difference row; a
+        /// revenue group without a price-difference account gets an empty one, which the invoice
+        /// screen reports.
+        /// </summary>
+        private static SplitInvoiceRow BookingRow(string LineType, string LedgerNumber, decimal Total, string Description, WarehouseReceipt Receipt)
+        {
+            return new SplitInvoiceRow { LineType = LineType, LineLedgerNumber = LedgerNumber ?? "", LineKingVATCode = "NVT", LineVATTarriff = 0, LineTotal = Total, LineVATTotal = 0, LineCurrencyCode = Receipt.CurrencyCode,
+                                         RowDescription = Description, LineInvoiceReference = Receipt.InvoiceReferenceNumber, RowBookingDate = Receipt.ReceivedDate, VATIncluded = false };
+        }
+
+        /// <summary>
         /// The text of a receipt's group in the working grid, e.g. "Ontvangst 501 van 03-03-2026,
         /// pakbon P-77, referentie F501". A number that is no receipt here is shown as it is.
         /// </summary>

@@ -116,6 +116,32 @@ namespace SELVINIA.Tests.ViewModel
         }
 
         [Fact]
+        public void TheChosenReceiptComesBackAsTheSplitRowsTheInvoiceScreenBooksWhenTheWindowCloses()
+        {
+            // Revenue group 4 books its price differences on 8400; receipts arrive on interim account 1600.
+            KingRows.Ledger(84, "8400", "Prijsverschillen");
+            KingRows.Add("tabOpbrengstGroep", "OpbrGrpGId, OpbrGrpNummer", 4, 4);
+            KingRows.Add("tabOpbrengstGroepSoort", "GrpSoortGrpGId, GrpSoortRksGID, GrpSoortParSoort", 4, 84, 90);
+            KingConfigSingleton.Instance.WarehouseReceiptSettings = new WarehouseReceiptSetting { PurchasesLedgerNumber = "1600" };
+            long invoiceID = new Invoice().SaveInvoice(Common.InvoiceModelTests.Imported(new KingConfig().CreateAdminConfiguration(0, "T7").ID));
+            Open(Ubl(""), Sheet(), invoiceID);
+            var screen = Screen();
+            WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection.Clear();
+
+            // The window's Closing (CreateNewMatchingScreen); then the invoice screen reads the
+            // result (CheckInvoiceViewModel20b) and saves each row for the invoice (ProcessWarehouseReceiptMatch).
+            screen.HandBackMatch();
+            var booked = WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection.Select(r => { r.ScannedInvoiceID = invoiceID; return r.CreateSplitInvoiceRow(r); }).ToList();
+
+            // 501's invoiced 8 at 1,50 against its buying price 1; the sheet's C-300 is on no chosen receipt.
+            Assert.Equal(new[] { "MAGFAC 1600 12", "MAGTUS 1600 8 F501 Ontvangst 501 van 03-03-2026, pakbon P-501, referentie F501", "MAGGRP 8400 4 F501 Prijsverschil" },
+                new SplitInvoiceRow().GetSplitInvoicesByInvoiceID(invoiceID, false, false, true).Select(r => $"{r.LineType} {r.LineLedgerNumber} {r.LineTotal:0.##} {r.LineInvoiceReference} {r.RowDescription}".Trim()));
+            // The invoice screen's totals: the invoice's warehouse rows against the receipt's (WarehouseTotalsAreEqual).
+            Assert.Equal(booked.Where(r => r.LineType == "MAGFAC").Sum(r => r.LineTotal), booked.Where(r => r.LineType != "MAGFAC").Sum(r => r.LineTotal));
+            Assert.Equal(new[] { "501" }, ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(invoiceID));
+        }
+
+        [Fact]
         public void ASheetIsReadWithTheGuessedColumnsAgainInALaterSession()
         {
             string sheet = Sheet();
@@ -164,6 +190,10 @@ namespace SELVINIA.Tests.ViewModel
             Assert.False(screen.Enabled);
             screen.ReceiptResultCollection.Single().WorkWithThisReceipt = false;
             Assert.Equal("502 C-300 1 2 |  A-100 8 1,5", Rows(screen));
+            // Nor does it hand a match back.
+            WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection.Clear();
+            screen.HandBackMatch();
+            Assert.Empty(WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection);
         }
     }
 }

@@ -43,6 +43,8 @@ Public Class CreateNewMatchingScreen
     End Sub
 
     Private Sub CreateNewMatchingScreen_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+        ' The match goes back to the invoice screen, which reads it when the window has closed.
+        WarehouseReceipt_ViewModel.HandBackMatch()
         ' Any failure while storing placement is swallowed, so closing is never blocked.
         Try
             My.Settings.MatchingScreenPlacement = Me.GetPlacement()
