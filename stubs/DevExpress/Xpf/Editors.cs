@@ -248,6 +248,14 @@ namespace DevExpress.Xpf.Editors
             set { SetValue(IsCheckedProperty, value); }
         }
 
+        public static readonly DependencyProperty CommandProperty = DependencyProperty.Register(nameof(Command), typeof(ICommand), typeof(CheckEdit));
+
+        public ICommand Command
+        {
+            get { return (ICommand)GetValue(CommandProperty); }
+            set { SetValue(CommandProperty, value); }
+        }
+
         public object Content { get; set; }
         public bool IsThreeState { get; set; }
 
