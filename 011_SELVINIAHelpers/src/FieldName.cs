@@ -49,8 +49,8 @@ namespace SELVINIA.Helpers
                 new Field { FieldID = "LineLedgerNumber", NameForUser = "Tegenrekening" },
                 new Field { FieldID = "LineDepartment", NameForUser = "Afdeling" },
                 new Field { FieldID = "LineWarehouseValue", NameForUser = "Magazijnwaarde" },
-                new Field { FieldID = "ProjectNumber", NameForUser = "Projectnr" },
-                new Field { FieldID = "SubProjectNumber", NameForUser = "Subprojectnr" }
+                new Field { FieldID = "ProjectCode", NameForUser = "Projectnr" },
+                new Field { FieldID = "SubProjectCode", NameForUser = "Subprojectnr" }
             }
         };
 
