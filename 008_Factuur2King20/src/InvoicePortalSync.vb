@@ -28,7 +28,27 @@ Partial Public Class InvoicePortalSync
 
     Private redirectUri As Uri = New Uri("https://client.example/") 'Blind ClientID
     Private resource As String = "https://invoiceportalwebapi.example/" 'BlindWebApiAppID
-    Private WebAPIUri As Uri = New Uri("https://invoiceportalwebapi.example/")
+    ''' <summary>
+    ''' The portal's base address. The environment variable ZALRADEX_PORTAL_URI (host[:port]) is
+    ''' read each time this runs, as the licence client reads ZALRADEX_KLS_URI.
+    ''' </summary>
+    Private ReadOnly Property WebAPIUri As Uri
+        Get
+            Return ServiceUri("ZALRADEX_PORTAL_URI", "https://invoiceportalwebapi.example/")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' https://host[:port]/ from the environment variable, or the fixed address when it is unset.
+    ''' An unusable value throws instead of falling back to the fixed address.
+    ''' </summary>
+    Public Shared Function ServiceUri(EnvironmentVariable As String, FixedUri As String) As Uri
+        Dim custom = Environment.GetEnvironmentVariable(EnvironmentVariable)
+        If String.IsNullOrWhiteSpace(custom) Then Return New Uri(FixedUri)
+        Dim customUri As Uri = Nothing
+        If Uri.TryCreate($"https://{custom}/", UriKind.Absolute, customUri) Then Return customUri
+        Throw New ArgumentException($"The value in env variable {EnvironmentVariable} is not a valid hostname")
+    End Function
     ''' <summary>
     ''' 360 seconds, which is six minutes.
     ''' </summary>

@@ -15,7 +15,7 @@ import ssl
 import subprocess
 import sys
 import tempfile
-from http.server import BaseHTTPRequestHandler, HTTPServer
+from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 
 
 class Handler(BaseHTTPRequestHandler):
@@ -52,7 +52,8 @@ class Handler(BaseHTTPRequestHandler):
         pass
 
 
-def main():
+def serve(handler):
+    # Also started this way by the other HTTPS stand-ins (stubs/InvoicePortal).
     port = int(sys.argv[1]) if len(sys.argv) > 1 else 0
     folder = tempfile.mkdtemp(prefix="licenseserver-")
     cert, key = os.path.join(folder, "cert.pem"), os.path.join(folder, "key.pem")
@@ -61,7 +62,7 @@ def main():
                     "-keyout", key, "-out", cert], check=True, capture_output=True)
     context = ssl.SSLContext(ssl.PROTOCOL_TLS_SERVER)
     context.load_cert_chain(cert, key)
-    server = HTTPServer(("127.0.0.1", port), Handler)
+    server = ThreadingHTTPServer(("127.0.0.1", port), handler)
     server.socket = context.wrap_socket(server.socket, server_side=True)
     with open(cert) as f:
         thumbprint = hashlib.sha1(ssl.PEM_cert_to_DER_cert(f.read())).hexdigest().upper()
@@ -71,4 +72,4 @@ def main():
 
 
 if __name__ == "__main__":
-    main()
+    serve(Handler)

@@ -2035,7 +2035,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
 
     Private Function GetInvoiceSharingInvoices() As Boolean
         Try
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(String.Format("https://secure.invoicesharing.com/api/sharing/auto/invoice/get/new/next/purchase/UBL?api_key={0}", SelectedConfiguration.InvoiceSharingApiKey))
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(New Uri(InvoicePortalSync.ServiceUri("ZALRADEX_INVOICESHARING_URI", "https://secure.invoicesharing.com/"), String.Format("api/sharing/auto/invoice/get/new/next/purchase/UBL?api_key={0}", SelectedConfiguration.InvoiceSharingApiKey)))
 
             request.Method = "GET"
             request.Headers("Authorization") = "Basic " + Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(String.Format("{0}:{1}", SelectedConfiguration.InvoiceSharingUser, SelectedConfiguration.InvoiceSharingPassword)))
