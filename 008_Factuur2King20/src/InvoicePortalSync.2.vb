@@ -105,9 +105,9 @@ Partial Public Class InvoicePortalSync
             Select Case apiresult.ApprovalStatus
                 Case 0
                     ws.ApprovalStatus = ApproveInvoiceStatus.Nieuw
-                Case 1
-                    ws.ApprovalStatus = ApproveInvoiceStatus.Afgekeurd
                 Case 2
+                    ws.ApprovalStatus = ApproveInvoiceStatus.Afgekeurd
+                Case 1
                     ws.ApprovalStatus = ApproveInvoiceStatus.Goedgekeurd
                 Case 99
                     ws.Archived = True
@@ -148,9 +148,9 @@ Partial Public Class InvoicePortalSync
                 Select Case apiresult.ApprovalStatus
                     Case 0
                         wif.ApprovalStatus = ApproveInvoiceStatus.Nieuw
-                    Case 1
-                        wif.ApprovalStatus = ApproveInvoiceStatus.Afgekeurd
                     Case 2
+                        wif.ApprovalStatus = ApproveInvoiceStatus.Afgekeurd
+                    Case 1
                         wif.ApprovalStatus = ApproveInvoiceStatus.Goedgekeurd
                     Case 99
                         wif.Archived = True

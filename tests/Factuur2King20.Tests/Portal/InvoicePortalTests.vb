@@ -153,21 +153,28 @@ Namespace Portal
         <Fact>
         Public Async Function TheApproversDecisionComesBackAndTheProgramsChangesReachThePortal() As Task
             Dim Row = Await SendForApproval()
+            Dim StatusSync = Function() Sync.GetInvoiceApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, Data.Config, New KingConfig().GetLastInvoicePortalSync(Data.Config.ID), Data.Messages, Splash)
             Using Data.StartWebservice("V2")
-                Portal.Admin("approval", New With {.ApprovalGUID = Row.PortalApprovalGUID, .ApprovalStatus = 2, .Comments = "akkoord"})
+                ' The approver approves on the portal, in the numbers the program sends (ApproveInvoiceStatus).
+                Portal.Admin("approval", New With {.ApprovalGUID = Row.PortalApprovalGUID, .ApprovalStatus = ApproveInvoiceStatus.Goedgekeurd, .Comments = "akkoord"})
 
-                Assert.True((Await Sync.GetInvoiceApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, Data.Config, New KingConfig().GetLastInvoicePortalSync(Data.Config.ID), Data.Messages, Splash)).Success)
+                Assert.True((Await StatusSync()).Success)
 
                 Row = WorkflowApproveInvoice.GetApproveInvoiceByApproveInvoiceID(Row.ID)
                 Assert.Equal((ApproveInvoiceStatus.Goedgekeurd, "akkoord"), (Row.ApprovalStatus, Row.Comments))
                 Assert.Equal(Row.InvoicePortalLastUpdated.Value, New KingConfig().GetLastInvoicePortalSync(Data.Config.ID))
                 Assert.Equal("Fiattering; Anna Goedgekeurd: akkoord", KingDatabase.GetKingInvoiceComments("1001", "P-200"))
+
+                ' The approval list (WorkflowStatusViewModel) sends the row as it stands; the next
+                ' sync (past the second the program skips) reads it back approved.
+                Dim Listed = Await Sync.SetInvoiceApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, {Row}.ToList, Row.ApproveInvoiceGUID, Data.Messages, Splash)
+                Assert.Equal(Row.PortalApprovalGUID, Listed.ApproverGUIDCollection.Single.ApprovalGUID)
+                Await Task.Delay(1100)
+                Assert.True((Await StatusSync()).Success)
+                Assert.Equal(ApproveInvoiceStatus.Goedgekeurd, WorkflowApproveInvoice.GetApproveInvoiceByApproveInvoiceID(Row.ID).ApprovalStatus)
             End Using
 
-            ' The approval list (WorkflowStatusViewModel), then removing the approver (status 99)
-            ' and finishing the invoice (status 50).
-            Dim Listed = Await Sync.SetInvoiceApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, {Row}.ToList, Row.ApproveInvoiceGUID, Data.Messages, Splash)
-            Assert.Equal(Row.PortalApprovalGUID, Listed.ApproverGUIDCollection.Single.ApprovalGUID)
+            ' Removing the approver (status 99) and finishing the invoice (status 50).
             Assert.True((Await Sync.UpdateApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, Row.PortalApprovalGUID, 99, Row.ApproveInvoiceGUID, Row.ApproverGUID, Data.Messages, Splash)).Success)
             Assert.True((Await Sync.UpdatePortalApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, Row.ApproveInvoiceGUID, 50, Data.Messages, Splash)).Success)
 
