@@ -94,7 +94,8 @@ Namespace Portal
     ''' The portal sync jobs through InvoicePortalSync as the view models call it, with the portal
     ''' account they read from the registry. Steps whose methods name WPF types (AddInvoiceToContent,
     ''' SavePDFFile / SaveInternetBankingFile / SaveUBLFile with LoadKingConfiguration.CheckIfDirectoryExists,
-    ''' StartScreenViewModel) do not run under Mono; the test takes them as they are written.
+    ''' StartScreenViewModel) do not run under Mono: the tests make their calls as they are written
+    ''' and run the program's steps before and after them.
     ''' </summary>
     Public Class InvoicePortalTests
         Implements IClassFixture(Of PortalStandIn)
