@@ -298,9 +298,7 @@ namespace SELVINIA.AnalyzePDF
                         splitrow.LineDescription = column.Id;
                         dontCountFirstRow = true;
                     }
-                    // This test uses the same word as the description test, so a description
-                    // column ends typed as TaxAmount and VATTotal holds the same header.
-                    if (column.Value.ToLower().Contains("omschrijving")) {
+                    if (column.Value.ToLower().Contains("btw-bedrag") || column.Value.ToLower().Contains("btw bedrag") || column.Value.ToLower().Contains("btw-totaal")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.TaxAmount);
                         splitrow.VATTotal = column.Id;
                         dontCountFirstRow = true;

@@ -48,10 +48,10 @@ namespace SELVINIA.Common
             }
 
             int BTWSoort = 0;
-            // BtwSoort selects cost VAT (1) for invoices and expense claims and delivery VAT (2)
-            // for all other process types. The same split decides which creditor default is read
-            // further down.
-            if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+            // BtwSoort selects cost VAT (1) for purchase invoices (PDF and UBL) and expense claims
+            // and delivery VAT (2) for all other process types. The same split decides whether
+            // the creditor's or the debtor's default is read further down.
+            if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
             {
                 //BTWKosten
                 BTWSoort = 1;
@@ -94,17 +94,17 @@ namespace SELVINIA.Common
                             if (!string.IsNullOrWhiteSpace(CreditorNumber))
                             {
                                 string KingVATCode = null;
-                                // Invoices and expense claims look up the default through
-                                // GetDefaultKingVATCodeSalesInvoice, and every other process type
-                                // uses GetDefaultKingVATCode. This mirrors the BtwSoort choice
-                                // above.
-                                if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+                                // Purchase invoices and expense claims look up the creditor's
+                                // default through GetDefaultKingVATCode, and every other process
+                                // type the debtor's through GetDefaultKingVATCodeSalesInvoice.
+                                // This mirrors the BtwSoort choice above.
+                                if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
                                 {
-                                    KingVATCode = GetDefaultKingVATCodeSalesInvoice(CreditorNumber.Trim());
+                                    KingVATCode = GetDefaultKingVATCode(CreditorNumber.Trim());
                                 }
                                 else
                                 {
-                                    KingVATCode = GetDefaultKingVATCode(CreditorNumber.Trim());
+                                    KingVATCode = GetDefaultKingVATCodeSalesInvoice(CreditorNumber.Trim());
                                 }
                                 if (!string.IsNullOrWhiteSpace(KingVATCode))
                                 {
@@ -185,11 +185,11 @@ namespace SELVINIA.Common
             {
                 if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
                 {
-                    KingVATCode = GetDefaultKingVATCodeSalesInvoice(CreditorNumber);
+                    KingVATCode = GetDefaultKingVATCode(CreditorNumber);
                 }
                 else
                 {
-                    KingVATCode = GetDefaultKingVATCode(CreditorNumber);
+                    KingVATCode = GetDefaultKingVATCodeSalesInvoice(CreditorNumber);
                 }
             }
             else

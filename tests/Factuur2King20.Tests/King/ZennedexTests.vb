@@ -1,4 +1,6 @@
+Imports System.Globalization
 Imports System.IO
+Imports System.Threading
 Imports System.Xml
 Imports System.Xml.Xsl
 Imports SELVINIA.Common
@@ -48,6 +50,37 @@ Namespace King
             ExportToKingService.GetKingJobLog(Data.Config.KingJobFoutlogJournaal, StartTime, JournalLog)
             Assert.Equal("1 / 1", Invoice.FAingelezen)
             Assert.Contains("1 records gelezen, 1 ingelezen, 0 fout", JournalLog)
+        End Sub
+
+        ''' <summary>
+        ''' The journal read in as the start screen's ZENNEDEX start runs it: LoadInvoices names WPF
+        ''' message box types, which Mono cannot compile, so the import starts at
+        ''' ProcessInvoices.GetPDFFiles. The VAT line's code gives the invoice its VAT code, total and rate.
+        ''' </summary>
+        <Fact>
+        Public Sub AZennedexJournalsVatLineGivesItsInvoiceTheVatCodeTotalAndRate()
+            Dim Culture = Thread.CurrentThread.CurrentCulture
+            ' The program runs in Dutch (App.OnStartup).
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("nl-NL")
+            Try
+                Data.Config.CustomDev_XMLLocation1 = Path.Combine(Data.Folder, "xml")
+                Data.Config.CustomDev_PDFLocation1 = Data.Folder
+                Directory.CreateDirectory(Data.Config.CustomDev_XMLLocation1)
+                Dim Journal = <KING_JOURNAAL><BOEKINGSGANGEN><BOEKINGSGANG><JOURNAALPOSTEN><JOURNAALPOST><JP_BOEKDATUM>2024-03-05</JP_BOEKDATUM><JOURNAALREGELS>
+                                  <JOURNAALREGEL><JR_REKENINGNUMMER>1001</JR_REKENINGNUMMER><JR_VALUTABEDRAG>121.00</JR_VALUTABEDRAG><JR_FACTUURNUMMER>Z-200</JR_FACTUURNUMMER><JR_FACTUURDATUM>2024-03-01</JR_FACTUURDATUM></JOURNAALREGEL>
+                                  <JOURNAALREGEL><JR_REKENINGNUMMER>4000</JR_REKENINGNUMMER><JR_VALUTABEDRAG>100.00</JR_VALUTABEDRAG>
+                                      <HULPREKENING><HULP_BTWCODE>002</HULP_BTWCODE><HULP_VALUTABEDRAG>21.00</HULP_VALUTABEDRAG></HULPREKENING></JOURNAALREGEL>
+                              </JOURNAALREGELS></JOURNAALPOST></JOURNAALPOSTEN></BOEKINGSGANG></BOEKINGSGANGEN></KING_JOURNAAL>
+                Journal.Save(Path.Combine(Data.Config.CustomDev_XMLLocation1, "zennedex.xml"))
+
+                Assert.Equal("", ProcessInvoices.GetPDFFiles(ImportProcessType.ValidateZENNEDEXInvoice, New Splash, Data.Messages, Data.Config))
+
+                Dim Saved = ProcessInvoices.GetInvoicesByKingConfigID(Data.Config.ID, "ZENNEDEX").Single
+                Assert.Equal(("Z-200", 121D, "4000"), (Saved.ExternalInvoiceID, Saved.InvoiceTotal, Saved.LedgerNumber))
+                Assert.Equal(("2", 21D, 21D), (Saved.KingVATCode, Saved.InvoiceVATTotal, Saved.InvoiceVATTarriff))
+            Finally
+                Thread.CurrentThread.CurrentCulture = Culture
+            End Try
         End Sub
     End Class
 End Namespace

@@ -36,6 +36,20 @@ namespace SELVINIA.Tests.AnalyzePDF
         }
 
         [Fact]
+        public void ADescriptionAndAVatAmountColumnFillTheirOwnFields()
+        {
+            string sheet = Xlsx(
+                new object[] { "Factuur", "240458" },
+                new object[] { "Artikel", "Omschrijving", "Aantal", "Btw-bedrag", "Totaal" },
+                new object[] { "A-100", "Schroeven", 10, 1.05, 5 },
+                new object[] { "B-200", "Bouten", 4, 0.42, 2 });
+
+            var lines = MatchExcelTableData.GetItemLinesfromExcel(sheet, "1002", "INV");
+
+            Assert.Equal(new[] { "Schroeven 1,05 5", "Bouten 0,42 2" }, lines.Select(l => $"{l.SellersItemDescription} {l.TaxAmount} {l.LineExtensionAmount}"));
+        }
+
+        [Fact]
         public void TheColumnsGuessedForASupplierAreKeptForItsNextSheet()
         {
             MatchExcelTableData.GetItemLinesfromExcel(Sheet(), "1001", "INV");

@@ -47,6 +47,8 @@ namespace SELVINIA.Tests.King
             KingRows.Creditor(1, "1001", "Acme BV", 5);
             KingRows.Creditor(2, "1002", "Geen code BV");
             KingRows.Debtor(3, "2001", "Klant BV", 7);
+            // A sales invoice's relation is a debtor: its default breaks the tie.
+            KingRows.Debtor(4, "1001", "Acme BV", 5);
             KingRows.Add("tabArtikel", "ArtGid, ArtCode, ArtBtwCodeInkoop", 1, "A1", 6);
             var king = new KingDatabase();
 
@@ -63,6 +65,35 @@ namespace SELVINIA.Tests.King
             Assert.Equal("7", KingDatabase.GetDefaultKingVATCodeSalesInvoice("2001"));
             Assert.Equal(("5", 21m), KingDatabase.GetDefaultKingVATCodeAndTarriff("1001", Odbc));
             Assert.Equal(("6", 9m), KingDatabase.GetItemDefaultKingVATCodeAndTarriff("A1", Odbc));
+        }
+
+        [Fact]
+        public void APurchaseInvoiceTakesTheCreditorsDefaultCode()
+        {
+            ProcessType.Instance.ImportProcessType = ImportProcessType.ImportInvoice;
+            KingRows.Ledger(10, "1510", "Te vorderen BTW");
+            KingRows.Vat(775, 21m, 1, 10);
+            KingRows.Vat(776, 21m, 1, 10);
+            KingRows.Creditor(1, "1001", "Acme BV", 776);
+            var king = new KingDatabase();
+
+            Assert.Equal("776", king.GetKingVATCodeRow(21m, "1001", false));
+            Assert.Equal("776", king.GetKingVATCode(21m, "1001", false));
+        }
+
+        [Fact]
+        public void AUblPurchaseInvoicesRowTakesAPurchaseCodeTheCheckScreenOffers()
+        {
+            ProcessType.Instance.ImportProcessType = ImportProcessType.ImportUBLInvoice;
+            KingRows.Ledger(10, "1510", "BTW");
+            KingRows.Vat(775, 21m, 1, 10);
+            KingRows.Vat(776, 21m, 1, 10);
+            KingRows.Vat(777, 21m, 2, 10);
+            KingRows.Creditor(1, "1001", "Acme BV", 776);
+
+            string code = new KingDatabase().GetKingVATCodeRow(21m, "1001", false);
+            Assert.Equal("776", code);
+            Assert.Contains(code, KingDatabase.LoadKingVATCodes(ImportProcessType.ImportUBLInvoice).Select(c => c.vatcode));
         }
     }
 
