@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 
 
+<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>  _
 Partial Public Class ConfigUsers
     Inherits System.Windows.Controls.UserControl
     Implements System.Windows.Markup.IComponentConnector, System.Windows.Markup.IStyleConnector
