@@ -124,12 +124,21 @@ namespace DevExpress.Xpf.Core
     }
 
     // A small window with the latest state text and a progress bar, open from ShowSplashScreen to HideSplashScreen; the
-    // program names no splash view (documentType), so none is looked up.
+    // splash view the XAML names (SplashScreenType) is kept, not shown.
     public class DXSplashScreenService : ServiceBase, ISplashScreenService
     {
+        public static readonly DependencyProperty SplashScreenTypeProperty = DependencyProperty.Register(
+            nameof(SplashScreenType), typeof(Type), typeof(DXSplashScreenService));
+
         private Window window;
         private TextBlock state;
         private ProgressBar progress;
+
+        public Type SplashScreenType
+        {
+            get { return (Type)GetValue(SplashScreenTypeProperty); }
+            set { SetValue(SplashScreenTypeProperty, value); }
+        }
 
         public bool IsSplashScreenActive => window != null;
 
