@@ -259,6 +259,10 @@ namespace DevExpress.Xpf.Grid
             new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => ((GridControl)d).SelectedItemChanged?.Invoke(d,
                 new SelectedItemChangedEventArgs { NewItem = e.NewValue })));
 
+        // The criteria as text, e.g. "[CreditorNumber] = 'K100'": setting it sets FilterCriteria.
+        public static readonly DependencyProperty FilterStringProperty = DependencyProperty.Register(nameof(FilterString), typeof(string), typeof(GridControl),
+            new PropertyMetadata(null, (d, e) => ((GridControl)d).FilterCriteria = CriteriaOperator.Parse((string)e.NewValue)));
+
         private TableView view;
         private CriteriaOperator filterCriteria;
 
@@ -286,6 +290,12 @@ namespace DevExpress.Xpf.Grid
         public AutoGenerateColumnsMode AutoGenerateColumns { get; set; }
         public ObservableCollection<GridSummaryItem> GroupSummary { get; } = new ObservableCollection<GridSummaryItem>();
         public ObservableCollection<GroupSortInfo> GroupSortInfo { get; } = new ObservableCollection<GroupSortInfo>();
+
+        public string FilterString
+        {
+            get { return (string)GetValue(FilterStringProperty); }
+            set { SetValue(FilterStringProperty, value); }
+        }
 
         public CriteriaOperator FilterCriteria
         {
