@@ -123,8 +123,8 @@ namespace DevExpress.Xpf.Core
     {
     }
 
-    // A small window with the latest state text and a progress bar, open from ShowSplashScreen to HideSplashScreen; the
-    // splash view the XAML names (SplashScreenType) is kept, not shown.
+    // A small window open from ShowSplashScreen to HideSplashScreen: it shows the splash view the XAML names
+    // (SplashScreenType), or else the latest state text and a progress bar.
     public class DXSplashScreenService : ServiceBase, ISplashScreenService
     {
         public static readonly DependencyProperty SplashScreenTypeProperty = DependencyProperty.Register(
@@ -155,7 +155,7 @@ namespace DevExpress.Xpf.Core
             panel.Children.Add(progress);
             window = new Window
             {
-                Content = panel, Width = 320, SizeToContent = SizeToContent.Height, WindowStyle = WindowStyle.None,
+                Content = SplashScreenType != null ? Activator.CreateInstance(SplashScreenType) : panel, Width = 320, SizeToContent = SizeToContent.Height, WindowStyle = WindowStyle.None,
                 WindowStartupLocation = WindowStartupLocation.CenterScreen, Topmost = true, ShowInTaskbar = false
             };
             window.Show();
