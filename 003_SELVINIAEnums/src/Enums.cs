@@ -8,8 +8,10 @@ namespace SELVINIA.Enums
     public class Enums
     {
         /// <summary>
-        /// Values are explicit and not contiguous (9 to 49 unused), so stored numbers must
-        /// never be renumbered.
+        /// Values are explicit and not contiguous (4 and 7 to 49 unused), so stored numbers must
+        /// never be renumbered. Wachten, Geblokkeerd and Wachten_op_meerdere_goedkeuringen are the
+        /// data layer's names of a row waiting for its approver, a rejected row and an invoice
+        /// in process, so they share those numbers; the first names stay the ones shown.
         /// </summary>
         public enum ApproveInvoiceStatus
         {
@@ -19,9 +21,9 @@ namespace SELVINIA.Enums
             Verlopen = 3,
             In_proces = 5,
             Afgerond = 6,
-            Geblokkeerd = 4,
-            Wachten = 7,
-            Wachten_op_meerdere_goedkeuringen = 8,
+            Geblokkeerd = Afgekeurd,
+            Wachten = Nieuw,
+            Wachten_op_meerdere_goedkeuringen = In_proces,
             Verwerkt = 50,
             Geannuleerd = 99
         }

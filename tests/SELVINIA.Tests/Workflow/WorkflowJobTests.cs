@@ -82,6 +82,40 @@ namespace SELVINIA.Tests.Workflow
         }
 
         [Fact]
+        public void AnInvoiceIsApprovedOnceEachOfItsApproverGroupsReachedItsMinimum()
+        {
+            WorkflowApprover anna = data.Approver("Anna"), bart = data.Approver("Bart"), cees = data.Approver("Cees"), dirk = data.Approver("Dirk");
+            long ruleID = data.Rule("[InvoiceTotal] > 0");
+            foreach (var (name, members) in new[] { ("Inkoop", new[] { anna, bart }), ("Directie", new[] { cees, dirk }) })
+            {
+                long groupID = WorkflowApproverGroup.AddWorkflowApproverGroupForKingConfigID(new WorkflowApproverGroup { KingConfigID = data.Config.ID, Name = name }).ID;
+                foreach (WorkflowApprover member in members)
+                {
+                    member.WorkflowApproverApproverGroup = groupID;
+                    member.UpdateWorkflowApprover(member);
+                }
+                WorkflowApproverRuleMatch.CreateOrUpdateApproverRuleMatch(new WorkflowApproverRuleMatch { isActive = true, RuleID = ruleID, MatchType = "ApproverGroup", ApproverGroup = name, ApproveOrder = "0", MinimumApprovers = "1" }, (int)data.Config.ID);
+            }
+            Invoice invoice = data.Invoice(100m, "1001");
+            var rows = data.Match(invoice);
+            void Approve(WorkflowApprover approver)
+            {
+                WorkflowApproveInvoice row = rows.Single(x => x.ApproverID == approver.ID);
+                row.ApprovalStatus = ApproveInvoiceStatus.Goedgekeurd;
+                WorkflowService.CreateUpdateApproveInvoiceRow(row);
+            }
+            Invoice OnDashboard() => WorkflowApproveInvoice.GetToApproveInvoicesByKingConfigID(data.Config.ID, "INKOOP", 0).Single();
+
+            Approve(anna);
+            // Directie has not reached its minimum: the dashboard's "In proces" tile.
+            Assert.Equal("In proces", OnDashboard().ApprovalStatus);
+
+            Approve(cees);
+            Assert.Equal("Goedgekeurd", OnDashboard().ApprovalStatus);
+            Assert.True(OnDashboard().SendToKing);
+        }
+
+        [Fact]
         public void TheAdministratorApproverIsCreatedOnceAndFoundAgain()
         {
             long adminID = WorkflowService.GetSELVINIAAdminID(data.Config.ID);
