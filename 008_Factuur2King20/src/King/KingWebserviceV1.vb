@@ -40,18 +40,26 @@ Namespace Global.SELVINIA.King
         End Function
 
         ''' <summary>
-        ''' Empty when the service answers its test call (with settings.AccessCode), else the
+        ''' Empty when the service answers its test call (with settings.AccessCode: the test code,
+        ''' or the open-item code PasswordOsp that the workflow dashboard unblocks with), else the
         ''' message for the user.
         ''' </summary>
         Public Function IsWebServiceValid(settings As WebserviceSettings, PasswordOsp As String, PasswordRemoveInvoice As String, WorkflowEnabled As Boolean) As String Implements Global.SELVINIA.Model.IWebservice.IsWebServiceValid
             Try
-                Dim sqlcode = CallKing(settings, Function(King) King.LocksVerwijderen(New LocksVerwijderenRequest).sqlcode)
+                Dim sqlcode = CallKing(settings, Function(King) TestCall(King, settings.AccessCode = PasswordOsp))
                 If sqlcode <> 0 Then Return $"De King Webservice {Address(settings)} weigert de testopdracht (sqlcode {sqlcode})."
                 Return MissingAccessCodes(PasswordOsp, PasswordRemoveInvoice, WorkflowEnabled)
             Catch ex As Exception
                 If Logging.IsErrorLoggingEnabled Then _logger.Error("IsWebServiceValid", ex)
                 Return $"De King Webservice {Address(settings)} kan niet worden bereikt: {ex.Message}"
             End Try
+        End Function
+
+        ''' <summary>
+        ''' King's test call, LocksVerwijderen; its sqlcode.
+        ''' </summary>
+        Protected Overridable Function TestCall(King As KingWebservicesSoapPort, WithOpenItemCode As Boolean) As Integer
+            Return King.LocksVerwijderen(New LocksVerwijderenRequest).sqlcode
         End Function
 
         Protected Overridable Function MissingAccessCodes(PasswordOsp As String, PasswordRemoveInvoice As String, WorkflowEnabled As Boolean) As String

@@ -46,6 +46,16 @@ Namespace Global.SELVINIA.King
             End Try
         End Function
 
+        ''' <summary>
+        ''' The test code opens LocksVerwijderen only; with the open-item code the test is the
+        ''' comment of no open item, which King answers with sqlcode 100 (no such post).
+        ''' </summary>
+        Protected Overrides Function TestCall(King As KingWebservicesSoapPort, WithOpenItemCode As Boolean) As Integer
+            If Not WithOpenItemCode Then Return MyBase.TestCall(King, False)
+            Dim sqlcode = DirectCast(King, KingWebservicesV2SoapPort).OpenstaandePostOpmerkingWijzigen("", "", "", "")
+            Return If(sqlcode = 100, 0, sqlcode)
+        End Function
+
         Protected Overrides Function MissingAccessCodes(PasswordOsp As String, PasswordRemoveInvoice As String, WorkflowEnabled As Boolean) As String
             If WorkflowEnabled AndAlso (String.IsNullOrWhiteSpace(PasswordOsp) OrElse String.IsNullOrWhiteSpace(PasswordRemoveInvoice)) Then
                 Return "Vul in de configuratie de toegangscodes van King Webservices 2.0 in voor openstaande posten en voor het verwijderen van facturen, die de fiattering gebruikt."
@@ -55,12 +65,15 @@ Namespace Global.SELVINIA.King
 
         ''' <summary>
         ''' Gives the open item its block state (as version 1) and then the comment: InvoiceComments,
-        ''' or else the invoice's approval state with each approver's status and comment.
+        ''' or else the invoice's approval state with each approver's status and comment. Without
+        ''' either (an invoice without approvals) the open item keeps its comment.
         ''' </summary>
         Public Overrides Function UpdateCommentInKing(settings As WebserviceSettings, InvoiceID As Long, OriginalApprovalStatus As String, ApprovalStatus As String, InvoiceComments As String, UserHasOverWritten As Boolean) As Tuple(Of Boolean, Boolean)
             Dim Result = MyBase.UpdateCommentInKing(settings, InvoiceID, OriginalApprovalStatus, ApprovalStatus, InvoiceComments, UserHasOverWritten)
             If Not Result.Item2 Then Return Result
-            Return SetComment(settings, If(InvoiceComments, ApprovalComment(settings, InvoiceID, ApprovalStatus, UserHasOverWritten)), settings.InvoiceDate)
+            Dim Comment = If(InvoiceComments, ApprovalComment(settings, InvoiceID, ApprovalStatus, UserHasOverWritten))
+            If Comment Is Nothing Then Return Result
+            Return SetComment(settings, Comment, settings.InvoiceDate)
         End Function
 
         Public Overrides Function UpdateInvoiceInKing(settings As WebserviceSettings, Comment As String, JournalBookYearDate As String) As Tuple(Of Boolean, Boolean)
@@ -83,8 +96,10 @@ Namespace Global.SELVINIA.King
 
         Private Shared Function ApprovalComment(settings As WebserviceSettings, InvoiceID As Long, ApprovalStatus As String, UserHasOverWritten As Boolean) As String
             If settings.DeletedInvoiceInSELVINIA Then Return "Verwijderd uit de fiattering"
+            Dim Approvals = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(InvoiceID, True, True, 0, False).Where(Function(x) x.ApprovalStatus <> ApproveInvoiceStatus.Geannuleerd).ToList
+            If Approvals.Count = 0 Then Return Nothing
             Dim Comment = "Fiattering" & If(String.IsNullOrWhiteSpace(ApprovalStatus), "", ": " & ApprovalStatus) & If(UserHasOverWritten, " (handmatig)", "")
-            For Each Approval In WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(InvoiceID, True, True, 0, False).Where(Function(x) x.ApprovalStatus <> ApproveInvoiceStatus.Geannuleerd)
+            For Each Approval In Approvals
                 Comment &= $"; {Approval.ApproverName} {Approval.ApprovalStatus}" & If(String.IsNullOrWhiteSpace(Approval.Comments), "", ": " & Approval.Comments)
             Next
             Return Comment

@@ -51,6 +51,49 @@ Namespace King
         End Sub
 
         <Fact>
+        Public Sub AnApprovedInvoiceIsUnblockedAfterTheDashboardsCheckWithTheOpenItemCode()
+            Dim Exported = Data.Invoice("F-100", 121D, 21D)
+            Data.Export(Exported)
+            Dim UserID = User.SaveUser(New User With {.UserName = "Anna", .UserEmail = "anna@example.nl", .Password = "", .WorkflowUser = True}, True)
+            Call New WorkflowApprover().SaveWorkflowApprover(New WorkflowApprover With {.WorkflowApproverName = "Anna", .WorkflowApproverEmail = "anna@example.nl", .UserID = UserID, .isActive = True, .KingConfigID = Data.Config.ID})
+            MatchApproversToInvoice.SaveOrUpdateWorkflowApproveInvoice(New WorkflowApproveInvoice With {.InvoiceID = Exported.ID, .ApproverID = WorkflowApprover.GetWorkflowApproversByKingConfigID(CInt(Data.Config.ID)).Single.ID, .ApprovalStatus = ApproveInvoiceStatus.Goedgekeurd, .ApproveOrder = 1, .MatchingRules = 1})
+            Using Data.StartWebservice("V2")
+                Dim King = Data.Config.WebService
+                Assert.Equal(Tuple.Create(True, True), King.BlockInvoiceInKing(Data.Settings(Exported, True)))
+                ' The dashboard's list (SendToKing) and its check: WebserviceSettingsValid with the
+                ' open-item code that the unblocking uses.
+                Dim Approved = WorkflowApproveInvoice.GetToApproveInvoicesByKingConfigID(Data.Config.ID, "INKOOP", 0).Single(Function(x) x.SendToKing)
+                Assert.Equal("", King.IsWebServiceValid(New WebserviceSettings With {.AccessCode = Data.Config.PasswordOsp, .KingWebserviceLocation = Data.Config.KingWebserviceLocation, .AdministratieCode = Data.Config.AdministratieCode},
+                                                        Data.Config.PasswordOsp, Data.Config.PasswordRemoveInvoice, True))
+
+                ' UnblockInvoiceAndCheckStatus.
+                Dim Unblock As New WebserviceSettings With {.AccessCode = Data.Config.PasswordOsp, .AdministratieCode = Data.Config.AdministratieCode, .ApproveInvoiceInKing = True, .BlockInvoiceInKing = False,
+                    .CreditorNumber = Approved.CreditorNumber, .ExternalInvoiceID = Approved.ExternalInvoiceID, .InvoiceDate = Approved.InvoiceDate, .KingWebserviceLocation = Data.Config.KingWebserviceLocation, .MessageBoxService = Data.Messages}
+                Assert.Equal(Tuple.Create(True, True), King.UpdateCommentInKing(Unblock, Approved.ID, Approved.OriginalApprovalStatus, Approved.ApprovalStatus, Nothing, False))
+                Assert.Equal(Tuple.Create(True, True), King.UnblockInvoiceInKing(Unblock))
+                Assert.False(KingDatabase.ConfirmInvoiceBlocked(Exported, Data.Config, "INK"))
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub AnExportedInvoiceKeepsItsBlockCommentWhenItIsBlocked()
+            Dim Invoice = Data.Invoice("F-100", 121D, 21D)
+            Data.Export(Invoice)
+            Using Data.StartWebservice("V2")
+                Dim King = Data.Config.WebService
+                Dim ToBlock = Data.Settings(Invoice, True)
+                ' KingFeedbackViewModel: UpdateCommentInKingAsync places BlockInKingComments, then
+                ' UpdateCommentAndBlockInvoiceInKing passes no comment and blocks.
+                Assert.Equal(Tuple.Create(True, True), King.UpdateCommentInKing(ToBlock, Invoice.ID, Nothing, Nothing, "Wacht op pakbon", False))
+                Assert.Equal(Tuple.Create(True, True), King.UpdateCommentInKing(ToBlock, Invoice.ID, Nothing, Nothing, Nothing, False))
+                Assert.Equal(Tuple.Create(True, True), King.BlockInvoiceInKing(ToBlock))
+
+                Assert.True(KingDatabase.ConfirmInvoiceBlocked(Invoice, Data.Config, "INK"))
+                Assert.Equal("Wacht op pakbon", KingDatabase.GetKingInvoiceComments("1001", "F-100"))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub AWrongAccessCodeFailsTheSettingsTest()
             Using Data.StartWebservice("V2")
                 Dim Message = Data.Config.WebService.IsWebServiceValid(New WebserviceSettings With {.AccessCode = "fout", .KingWebserviceLocation = Data.Config.KingWebserviceLocation, .AdministratieCode = Data.Config.AdministratieCode},
