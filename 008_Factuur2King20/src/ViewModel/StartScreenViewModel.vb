@@ -1703,7 +1703,11 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
         ''//If still not valid then exit.
         If f2klicensing.isValid = False Then
             MessageBoxService.Show(String.Format("Licentie is niet geïnstalleerd of is corrupt, neem contact op met Support. {0}.", f2klicensing.isInvalidReason), "Licentie niet geaccepteerd", MessageBoxButton.OK, MessageBoxImage.Error)
-
+            Try
+                Application.Current.MainWindow.Close()
+            Catch ex As InvalidOperationException
+                'probleempje opgelost
+            End Try
         Else
             Return True
         End If
