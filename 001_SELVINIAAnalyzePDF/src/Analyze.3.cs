@@ -777,9 +777,12 @@ namespace SELVINIA.AnalyzePDF
             string defaultkingvatcode = "";
             if (!string.IsNullOrWhiteSpace(invoice.CreditorNumber))
             {
-                defaultkingvatcode = SELVINIA.Common.KingDatabase.GetDefaultKingVATCode(invoice.CreditorNumber);
+                // A sales invoice's number is a debtor's, so the debtor's default code is read.
+                defaultkingvatcode = process == ImportProcessType.ImportSalesInvoice || process == ImportProcessType.ImportUBLSalesInvoice
+                    ? SELVINIA.Common.KingDatabase.GetDefaultKingVATCodeSalesInvoice(invoice.CreditorNumber)
+                    : SELVINIA.Common.KingDatabase.GetDefaultKingVATCode(invoice.CreditorNumber);
 
-                // A creditor whose default VAT code has a zero percentage gets no VAT matching at
+                // A relation whose default VAT code has a zero percentage gets no VAT matching at
                 // all. This also skips FindMultipleVAT.
                 if (SELVINIA.Common.KingDatabase.GetPercentage(defaultkingvatcode) == 0)
                 {

@@ -266,44 +266,45 @@ namespace SELVINIA.AnalyzePDF
                 SplitRowConfig splitrow = new SplitRowConfig();
                 // Header guessing: each test runs in turn, so a header that matches several words
                 // gets the type of the last test that matches it, e.g. "totaal prijs" ends as
-                // LineExtensionAmount.
+                // LineExtensionAmount. The stored mapping is taken from the types kept below, so a
+                // column fills only the field of its type, the one this read uses.
                 foreach (SplitRowColumn column in results[0].Columns) {
                     if (column.Value.ToLower().Contains("code") || column.Value.ToLower().Contains("artikel") || column.Value.ToLower().Contains("artikelnummer") || column.Value.ToLower().Contains("onderdeel") || column.Value.ToLower().Contains("tariefcode") || column.Value.ToLower().Contains("artcode") || column.Value.ToLower().Contains("artikelnr") || column.Value.ToLower().Contains("part number")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.SellersItemIdentification);
-                        splitrow.SupplierArticleNumber = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("aantal") || column.Value.ToLower().Contains("aan-tal") || column.Value.ToLower().Contains("aan- tal") || column.Value.ToLower().Contains("uren") || column.Value.ToLower().Contains("quantity")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.InvoicedQuantity);
-                        splitrow.InvoiceQuantity = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("prijs") || column.Value.ToLower().Contains("eenheidsprijs") || column.Value.ToLower().Contains("artikel bedrag") || column.Value.ToLower().Contains("tarief") || column.Value.ToLower().Contains("unit price") || column.Value.ToLower().Contains("price")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.PriceAmount);
-                        splitrow.InvoiceCost = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("totaal") || column.Value.ToLower().Contains("subtotaal") || column.Value.ToLower().Contains("totaal bedrag") || column.Value.ToLower().Contains("netto-bedrag") || column.Value.ToLower().Contains("bedrag") || column.Value.ToLower().Contains("nettobedrag") || column.Value.ToLower().Contains("extended price") || column.Value.ToLower().Contains("waarde") || column.Value.ToLower().Contains("total")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.LineExtensionAmount);
-                        splitrow.LineAmount = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("btw") || column.Value.ToLower().Contains("vat")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.ItemTaxPercentage);
-                        splitrow.VATPercentage = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("omschrijving")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.SellersItemDescription);
-                        splitrow.LineDescription = column.Id;
                         dontCountFirstRow = true;
                     }
                     if (column.Value.ToLower().Contains("btw-bedrag") || column.Value.ToLower().Contains("btw bedrag") || column.Value.ToLower().Contains("btw-totaal")) {
                         results = UpdateColumnType(results, column.Value, ColumnType.TaxAmount);
-                        splitrow.VATTotal = column.Id;
                         dontCountFirstRow = true;
                     }
                 }
+                splitrow.SupplierArticleNumber = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.SellersItemIdentification)?.Id;
+                splitrow.InvoiceQuantity = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.InvoicedQuantity)?.Id;
+                splitrow.InvoiceCost = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.PriceAmount)?.Id;
+                splitrow.LineAmount = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.LineExtensionAmount)?.Id;
+                splitrow.VATPercentage = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.ItemTaxPercentage)?.Id;
+                splitrow.LineDescription = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.SellersItemDescription)?.Id;
+                splitrow.VATTotal = results[0].Columns.FirstOrDefault(x => x.Type == ColumnType.TaxAmount)?.Id;
                 // Always true in this branch, since splitrowconfig was null to get here; the
                 // guessed mapping is stored for this administration, creditor, match type and file
                 // type.

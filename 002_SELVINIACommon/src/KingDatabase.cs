@@ -89,11 +89,14 @@ namespace SELVINIA.Common
             {
                 // Determine BtwSoort (1=Purchase / 2=Sale).
                 int btwsoort = 0;
-                // Both comparisons are evaluated because of '|'. Only the two purchase process
-                // types map to 1; every other process type, including any added later, is treated
-                // as sales.
+                // Every comparison is evaluated because of '|'. Only the purchase process types,
+                // the two imports and the workflow's (approval, shown and edited invoices), map to
+                // 1; every other process type, including any added later, is treated as sales.
                 if (process == ImportProcessType.ImportInvoice |
-                   process == ImportProcessType.ImportUBLInvoice)
+                   process == ImportProcessType.ImportUBLInvoice |
+                   process == ImportProcessType.ApproveInvoice |
+                   process == ImportProcessType.ShowWorkflowInvoice |
+                   process == ImportProcessType.EditWorkflowInvoice)
                 {
                     btwsoort = 1;  // BtwSoort = 1 for purchase (inkoop).
                 }

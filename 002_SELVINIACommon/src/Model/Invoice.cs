@@ -2380,12 +2380,12 @@ namespace SELVINIA.Common.Model
             return null;
         }
         /// <summary>
-        /// True for purchase, barcode-less and split imports. It is passed to the duplicate check
-        /// as the credit-booking flag.
+        /// True for purchase (PDF and UBL), barcode-less and split imports. It is passed to the
+        /// duplicate check as the credit-booking flag.
         /// </summary>
         private bool CheckForCreditBoeking()
         {
-            if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMBSkipBarcode || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSplitFacturen)
+            if (ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.GMBSkipBarcode || ProcessType.Instance.ImportProcessType == Enums.ImportProcessType.ImportSplitFacturen)
                 return true;
             else
                 return false;

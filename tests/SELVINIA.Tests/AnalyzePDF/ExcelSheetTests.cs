@@ -60,6 +60,18 @@ namespace SELVINIA.Tests.AnalyzePDF
         }
 
         [Fact]
+        public void ASuppliersNextSheetReadsTheAmountsAndVatOfItsFirst()
+        {
+            string sheet = Xlsx(
+                new object[] { "Artikel", "Omschrijving", "Aantal", "Prijs", "Bedrag", "BTW %", "BTW-bedrag" },
+                new object[] { "Z-1", "Zeep", 10, 5, 50, 21, 10.5 });
+
+            var reads = new[] { 1, 2 }.Select(_ => MatchExcelTableData.GetItemLinesfromExcel(sheet, "5540", "INV").Select(l => $"{l.SellersItemDescription} {l.LineExtensionAmount} {l.ItemTaxPercentage} {l.TaxAmount}").Single()).ToList();
+
+            Assert.Equal(new[] { "Zeep 50 21 10,5", "Zeep 50 21 10,5" }, reads);
+        }
+
+        [Fact]
         public void AnUnreadableFileOrASheetWithoutATableIsReported()
         {
             string notExcel = Write("lijst.xlsx", new byte[] { 1, 2, 3 });

@@ -64,5 +64,16 @@ namespace SELVINIA.Tests.AnalyzePDF
             Assert.Equal(-60.50m, invoice.InvoiceTotal);
             Assert.Equal("240458", invoice.ExternalInvoiceID);
         }
+
+        [Fact]
+        public void ASalesInvoiceGetsItsVatByTheDebtorsDefaultCode()
+        {
+            KingTestDatabase.Execute("INSERT INTO KingSystem.vwKMBDebStam (NawGidje, NawFilNummer, VAdrNaam1, FinGegBTWCode, FinGegValCode) VALUES (5, '20045', 'Klant BV', 3, 'EUR')");
+
+            var invoice = Read(Pdf(new[] { "Eigen Bedrijf BV", "Debiteurnummer 20045", "Factuurnummer: 240459", "Datum 15-03-2024", "BTW 21% over 100,00 21,00", "Totaal 121,00" }),
+                ImportProcessType.ImportSalesInvoice);
+
+            Assert.Equal(("20045", 21m, 21m, "3", false), (invoice.CreditorNumber, invoice.InvoiceVATTarriff, invoice.InvoiceVATTotal, invoice.KingVATCode, invoice.NotSureAboutVATCode));
+        }
     }
 }

@@ -15,10 +15,10 @@ namespace SELVINIA.Tests.King
         private static Invoice NewInvoice() =>
             new Invoice { DoNotPerformKingChecks = true, CreditorNumber = "1001", ExternalInvoiceID = "F1", InvoiceDate = new DateTime(2024, 3, 5) };
 
-        private static void JournalEntry(int gid, int boekstuk, DateTime stamp)
+        private static void JournalEntry(int gid, int boekstuk, DateTime stamp, int credit = 0)
         {
             KingRows.Add("tabJournaalPost", "JpGID, JpNummer, JpBoekGangGID, JpDgbCode, BoekstukNummer, BoekDatum", gid, 500 + gid, 1, "INK", boekstuk, new DateTime(2024, 3, 5));
-            KingRows.Add("tabJournaalRegel", "JrJpGID, JrRksInvoer, JrDgbCode, JrReferentie, JrFactuurDatum, IsCreditBoeking, JrTimeStamp", gid, "1001", "INK", "F1", new DateTime(2024, 3, 5), 0, stamp);
+            KingRows.Add("tabJournaalRegel", "JrJpGID, JrRksInvoer, JrDgbCode, JrReferentie, JrFactuurDatum, IsCreditBoeking, JrTimeStamp", gid, "1001", "INK", "F1", new DateTime(2024, 3, 5), credit, stamp);
         }
 
         [Fact]
@@ -31,6 +31,17 @@ namespace SELVINIA.Tests.King
             Assert.False(KingDatabase.CheckInvoiceDouble("2023-03-05", "F1", "1001", false));
             Assert.True(KingDatabase.CheckItemNumberDouble(new DateTime(2024, 1, 1), "77", "INK"));
             Assert.False(KingDatabase.CheckItemNumberDouble(new DateTime(2024, 1, 1), "77", "MEM"));
+        }
+
+        [Fact]
+        public void AUblPurchaseInvoiceBookedInKingIsADuplicate()
+        {
+            JournalEntry(1, 77, new DateTime(2024, 3, 6, 10, 0, 0), credit: 1);
+            var invoice = NewInvoice();
+
+            invoice.CheckInvoiceAlreadyUsed();
+
+            Assert.True(invoice.isInvoiceAlreadyUsed);
         }
 
         [Fact]

@@ -26,6 +26,9 @@ namespace SELVINIA.Tests.King
             var purchase = KingDatabase.LoadKingVATCodes(ImportProcessType.ImportInvoice);
             Assert.Equal(new[] { "NVT", "1", "3" }, purchase.Select(c => c.vatcode));
             Assert.Equal($"3 - {21.00m}% - Te vorderen BTW", purchase[2].description);
+            // The workflow's invoices, sent for approval, shown or edited, are purchase invoices.
+            Assert.All(new[] { ImportProcessType.ApproveInvoice, ImportProcessType.ShowWorkflowInvoice, ImportProcessType.EditWorkflowInvoice },
+                p => Assert.Equal(new[] { "NVT", "1", "3" }, KingDatabase.LoadKingVATCodes(p).Select(c => c.vatcode)));
             Assert.Equal(new[] { "NVT", "6", "5" }, KingDatabase.LoadKingVATCodes(ImportProcessType.ImportSalesInvoice).Select(c => c.vatcode));
 
             Assert.Equal(new[] { -1m, 0m, 21m, 0m }, new[] { "notset", "NVT", "3", "4" }.Select(KingDatabase.GetPercentage));
