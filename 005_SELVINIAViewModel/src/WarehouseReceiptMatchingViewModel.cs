@@ -270,7 +270,8 @@ namespace SELVINIA.ViewModel
         /// <summary>
         /// Hands the match back to the invoice screen as its matching window closes
         /// (CreateNewMatchingScreen), which books it (ProcessWarehouseReceiptMatch): from the
-        /// working rows of the chosen receipts one MAGFAC row of the invoiced total with its VAT;
+        /// working rows of the chosen receipts one MAGFAC row of the invoiced total with the
+        /// invoice's VAT;
         /// per receipt a MAGTUS row of the invoiced quantities at the received buying price on the
         /// purchases interim account, named and referenced as the receipt, as King finds the
         /// receipt's bookings; per revenue group a MAGGRP row of the price difference on its
@@ -287,7 +288,11 @@ namespace SELVINIA.ViewModel
             }
             string interim = KingConfigSingleton.Instance.WarehouseReceiptSettings?.PurchasesLedgerNumber ?? "";
             var result = WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection;
-            result.Add(new SplitInvoiceRow { LineType = "MAGFAC", LineLedgerNumber = interim, LineKingVATCode = rows[0].KingVATCode, LineTotal = rows.Sum(x => x.RowTotalInvoice), LineVATTotal = rows.Sum(x => x.RowVATTotal), LineCurrencyCode = rows[0].CurrencyCode, VATIncluded = false });
+            // The receipt rows have no King VAT code ("0"): the MAGFAC row takes the invoice's VAT,
+            // the purchase VAT code of its VAT % (which sets that tariff) and its VAT total.
+            var invoice = new Invoice().GetInvoiceByID(ProcessWarehouseReceipt.Instance.ScannedInvoiceID);
+            string vatcode = new Common.KingDatabase().GetKingVATCodeRow(invoice?.InvoiceVATTarriff, invoice?.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
+            result.Add(new SplitInvoiceRow { LineType = "MAGFAC", LineLedgerNumber = interim, LineKingVATCode = vatcode, LineTotal = rows.Sum(x => x.RowTotalInvoice), LineVATTotal = invoice?.InvoiceVATTotal ?? 0, LineCurrencyCode = rows[0].CurrencyCode, VATIncluded = false });
             foreach (var receipt in rows.GroupBy(x => x.WareHouseReceiptID))
             {
                 result.Add(BookingRow("MAGTUS", interim, receipt.Sum(x => x.RowTotalStock), GenerateWarehouseReceiptHeader(receipt.Key), receipt.First()));

@@ -445,9 +445,9 @@ namespace SELVINIA.Common.Model
             if (LineType != "KOR" && LineType != "KRD" && LineType != "GREK" &&
             LineType != "MAGGRP" && LineType != "MAGTUS")
             {
-                // The first row, or a row restored for a saved creditor setup, copies the invoice
-                // header; every later row takes the remainder of the total and inherits its
-                // settings from the last FAC or MAGFAC row.
+                // The first row, a row restored for a saved creditor setup, or the row of an item
+                // line (SavedInvoiceRow) copies the invoice given; every later row takes the
+                // remainder of the total and inherits its settings from the last FAC or MAGFAC row.
                 if (splitinvoicecollection.Count == 0 || SavedInvoiceRow)
                 {
                     splitrow.LineType = LineType;

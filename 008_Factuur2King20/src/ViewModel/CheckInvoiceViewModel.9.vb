@@ -108,7 +108,9 @@ Partial Public Class CheckInvoiceViewModel
                 tempinvoice.InvoiceTotal = il.LineExtensionAmount
                 tempinvoice.UserIsEditing = False
                 ' Rows are appended to what is already in the collection. Nothing is cleared here.
-                SplitInvoiceCollection.Add(_SplitInvoiceRow.AddNewSplitInvoiceRow(tempinvoice, SplitInvoiceCollection, False, SplitRowConfig_LineIncludesVAT, "FAC", False, 0L, False, False))
+                ' SavedInvoiceRow True: the row is built from this line's own amount and description,
+                ' not as the remainder of the rows before it.
+                SplitInvoiceCollection.Add(_SplitInvoiceRow.AddNewSplitInvoiceRow(tempinvoice, SplitInvoiceCollection, True, SplitRowConfig_LineIncludesVAT, "FAC", False, 0L, False, False))
             Next
         Else
             ' On an empty result no rows are added, so the split rows already shown stay as they
@@ -299,7 +301,8 @@ Partial Public Class CheckInvoiceViewModel
                 tempinvoice.InvoiceTotal = tempTotal
                 tempinvoice.InvoiceVATTotal = tempVatTotal
                 tempinvoice.UserIsEditing = False
-                SplitInvoiceCollection.Add(_SplitInvoiceRow.AddNewSplitInvoiceRow(tempinvoice, SplitInvoiceCollection, False, SplitRowConfig_LineIncludesVAT, "FAC", False, 0L, False, False))
+                ' As on the Excel path, each line gives its own row (SavedInvoiceRow True).
+                SplitInvoiceCollection.Add(_SplitInvoiceRow.AddNewSplitInvoiceRow(tempinvoice, SplitInvoiceCollection, True, SplitRowConfig_LineIncludesVAT, "FAC", False, 0L, False, False))
             Next
         End If
     End Sub

@@ -2,6 +2,7 @@ using System.IO;
 using System.Linq;
 using SELVINIA.AnalyzePDF;
 using SELVINIA.Common.Model;
+using SELVINIA.Helpers;
 using Xunit;
 
 namespace SELVINIA.Tests.AnalyzePDF
@@ -47,6 +48,31 @@ namespace SELVINIA.Tests.AnalyzePDF
             var lines = MatchExcelTableData.GetItemLinesfromExcel(sheet, "1002", "INV");
 
             Assert.Equal(new[] { "Schroeven 1,05 5", "Bouten 0,42 2" }, lines.Select(l => $"{l.SellersItemDescription} {l.TaxAmount} {l.LineExtensionAmount}"));
+        }
+
+        [Fact]
+        public void ThreeItemLinesGiveThreeRowsWithTheirOwnAmounts()
+        {
+            string sheet = Xlsx(
+                new object[] { "Omschrijving", "Bedrag", "BTW %" },
+                new object[] { "Zeep", 50, 21 },
+                new object[] { "Papier", 50, 21 },
+                new object[] { "Koffie", 20, 9 });
+            long invoiceID = new Invoice().SaveInvoice(Common.InvoiceModelTests.Imported(new KingConfig().CreateAdminConfiguration(0, "T7").ID));
+            var rows = new FullyObservableCollection<SplitInvoiceRow>();
+
+            // The invoice screen's split rows from the sheet (CheckInvoiceViewModel.GenerateSplitRowsFromExcel,
+            // which names WPF types): one row per line, built from the line.
+            foreach (var line in MatchExcelTableData.GetItemLinesfromExcel(sheet, "1001", "INV"))
+            {
+                Invoice.VATIncluded = SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode("T7", "1001", "INV", "EXL").LineIncludesVAT;
+                var invoice = new Invoice { ID = invoiceID, JournalRowDescription = line.SellersItemDescription, KingVATCode = new SELVINIA.Common.KingDatabase().GetKingVATCodeRow(line.ItemTaxPercentage, "1001", false),
+                                            InvoiceVATTarriff = line.ItemTaxPercentage, UserIsEditing = true, InvoiceTotal = line.LineExtensionAmount };
+                rows.Add(new SplitInvoiceRow().AddNewSplitInvoiceRow(invoice, ref rows, true, false, "FAC", false, 0L, false, false));
+            }
+            Invoice.VATIncluded = true;
+
+            Assert.Equal(new[] { "Zeep 50 10,5 1", "Papier 50 10,5 1", "Koffie 20 1,8 2" }, rows.Select(r => $"{r.RowDescription} {r.LineTotal:0.##} {r.LineVATTotal:0.##} {r.LineKingVATCode}"));
         }
 
         [Fact]

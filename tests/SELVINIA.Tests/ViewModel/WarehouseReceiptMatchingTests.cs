@@ -123,7 +123,10 @@ namespace SELVINIA.Tests.ViewModel
             KingRows.Add("tabOpbrengstGroep", "OpbrGrpGId, OpbrGrpNummer", 4, 4);
             KingRows.Add("tabOpbrengstGroepSoort", "GrpSoortGrpGId, GrpSoortRksGID, GrpSoortParSoort", 4, 84, 90);
             KingConfigSingleton.Instance.WarehouseReceiptSettings = new WarehouseReceiptSetting { PurchasesLedgerNumber = "1600" };
-            long invoiceID = new Invoice().SaveInvoice(Common.InvoiceModelTests.Imported(new KingConfig().CreateAdminConfiguration(0, "T7").ID));
+            // The invoice: 12,00 with 1,08 VAT at 9 %.
+            var invoice = Common.InvoiceModelTests.Imported(new KingConfig().CreateAdminConfiguration(0, "T7").ID);
+            (invoice.InvoiceTotal, invoice.InvoiceVATTarriff, invoice.InvoiceVATTotal) = (13.08m, 9m, 1.08m);
+            long invoiceID = new Invoice().SaveInvoice(invoice);
             Open(Ubl(""), Sheet(), invoiceID);
             var screen = Screen();
             WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection.Clear();
@@ -138,6 +141,9 @@ namespace SELVINIA.Tests.ViewModel
                 new SplitInvoiceRow().GetSplitInvoicesByInvoiceID(invoiceID, false, false, true).Select(r => $"{r.LineType} {r.LineLedgerNumber} {r.LineTotal:0.##} {r.LineInvoiceReference} {r.RowDescription}".Trim()));
             // The invoice screen's totals: the invoice's warehouse rows against the receipt's (WarehouseTotalsAreEqual).
             Assert.Equal(booked.Where(r => r.LineType == "MAGFAC").Sum(r => r.LineTotal), booked.Where(r => r.LineType != "MAGFAC").Sum(r => r.LineTotal));
+            // The invoice row carries the invoice's VAT: the purchase code of 9 %.
+            var magfac = booked.Single(r => r.LineType == "MAGFAC");
+            Assert.Equal(("2", 9m, 13.08m), (magfac.LineKingVATCode, magfac.LineVATTarriff, magfac.LineTotal + magfac.LineVATTotal));
             Assert.Equal(new[] { "501" }, ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(invoiceID));
         }
 
