@@ -508,12 +508,11 @@ Public Class WorkflowRulesViewModel
                     If part.Contains("ManualLedgerNumber") Or part.Contains("LedgerNumber") Or part.Contains("CreditorNumber") Then
                         completeFilterCriteria = String.Format("{0}[{1}", completeFilterCriteria, part)
                     ElseIf part.Contains("InvoiceTotal") Then
-                        ' Commas become dots and quotes are dropped, so the amount is stored as a
-                        ' number. For example, "InvoiceTotal] Between('1000,50', '2000')" becomes
-                        ' "InvoiceTotal] Between('1000.50'. '2000')", then "InvoiceTotal]
-                        ' Between('1000.50', '2000')", and finally "InvoiceTotal] Between(1000.50,
-                        ' 2000)".
-                        completeFilterCriteria = String.Format("{0}[{1}", completeFilterCriteria, part.Replace(",", ".").Replace("'. '", "', '").Replace("'", "").Replace("InvoiceTotal].", "InvoiceTotal],"))
+                        ' The decimal comma of an amount (a comma between digits) becomes a dot
+                        ' and quotes are dropped, so the amount is stored as a number; the commas
+                        ' between values stay. For example, "InvoiceTotal] Between('1000,50',
+                        ' '2000')" becomes "InvoiceTotal] Between(1000.50, 2000)".
+                        completeFilterCriteria = String.Format("{0}[{1}", completeFilterCriteria, RegularExpressions.Regex.Replace(part, "(\d),(?=\d)", "$1.").Replace("'", ""))
                     Else
                         completeFilterCriteria = String.Format("{0}{1}", completeFilterCriteria, part)
                     End If

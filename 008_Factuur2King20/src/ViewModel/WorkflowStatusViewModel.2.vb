@@ -40,9 +40,9 @@ Namespace ViewModel
             If ExportToKingConfig.Instance.ApproverEditing = False OrElse ConfigRight.ManageWorkflow = True Then ' Als de gebruiker de fiatteur is, dan toont hij alleen de factuur, dan kan jij de factuur bewerken en fiatteren
                 ProcessType.Instance.ImportProcessType = ImportProcessType.ShowWorkflowInvoice
                 ExportToKingConfig.Instance.ImportProcessType = ImportProcessType.ShowWorkflowInvoice
-                If Me.AllInvoicesCollection.Where(Function(x) invoice.ID = x.ID).FirstOrDefault Is Nothing Then
+                If Me.AllInvoicesCollection.Where(Function(x) invoice.ID = x.ID).FirstOrDefault IsNot Nothing Then
                     Dim LInvoice1 = WorkflowApproveInvoice.GetToApproveInvoicesByKingConfigIDAllFieldsByInvoiceID(invoice.ID, False)
-                    ' An invoice missing from AllInvoicesCollection is loaded on its own by ID,
+                    ' A processed invoice (one in AllInvoicesCollection) is loaded on its own by ID,
                     ' and its status name is set to "Verwerkt" in memory only; nothing here saves
                     ' that change.
                     LInvoice1.FirstOrDefault.ApprovalStatus = "Verwerkt" 'Fiatteermodule, statusnaam verwerkt zetten zodat er geen fiatteurs meer kunnen fiatteren.

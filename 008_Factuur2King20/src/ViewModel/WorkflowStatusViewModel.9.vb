@@ -62,6 +62,7 @@ Namespace ViewModel
                 If invoicesSendToKing.Count > 0 Then
                     If Logging.IsLoggingEnabled() Then _logger.Info("     Check blocking invoices is enabled for this administration")
                     If Not IsBlockingInvoicesActive(KingConfig, ConfigurationTuple.AdministratieCode) Then
+                        UserIsExporting = False
                         Return True
                     End If
 
@@ -111,6 +112,7 @@ Namespace ViewModel
                                                 MessageBoxButton.OK,
                                                 MessageBoxImage.Error,
                                                 MessageBoxResult.OK)
+                        UserIsExporting = False
                         Return True
                     End If
 
