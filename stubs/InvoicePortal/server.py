@@ -137,7 +137,11 @@ class Handler(BaseHTTPRequestHandler):
 
 
 def multipart(files, describe):
-    # Each file part is followed by its JSON part, as the download callers read them.
+    # Each file part is followed by its JSON part, as the download callers read them. With nothing
+    # waiting, a failed result without a message: the callers read a multipart only on success and
+    # take that answer as "no new invoices" (a customer's: on to the next customer).
+    if not files:
+        return result(False)
     boundary = uuid.uuid4().hex
     body = b""
     for item in files:

@@ -1178,7 +1178,9 @@ namespace SELVINIA.Common.Model
                     KingVATCode = x.KingVATCode,
                     LedgerNumber = x.LedgerNumber,
                     PaymentDescription = x.PaymentDescription,
-                    PDFLocation = x.PDFLocation
+                    PDFLocation = x.PDFLocation,
+                    ProcessorQuestion = x.ProcessorQuestion,
+                    DirectDebitInvoice = x.DirectDebitInvoice == true
                 })
                 .ToList();
             }

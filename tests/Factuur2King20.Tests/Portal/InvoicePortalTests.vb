@@ -117,17 +117,32 @@ Namespace Portal
         End Function
 
         ''' <summary>
-        ''' An exported invoice with an approval row of approver Anna, sent for approval as
-        ''' GenerateInvoiceForPortalAsync sends it (the JSON part with the fields AddInvoiceToContent
-        ''' fills that the portal files it under), its result handled by ProcessSyncResult.
+        ''' A purchase invoice exported as KingFeedbackViewModel leaves it (Geexporteerd: in approval)
+        ''' with an approval row of approver Anna.
         ''' </summary>
-        Private Async Function SendForApproval() As Task(Of WorkflowApproveInvoice)
-            Dim Invoice = Data.Invoice("P-200", 121D, 21D)
+        Private Function InApproval(Number As String, Total As Decimal, VAT As Decimal) As Invoice
+            Dim Invoice = Data.Invoice(Number, Total, VAT)
             Data.Export(Invoice)
-            Dim UserID = User.SaveUser(New User With {.UserName = "Anna", .UserEmail = "anna@example.nl", .Password = "", .WorkflowUser = True}, True)
-            Call New WorkflowApprover().SaveWorkflowApprover(New WorkflowApprover With {.WorkflowApproverName = "Anna", .WorkflowApproverEmail = "anna@example.nl", .UserID = UserID, .isActive = True, .KingConfigID = Data.Config.ID, .ApproverGUID = "anna-guid"})
-            MatchApproversToInvoice.SaveOrUpdateWorkflowApproveInvoice(New WorkflowApproveInvoice With {.InvoiceID = Invoice.ID, .ApproverID = WorkflowApprover.GetWorkflowApproversByKingConfigID(CInt(Data.Config.ID)).Single.ID, .ApprovalStatus = ApproveInvoiceStatus.Nieuw, .ApproveOrder = 1, .MatchingRules = 1})
+            Invoice.InvoiceType = "CRED"
+            Invoice.FactuurStatus = SELVINIA.Enums.Enums.InvoiceStatus.Geexporteerd
+            Invoice.UpdateInvoice(Invoice, True, False, False, Nothing)
+            If AnnaID = 0 Then
+                Dim UserID = User.SaveUser(New User With {.UserName = "Anna", .UserEmail = "anna@example.nl", .Password = "", .WorkflowUser = True}, True)
+                Call New WorkflowApprover().SaveWorkflowApprover(New WorkflowApprover With {.WorkflowApproverName = "Anna", .WorkflowApproverEmail = "anna@example.nl", .UserID = UserID, .isActive = True, .KingConfigID = Data.Config.ID, .ApproverGUID = "anna-guid"})
+                AnnaID = WorkflowApprover.GetWorkflowApproversByKingConfigID(CInt(Data.Config.ID)).Single.ID
+            End If
+            MatchApproversToInvoice.SaveOrUpdateWorkflowApproveInvoice(New WorkflowApproveInvoice With {.InvoiceID = Invoice.ID, .ApproverID = AnnaID, .ApprovalStatus = ApproveInvoiceStatus.Nieuw, .ApproveOrder = 1, .MatchingRules = 1})
+            Return Invoice
+        End Function
+        Private AnnaID As Long
 
+        ''' <summary>
+        ''' An invoice in approval (by default P-200) sent for approval as GenerateInvoiceForPortalAsync
+        ''' sends it (the JSON part with the fields AddInvoiceToContent fills that the portal files it
+        ''' under), its result handled by ProcessSyncResult.
+        ''' </summary>
+        Private Async Function SendForApproval(Optional Invoice As Invoice = Nothing) As Task(Of WorkflowApproveInvoice)
+            Invoice = If(Invoice, InApproval("P-200", 121D, 21D))
             Dim Rows = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(Invoice.ID, True, False, Sync.GetSELVINIAAdminID(CInt(Data.Config.ID)), False).Where(Function(x) x.ApproverName <> "F2KADMIN").ToList
             Dim Content As New MultipartFormDataContent
             InvoicePortalSync.AddPDFToContent(Content, Invoice, PortalStandIn.Account)
@@ -183,6 +198,37 @@ Namespace Portal
             Assert.Equal((50, 99, True), (OnPortal.Value(Of Integer)("InvoiceStatus"), OnPortal("Approvals").Single.Value(Of Integer)("ApprovalStatus"), OnPortal("Approvals").Single.Value(Of Boolean)("Archived")))
         End Function
 
+        <Fact>
+        Public Async Function AnInvoiceWhoseUploadFailedIsSentOnTheNextRefreshAndAFinishedOneIsNot() As Task
+            ' P-200 went to the portal and was finished (WorkflowStatusViewModel's unblock); the upload of P-300 failed.
+            Dim Finished = Await SendForApproval()
+            Call New Invoice().UpdateInvoiceStatus(Finished.InvoiceID, SELVINIA.Enums.Enums.InvoiceStatus.GedeblokkeerdInKing)
+            InApproval("P-300", 242D, 42D)
+
+            ' The dashboard's refresh (SendMissingInvoicesToPortal) picks P-300 with what the upload sends.
+            Dim Missing = Function() New WorkflowApproveInvoice().GetNotSyncedInvoiceIDsByKingConfigID(Data.Config.ID, Sync.GetSELVINIAAdminID(CInt(Data.Config.ID)))
+            Dim Failed = Missing().Single
+            Assert.Equal(("P-300", 242D, 42D), (Failed.ExternalInvoiceID, Failed.InvoiceTotal.GetValueOrDefault, Failed.InvoiceVATTotal.GetValueOrDefault))
+            Assert.False(String.IsNullOrWhiteSpace(Failed.FAingelezen))
+            Await SendForApproval(Failed)
+            Assert.Empty(Missing())
+        End Function
+
+        <Fact>
+        Public Async Function AnApproverChangeThatCouldNotBeSentIsSentOnTheNextRefresh() As Task
+            Dim Row = Await SendForApproval()
+            ' SaveApproverRowCommand_Execute stored the change marked for the portal; sending it failed.
+            Row.Comments = "graag voor vrijdag"
+            Row.SyncToPortal = True
+            WorkflowApproveInvoice.UpdateApproveInvoice(Row, Row.LastUpdated)
+
+            ' The dashboard's refresh (SendMissingUpdatedStatusSetToPortal, PrepareAndSendUpdatedApproveInvoiceToPortalAsync).
+            Dim Pending = New WorkflowApproveInvoice().GetUpdatedInvoiceIDsByKingConfigID(CInt(Data.Config.ID)).Single
+            Dim Rows = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(Pending.InvoiceID, True, True, Sync.GetSELVINIAAdminID(CInt(Data.Config.ID)), False).Where(Function(x) Not x.Archived).ToList
+            Assert.True((Await Sync.SetInvoiceApprovalStatusAsync(PortalStandIn.Account, PortalStandIn.Password, Rows, Pending.ApproveInvoiceGUID, Data.Messages, Splash)).Success)
+            Assert.Equal("graag voor vrijdag", Portal.State()("Invoices")(Row.ApproveInvoiceGUID)("Approvals").Single.Value(Of String)("Comments"))
+        End Function
+
         ''' <summary>
         ''' A download as FetchCustomerInvoicesAsync / FetchGo2UBLInvoicesAsync reads it (each file
         ''' part followed by its JSON part), each file written into the folder as the savers write
@@ -224,6 +270,9 @@ Namespace Portal
             Assert.True(Await Sync.SendCustomerInvoiceReceivedAsync(PortalStandIn.Account, PortalStandIn.Password, Purchase.Value(Of String)("InvoiceGUID"), Data.Messages, Splash))
 
             Assert.Equal(1, Await Sync.GetUploadedInvoicesCountAsync(PortalStandIn.Account, PortalStandIn.Password, Data.Config.AdministratieCode, Data.Messages, Splash))
+            ' A second download with no purchase invoice waiting ends quietly: no new invoices.
+            Dim Again = Await Sync.GetCustomerInvoicesAsync(PortalStandIn.Account, PortalStandIn.Password, HotFolder, Data.Config.AdministratieCode, 1, Data.Messages, Splash)
+            Assert.Equal((False, 0), (Again.Success, Data.Messages.Shown.Count))
         End Function
 
         <Fact>
@@ -243,6 +292,9 @@ Namespace Portal
             Next
 
             Assert.Equal(0, Await Sync.GetGo2UBLInvoicesCountAsync(Go2UBL, "geheim", Data.Config.AdministratieCode, Data.Messages, Splash))
+            ' A second download with nothing waiting: no error message, StartScreenViewModel's "no new invoices".
+            Dim Again = Await Sync.GetGo2UBLInvoicesAsync(Go2UBL, "geheim", UBLFolder, Data.Config.AdministratieCode, Data.Messages, Splash)
+            Assert.Equal((False, True, 0), (Again.Success, String.IsNullOrWhiteSpace(Again.ErrorMessage), Data.Messages.Shown.Count))
         End Function
 
         <Fact>

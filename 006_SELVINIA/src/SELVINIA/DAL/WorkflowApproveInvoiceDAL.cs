@@ -439,18 +439,20 @@ namespace SELVINIA.DAL
                     var approvals = m_DataContext.GetTable<SQL.ApproveInvoice>();
                     var invoices = m_DataContext.GetTable<SQL.BatchScannedInvoice>();
 
-                    // Invoices for this config that have at least one approval with a non-blank
-                    // GUID still waiting for portal sync (SyncToPortal false). Only CRED and UBL
-                    // invoice types are included. The admin approver's rows, status 99 rows and
-                    // invoices with FactuurStatus 4 do not qualify. A null SyncToPortal does not
+                    // Invoices for this config in approval (FactuurStatus 4, Geexporteerd, as the
+                    // export leaves them) that are not on the portal yet: none of their approvals
+                    // holds the portal's invoice GUID (ProcessSyncResult stores it on the rows it
+                    // sent; a forwarded row gets none, so one row without it is no sign). Only CRED
+                    // and UBL invoice types are included. The admin approver's rows, status 99 rows
+                    // and rows with SyncToPortal true do not qualify. A null SyncToPortal does not
                     // equal false in SQL, so such rows are not picked up.
                     queryapproveinvoices = (from x in
                                                 (from approvers in approvals
                                                  join invoice in invoices
                                                  on approvers.InvoiceID equals invoice.ID
                                                  where invoice.KingConfigID == KingConfigID
-                                                 && (approvers.ApproveInvoiceGUID != null && approvers.ApproveInvoiceGUID.Trim() != string.Empty)
-                                                 && invoice.FactuurStatus != 4
+                                                 && !approvals.Any(a => a.InvoiceID == invoice.ID && a.ApproveInvoiceGUID != null && a.ApproveInvoiceGUID.Trim() != string.Empty)
+                                                 && invoice.FactuurStatus == 4
                                                  && approvers.ApprovalStatus != 99
                                                  && approvers.ApproverID != SELVINIAAdminID
                                                  && approvers.SyncToPortal == false
@@ -474,12 +476,15 @@ namespace SELVINIA.DAL
                                                 InvoiceDescription = x.InvoiceDescription,
                                                 InvoiceTotal = ConvertDecimalField(x.Total, x.InvoiceTotal),
                                                 InvoiceVATTarriff = ConvertDecimalField(x.VATTarriff, x.InvoiceVATTarriff),
+                                                InvoiceVATTotal = ConvertDecimalField(x.VATTotal, x.InvoiceVATTotal),
                                                 JournalRowDescription = x.JournalRowDescription,
                                                 KingVATCode = x.KingVATCode,
                                                 LedgerNumber = x.LedgerNumber,
                                                 PaymentDescription = x.PaymentDescription,
                                                 PDFLocation = x.PDFLocation,
-                                                KingPDFLocation = x.KingPDFLocation
+                                                KingPDFLocation = x.KingPDFLocation,
+                                                ProcessorQuestion = x.ProcessorQuestion,
+                                                DirectDebitInvoice = x.DirectDebitInvoice
                                             }).Distinct().ToList();
                 }
                 catch (Exception)
@@ -492,8 +497,8 @@ namespace SELVINIA.DAL
         }
 
         /// <summary>
-        /// Returns GUID and invoice pairs for approvals already flagged SyncToPortal. Distinct
-        /// removes repeats caused by the join.
+        /// Returns GUID and invoice pairs for approvals already flagged SyncToPortal, of invoices
+        /// in approval (FactuurStatus 4, Geexporteerd). Distinct removes repeats caused by the join.
         /// </summary>
         public static List<WorkflowApproveInvoiceDAL> GetUpdatedInvoiceIDsByKingConfigID(int KingConfigID)
         {
@@ -512,7 +517,7 @@ namespace SELVINIA.DAL
                                                  on approvers.InvoiceID equals invoice.ID
                                                  where invoice.KingConfigID == KingConfigID
                                                  && approvers.SyncToPortal == true
-                                                 && invoice.FactuurStatus != 4
+                                                 && invoice.FactuurStatus == 4
                                                  orderby invoice.ID
                                                  select approvers)
                                             select new WorkflowApproveInvoiceDAL
