@@ -12,10 +12,11 @@ Public Class SecondScreen
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        If ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ImportInvoice Then
-            ' Only these four process types get content; any other type leaves the column empty.
+        If ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ImportInvoice OrElse ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ImportUBLInvoice OrElse ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.EditWorkflowInvoice Then
+            ' The field panel the check screen shows for the process type (CheckInvoice.xaml.vb); a shown
+            ' workflow invoice's panel (CheckInvoiceFields_ShowInvoice) has none here, so its column stays empty.
             CheckInvoiceFieldsColumn.Content = New CheckInvoiceFields
-        ElseIf ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ImportSalesInvoice Then
+        ElseIf ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ImportSalesInvoice OrElse ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ImportUBLSalesInvoice Then
             CheckInvoiceFieldsColumn.Content = New CheckInvoiceFields_SalesInvoices
         ElseIf ProcessType.Instance.ImportProcessType = SELVINIA.Enums.Enums.ImportProcessType.ApproveInvoice Then
             CheckInvoiceFieldsColumn.Content = New CheckInvoiceFields_Approval
