@@ -48,10 +48,11 @@ namespace SELVINIA.Common
             }
 
             int BTWSoort = 0;
-            // BtwSoort selects cost VAT (1) for purchase invoices (PDF and UBL) and expense claims
-            // and delivery VAT (2) for all other process types. The same split decides whether
+            // BtwSoort selects cost VAT (1) for purchase invoices (PDF and UBL, and the workflow's
+            // approval, shown and edited invoices) and expense claims and delivery VAT (2) for all
+            // other process types. The same split decides whether
             // the creditor's or the debtor's default is read further down.
-            if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+            if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim || ProcessType.Instance.ImportProcessType == ImportProcessType.ApproveInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ShowWorkflowInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.EditWorkflowInvoice)
             {
                 //BTWKosten
                 BTWSoort = 1;
@@ -94,11 +95,11 @@ namespace SELVINIA.Common
                             if (!string.IsNullOrWhiteSpace(CreditorNumber))
                             {
                                 string KingVATCode = null;
-                                // Purchase invoices and expense claims look up the creditor's
+                                // Purchase invoices (workflow ones included) and expense claims look up the creditor's
                                 // default through GetDefaultKingVATCode, and every other process
                                 // type the debtor's through GetDefaultKingVATCodeSalesInvoice.
                                 // This mirrors the BtwSoort choice above.
-                                if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim)
+                                if (ProcessType.Instance.ImportProcessType == ImportProcessType.ImportInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ImportUBLInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ExpenseClaim || ProcessType.Instance.ImportProcessType == ImportProcessType.ApproveInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.ShowWorkflowInvoice || ProcessType.Instance.ImportProcessType == ImportProcessType.EditWorkflowInvoice)
                                 {
                                     KingVATCode = GetDefaultKingVATCode(CreditorNumber.Trim());
                                 }

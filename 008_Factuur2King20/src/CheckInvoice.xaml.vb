@@ -258,7 +258,7 @@ Public Class CheckInvoice
             ' A WorkflowInvoice host marks the second screen as loaded and hides the Normal layout
             ' item.
             If TypeOf thisWindow Is WorkflowInvoice Then
-                SecondScreenLoaded = True
+                CType(Me.DataContext, ViewModel.CheckInvoiceViewModel).SecondScreenLoaded = True
 
                 layoutNormal.IsVisible = False
             End If

@@ -85,7 +85,7 @@ namespace SELVINIA.Tests.King
         }
 
         [Fact]
-        public void AUblPurchaseInvoicesRowTakesAPurchaseCodeTheCheckScreenOffers()
+        public void AUblOrWorkflowPurchaseInvoicesRowTakesAPurchaseCodeTheCheckScreenOffers()
         {
             ProcessType.Instance.ImportProcessType = ImportProcessType.ImportUBLInvoice;
             KingRows.Ledger(10, "1510", "BTW");
@@ -97,6 +97,10 @@ namespace SELVINIA.Tests.King
             string code = new KingDatabase().GetKingVATCodeRow(21m, "1001", false);
             Assert.Equal("776", code);
             Assert.Contains(code, KingDatabase.LoadKingVATCodes(ImportProcessType.ImportUBLInvoice).Select(c => c.vatcode));
+
+            // An edited workflow invoice, as the dashboard opens it, is a purchase invoice too.
+            ProcessType.Instance.ImportProcessType = ImportProcessType.EditWorkflowInvoice;
+            Assert.Equal("776", new KingDatabase().GetKingVATCodeRow(21m, "1001", false));
         }
     }
 
