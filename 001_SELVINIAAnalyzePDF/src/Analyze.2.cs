@@ -292,9 +292,8 @@ namespace SELVINIA.AnalyzePDF
                 decimal LineExtensionBasePriceAmount = 0;
                 if (line != null)
                 {
-                    // The line ID must be numeric text, because Convert.ToInt32 parses it
-                    // directly.
-                    lineid = Convert.ToInt32(GetXElementValueOrEmptyString(line, "ID", cbcNamespace));
+                    // A line ID that is not numeric text, or is empty, leaves lineid at 0.
+                    int.TryParse(GetXElementValueOrEmptyString(line, "ID", cbcNamespace), out lineid);
                     // The invoiced quantity is stored in this variable and mapped to
                     // InvoicedQuantity below.
                     InvoiceLineNetAmount = GetXElementValueOrEmptyDecimal(line, "InvoicedQuantity", cbcNamespace);

@@ -32,6 +32,8 @@ namespace SELVINIA.Tests.AnalyzePDF
             var lines = Analyze.GetItemLinesFromUBL(Ubl("<cbc:ID>240457</cbc:ID>" + string.Format(line, 1) + string.Format(line, 2)));
 
             Assert.Equal(new[] { 1, 2 }, lines.Select(l => l.LineID));
+            // The schema allows a line ID that is no number; the line is still read.
+            Assert.Equal(new[] { 0 }, Analyze.GetItemLinesFromUBL(Ubl(string.Format(line, "A1"))).Select(l => l.LineID));
             var first = lines[0];
             Assert.Equal((3m, 12.50m, 37.50m), (first.InvoicedQuantity, first.PriceAmount, first.LineExtensionAmount));
             Assert.Equal((21m, 37.50m, 7.88m), (first.ItemTaxPercentage, first.TaxableAmount, first.TaxAmount));
