@@ -121,7 +121,7 @@ namespace SELVINIA.AnalyzePDF
                             // token.
                             if (!match_invoicenumbertext.Success && match_invoicenumbertextnospaces.Success)
                             {
-                                invoicenumbertext = invoicenumbertext.Replace(match_invoicenumbertextnospaces.Value, "").Replace(" ", "");
+                                invoicenumbertext = invoicenumbertext.Replace(" ", "").Replace(match_invoicenumbertextnospaces.Value, "");
                             }
 
                             foreach (var text in invoicenumbertext.Split(Convert.ToChar(" ")))
@@ -327,8 +327,9 @@ namespace SELVINIA.AnalyzePDF
                                 {
                                     // Among several amounts on total lines, a negative one
                                     // replaces the current total only if it is lower, and a
-                                    // positive one only if it is higher. So the total moves toward
-                                    // the largest amount in that direction.
+                                    // positive one only if it is higher; on a credit invoice a
+                                    // positive one is compared as negative. So the total moves
+                                    // toward the largest amount in that direction.
                                     if (word.Contains("-"))
                                     {
                                         if (SELVINIA.Helpers.CleanUp.ConvertToCurrency(word) < invoice.InvoiceTotal)
@@ -344,7 +345,7 @@ namespace SELVINIA.AnalyzePDF
                                     }
                                     else
                                     {
-                                        if (SELVINIA.Helpers.CleanUp.ConvertToCurrency(word) > invoice.InvoiceTotal)
+                                        if (IsCreditInvoice() ? -Math.Abs(SELVINIA.Helpers.CleanUp.ConvertToCurrency(word)) < invoice.InvoiceTotal : SELVINIA.Helpers.CleanUp.ConvertToCurrency(word) > invoice.InvoiceTotal)
                                         {
                                             decimal decnew = SELVINIA.Helpers.CleanUp.ConvertToCurrency(word);
                                             if (IsCreditInvoice() && decnew > 0)
@@ -513,20 +514,20 @@ namespace SELVINIA.AnalyzePDF
                         // DateTime.TryParse reads. A replacement only applies when the name is
                         // followed by a space.
                         var invoicedate = match_spaces.Value.ToLower()
-                            .Replace("januar ", "januari")
-                            .Replace("janvier ", "januari")
-                            .Replace("februar ", "februari")
-                            .Replace("février ", "februari")
-                            .Replace("mars ", "maart")
-                            .Replace("avril ", "april")
-                            .Replace("mai ", "mei")
-                            .Replace("juin ", "juni")
-                            .Replace("août ", "augustus")
-                            .Replace("septembre ", "september")
-                            .Replace("octobre ", "oktober")
-                            .Replace("novembre ", "november")
-                            .Replace("dezember ", "december")
-                            .Replace("décembre ", "december");
+                            .Replace("januar ", "januari ")
+                            .Replace("janvier ", "januari ")
+                            .Replace("februar ", "februari ")
+                            .Replace("février ", "februari ")
+                            .Replace("mars ", "maart ")
+                            .Replace("avril ", "april ")
+                            .Replace("mai ", "mei ")
+                            .Replace("juin ", "juni ")
+                            .Replace("août ", "augustus ")
+                            .Replace("septembre ", "september ")
+                            .Replace("octobre ", "oktober ")
+                            .Replace("novembre ", "november ")
+                            .Replace("dezember ", "december ")
+                            .Replace("décembre ", "december ");
                         if (DateTime.TryParse(invoicedate, out var invoicedatetime))
                         {
                             if (invoicedatetime <= DateTime.Now.AddMonths(1) && invoicedatetime.Year > 2010)
@@ -556,20 +557,20 @@ namespace SELVINIA.AnalyzePDF
                     if (match.Success && DateSentenceDoesNotContainExcludedWords(textline))
                     {
                         var invoicedate = string.Format("{0} {1}", match.Value, DateTime.Now.Year).ToLower()
-                            .Replace("januar ", "januari")
-                            .Replace("janvier ", "januari")
-                            .Replace("februar ", "februari")
-                            .Replace("février ", "februari")
-                            .Replace("mars ", "maart")
-                            .Replace("avril ", "april")
-                            .Replace("mai ", "mei")
-                            .Replace("juin ", "juni")
-                            .Replace("août ", "augustus")
-                            .Replace("septembre ", "september")
-                            .Replace("octobre ", "oktober")
-                            .Replace("novembre ", "november")
-                            .Replace("dezember ", "december")
-                            .Replace("décembre ", "december");
+                            .Replace("januar ", "januari ")
+                            .Replace("janvier ", "januari ")
+                            .Replace("februar ", "februari ")
+                            .Replace("février ", "februari ")
+                            .Replace("mars ", "maart ")
+                            .Replace("avril ", "april ")
+                            .Replace("mai ", "mei ")
+                            .Replace("juin ", "juni ")
+                            .Replace("août ", "augustus ")
+                            .Replace("septembre ", "september ")
+                            .Replace("octobre ", "oktober ")
+                            .Replace("novembre ", "november ")
+                            .Replace("dezember ", "december ")
+                            .Replace("décembre ", "december ");
                         if (DateTime.TryParse(invoicedate, out var invoicedatetime))
                         {
                             if (invoicedatetime <= DateTime.Now.AddMonths(1) && invoicedatetime.Year > 2010)
@@ -621,7 +622,7 @@ namespace SELVINIA.AnalyzePDF
             foreach (var line in SplitInvoiceLines.Skip(1))
             {
                 // Matches ISO-like dates such as 2024-03-15.
-                Regex rx_DateFormat3 = new Regex(@"\d{4}\-(0?[1-9]|1[012])\-(0?[1-9]|[12][0-9]|3[01])*");
+                Regex rx_DateFormat3 = new Regex(@"\d{4}\-(0?[1-9]|1[012])\-(3[01]|[12][0-9]|0?[1-9])*");
                 Match match_DateFormat3 = rx_DateFormat3.Match(line);
                 if (match_DateFormat3.Success && DateSentenceDoesNotContainExcludedWords(line))
                 {

@@ -27,6 +27,7 @@ namespace SELVINIA.Tests.AnalyzePDF
         [InlineData("Totaal EUR 1,210.00", 1210.00)]
         [InlineData("Subtotaal 2.000,00|Totaal 1.210,00|Te betalen 1.210,00", 1210.00)]
         [InlineData("Totaal 45,50-", -45.50)]
+        [InlineData("Creditnota|Totaal 100,00|Totaal 40,00", -100.00)]
         public void TheTotalIsTheLargestAmountOnATotalLine(string lines, double total)
         {
             Assert.Equal((decimal)total, Read(lines).InvoiceTotal);
@@ -38,6 +39,7 @@ namespace SELVINIA.Tests.AnalyzePDF
         [InlineData("Datum 15 februari 2024", "2024-02-15")]
         [InlineData("Vervaldatum 14-04-2024|Factuurdatum 15-03-2024", "2024-03-15")]
         [InlineData("Factuurdatum 01-01-2099|Datum 02-02-2024", "2024-02-02")]
+        [InlineData("Afgedrukt 2024-03-20", "2024-03-20")]
         public void TheInvoiceDateIsTheFirstLabelledDateThatIsNoDueDateNorInTheFuture(string lines, string date)
         {
             Assert.Equal(DateTime.Parse(date, System.Globalization.CultureInfo.InvariantCulture), Read(lines).InvoiceDate);
