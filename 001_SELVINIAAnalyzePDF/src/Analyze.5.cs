@@ -73,8 +73,8 @@ namespace SELVINIA.AnalyzePDF
                             if (foundvattotal > 0 && FoundDecimalsList.Contains(DecimalTotal + foundvattotal))
                             {
                                 // These three rows are added before the total check below. If that
-                                // check fails they stay in FoundInvoiceVATRows and the loops go
-                                // on.
+                                // check fails they are removed from FoundInvoiceVATRows and the
+                                // loops go on.
                                 AddNewFoundInvoiceRow(matcheshigh.InvoiceTotal, matcheshigh.InvoiceVATTarriff, matcheshigh.InvoiceVATTotal, false, invoice.CreditorNumber, _kingdatabase);
                                 AddNewFoundInvoiceRow(matcheslow.InvoiceTotal, matcheslow.InvoiceVATTarriff, matcheslow.InvoiceVATTotal, false, invoice.CreditorNumber, _kingdatabase);
                                 AddNewFoundInvoiceRow(foundvattotal, 0, 0, false, invoice.CreditorNumber, _kingdatabase);
@@ -92,6 +92,7 @@ namespace SELVINIA.AnalyzePDF
                                         return FoundVATTotal;
                                     }
                                 }
+                                FoundInvoiceVATRows.RemoveRange(FoundInvoiceVATRows.Count - 3, 3);
                             }
                         }
                         // Net-only check. For example, 100 + 50 = 150 must appear in the text.
@@ -124,7 +125,7 @@ namespace SELVINIA.AnalyzePDF
                     {
                         countedtotal = countedtotal + matcheslow.InvoiceTotal + matcheslow.InvoiceVATTotal;
 
-                        AddNewFoundInvoiceRow(null, matcheslow.InvoiceVATTarriff, matcheslow.InvoiceTotal, false, invoice.CreditorNumber, _kingdatabase);
+                        AddNewFoundInvoiceRow(matcheslow.InvoiceTotal, matcheslow.InvoiceVATTarriff, matcheslow.InvoiceVATTotal, false, invoice.CreditorNumber, _kingdatabase);
                         invoice.FoundInvoiceVATRows = FoundInvoiceVATRows;
                     }
                     // A low match also counts when its net and its VAT each appear separately in
@@ -268,8 +269,8 @@ namespace SELVINIA.AnalyzePDF
                     foreach (string splitline in SplitInvoiceLines)
                     {
                         // The \b word boundaries stop a reference such as 123 from matching inside
-                        // 41234. The reference text is used as the regex pattern as it stands.
-                        Regex r = new Regex( string.Format( @"\b{0}\b",  journalrow.reference ) );
+                        // 41234. The reference text is escaped before it is used in the pattern.
+                        Regex r = new Regex( string.Format( @"\b{0}\b",  Regex.Escape(journalrow.reference) ) );
                         Match m = r.Match(splitline);
                          
                         if (m.Success)

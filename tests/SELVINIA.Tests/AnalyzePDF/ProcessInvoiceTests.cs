@@ -36,6 +36,13 @@ namespace SELVINIA.Tests.AnalyzePDF
             // Two rates: one VAT row each, with the purchase VAT code of its rate.
             Assert.Equal(new[] { "100,00 21,00 21,00 1", "50,00 9,00 4,50 2" },
                 invoice.FoundInvoiceVATRows.Select(r => $"{r.InvoiceLineTotal:N2} {r.InvoiceVATTarriff:N2} {r.InvoiceVATTotal:N2} {r.KingVATCode}"));
+
+            // Rows tried with a third amount that do not add up to the total are not kept beside
+            // the rows that fit.
+            invoice = Read(Pdf(new[] { "Leverancier BV", "Factuurnummer: 240457", "Factuurdatum: 15-03-2024", "Schroeven 100,00", "Bouten 50,00",
+                "Subtotaal 150,00", "BTW 21% over 100,00 21,00", "BTW 9% over 50,00 4,50", "Vracht 10,00", "Bedrag 185,50", "Totaal te betalen 200,00" }));
+            Assert.Equal(new[] { "100,00 21,00 21,00 1", "50,00 9,00 4,50 2" },
+                invoice.FoundInvoiceVATRows.Select(r => $"{r.InvoiceLineTotal:N2} {r.InvoiceVATTarriff:N2} {r.InvoiceVATTotal:N2} {r.KingVATCode}"));
         }
 
         [Theory]
