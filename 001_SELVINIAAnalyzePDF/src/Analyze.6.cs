@@ -175,9 +175,9 @@ namespace SELVINIA.AnalyzePDF
                 System.Text.RegularExpressions.Match matchEUAsString = EUVATPatternRegex.Match(removespacestoolittlevat);
                 if (matchNetherlanAsString.Success)
                 {
-                    // Unlike the first pass, this compares against OwnVATID without removing dots,
-                    // so a dotted own number is excluded only through the Contains check.
-                    if ((matchNetherlanAsString.Value != KingConfiguration.OwnVATID) && !KingConfiguration.OwnVATID.Contains(matchNetherlanAsString.Value.Replace(" ", "")))
+                    // As in the first pass, both sides are compared with dots and spaces removed,
+                    // so a dotted own number is also excluded.
+                    if ((matchNetherlanAsString.Value.Replace(".", "").Replace(" ", "") != KingConfiguration.OwnVATID.Replace(".", "").Replace(" ", "")) && !KingConfiguration.OwnVATID.Contains(matchNetherlanAsString.Value.Replace(".", "").Replace(" ", "")))
                     {
                         invoice.VATNumber = matchNetherlanAsString.Value.Replace(" ", "");
                         try
