@@ -8,6 +8,7 @@ using Microsoft.VisualBasic;
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Globalization;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Windows;
@@ -169,7 +170,7 @@ namespace SELVINIA.AnalyzePDF
                         {
                             // A blank or null city matches any non-null line, because IndexOf with
                             // an empty string returns 0. A null entry in the lines throws here.
-                            if (SplitInvoiceLines.Any(x => x.IndexOf(debtor.city, StringComparison.OrdinalIgnoreCase) >= 0))
+                            if (SplitInvoiceLines.Any(x => x.IndexOf(debtor.city ?? string.Empty, StringComparison.OrdinalIgnoreCase) >= 0))
                             {
                                 invoice.CreditorNumber = debtor.companyid;
                                 invoice.CustomerName = debtor.companyname;
@@ -295,8 +296,8 @@ namespace SELVINIA.AnalyzePDF
         }
 
         /// <summary>
-        /// Dots are turned into commas before conversion, so "12.50" is read as 12,50. This only
-        /// gives 12.5 under a culture that uses a comma as its decimal separator. A missing
+        /// Commas are turned into dots and the value is read with the invariant culture, so both
+        /// "12.50" and "12,50" give 12.5 whatever the current culture is. A missing
         /// element, or any conversion failure, returns 0, which cannot be told apart from a real
         /// zero.
         /// </summary>
@@ -309,7 +310,7 @@ namespace SELVINIA.AnalyzePDF
                 XElement ele = pElement.Element(ns + pstrElementName);
                 if (ele != null)
                 {
-                    dctRetVal = Convert.ToDecimal(ele.Value.Replace(".", ","));
+                    dctRetVal = Convert.ToDecimal(ele.Value.Replace(",", "."), CultureInfo.InvariantCulture);
                 }
             }
             catch (Exception ex)
