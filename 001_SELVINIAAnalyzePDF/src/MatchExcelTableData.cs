@@ -118,14 +118,14 @@ namespace SELVINIA.AnalyzePDF
                                 }
                                 hasColumnNames = false;
                             }
-                            // The Dutch header words are tested only until the first table row is
-                            // accepted, but the English words and "factuurtotaal" are tested on
-                            // every row, so a matching item value also drops that row.
+                            // The Dutch and English header words are tested only until the first
+                            // table row is accepted, but "factuurtotaal" is tested on every row,
+                            // so a matching item value also drops that row.
                             if ((!columnNamesChecked && (tmpValue.ToLower().Contains("factuur") || tmpValue.ToLower().Contains("uw referentie") || tmpValue.ToLower().Contains("contactpersoon") || tmpValue.ToLower().Contains("klantnummer") ||
                             tmpValue.ToLower().Contains("factuurdatum") || tmpValue.ToLower().Contains("besteldatum") || tmpValue.ToLower().Contains("pagina") || tmpValue.ToLower().Contains("klant") ||
                             tmpValue.ToLower().Contains("valuta") || tmpValue.ToLower().Contains("betalingsvoorwaarde") || tmpValue.ToLower().Contains("adres") || tmpValue.ToLower().Contains("bank") || tmpValue.ToLower().Contains("rekening") ||
                             tmpValue.ToLower().Contains("iban") || tmpValue.ToLower().Contains("verzend") || tmpValue.ToLower().Contains("blz"))) ||
-                            (tmpValue.ToLower().Contains("factuurtotaal") || tmpValue.ToLower().Contains("amount") || tmpValue.ToLower().Contains("invoice") || tmpValue.ToLower().Contains("contact") || tmpValue.ToLower().Contains("terms"))) {
+                            (tmpValue.ToLower().Contains("factuurtotaal") || (!columnNamesChecked && (tmpValue.ToLower().Contains("amount") || tmpValue.ToLower().Contains("invoice") || tmpValue.ToLower().Contains("contact") || tmpValue.ToLower().Contains("terms"))))) {
                                 // A matching row is treated as the header block just above the
                                 // table; hasColumnNames makes the next row's first cell prove it
                                 // is a column header row.
