@@ -13,13 +13,13 @@ namespace SELVINIA.Tests.King
     /// </summary>
     public class WarehouseAndProjectTests : KingTest
     {
-        private static void Receipt(int number, int daysAgo, decimal quantity, decimal? price, int pricePer, decimal discount = 0, decimal percentage = 0, int? fbGid = null)
+        private static void Receipt(int number, int daysAgo, decimal quantity, decimal? price, int pricePer, decimal discount = 0, decimal percentage = 0, int? fbGid = null, int? revenueGroup = 4)
         {
             KingRows.Add("tabMagazijnOntvangstHistKop", "MohkGid, MohkNummer, MohkMohaGidLeverancier, MohkOntvangstDatum, MohkFactuurnummer, MohkBoekstukNummer, MohkfbGid",
                 number, number, number, DateTime.Today.AddDays(-daysAgo), $"F{number}", number, fbGid);
             KingRows.Add("tabMagazijnOntvangstHistAdres", "MohaGid, MohaMohkGid, MohaNawFilNummer", number, number, "1001");
             KingRows.Add("tabMagazijnOntvangstHistRegel", "MohrMohkGid, MohrRegelnr, MohrAantal, MohrAantalInkoopEenheden, MohrInkoopprijs, MohrInkoopprijsPer, MohrArtKostprijsEx, MohrKortingBedrag, MohrKortingPercentage, MohrOpbrGrpNummer",
-                number, number % 10, quantity, 2m, price, pricePer, 5m, discount, percentage, 4);
+                number, number % 10, quantity, 2m, price, pricePer, 5m, discount, percentage, revenueGroup);
         }
 
         private static void Booking(int receipt, string journal, bool credit, decimal amount) =>
@@ -34,7 +34,7 @@ namespace SELVINIA.Tests.King
             KingRows.Add("tabDagboek", "DgbGID, DgbCode, DagboekSoort", 1, "MAG", 3, 2, "INK", 2, 3, "MEM", 5);
             Receipt(501, 3, 10m, 12.5m, 1, discount: 0.5m, percentage: 10m);
             Receipt(502, 3, 1m, 80m, 1);
-            Receipt(503, 3, 10m, null, 0, percentage: 10m, fbGid: 1);
+            Receipt(503, 3, 10m, null, 0, percentage: 10m, fbGid: 1, revenueGroup: null);
             Receipt(504, 60, 1m, 1m, 1);
             Booking(501, "MAG", true, 250m);
             Booking(501, "INK", false, 100m);
@@ -51,6 +51,8 @@ namespace SELVINIA.Tests.King
             Assert.Equal((150m, true), (open.StillToProcess, open.AlreadyBooked));
             // Per buying unit: the buying units and the cost price less the percentage.
             Assert.Equal((2m, 4.5m, 9m, "LEV", 0m, false), (unbooked.ReceivedStock, unbooked.BuyingPrice, unbooked.RowValue, unbooked.WareHouseReceiptType, unbooked.StillToProcess, unbooked.AlreadyBooked));
+            // A line without a revenue group has no buying ledger.
+            Assert.Null(unbooked.BuyingledgerNumber);
 
             var remaining = KingDatabase.GetRemainingForWarehouseReceipt("1001", "1600", Odbc, new List<string>());
             Assert.Equal(new[] { ("501", 100m), ("502", 80m) }, remaining.Select(r => (r.WarehouseReceiptID, decimal.Parse(r.RemainingTotal))));
