@@ -384,9 +384,9 @@ namespace SELVINIA.Common.Model
                     }
 
                     // The lookup failure is reported with the required-value text and does not
-                    // change the return value. ALLCREDITORS and ALLDEBTORS are exempt only from
-                    // the existence lookup; they still have to pass IsLong.
-                    if (!value.IsLong() || (!KingDatabase.CheckCreditorExists(value) && value != "ALLCREDITORS" && value != "ALLDEBTORS"))
+                    // change the return value. ALLCREDITORS and ALLDEBTORS are exempt from both
+                    // the numeric test and the existence lookup.
+                    if (value != "ALLCREDITORS" && value != "ALLDEBTORS" && (!value.IsLong() || !KingDatabase.CheckCreditorExists(value)))
                     {
                         AddError(PropertyName, "Veld moet een waarde bevatten.", false);
                     }

@@ -30,6 +30,9 @@ namespace SELVINIA.Tests.Common
             Assert.Equal(Required, invoice["CreditorNumber"]);
             invoice.IsNameValid("CreditorNumber", " ", false, false, null, false);
             Assert.Null(invoice["CreditorNumber"]);
+            // The keywords for all creditors are no creditor number and need none.
+            invoice.IsNameValid("CreditorNumber", "ALLCREDITORS");
+            Assert.Null(invoice["CreditorNumber"]);
 
             invoice.IsNameValid("PaymentDescription", new string('9', 25));
             Assert.NotNull(invoice["PaymentDescription"]);
