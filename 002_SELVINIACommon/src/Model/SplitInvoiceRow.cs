@@ -398,7 +398,7 @@ namespace SELVINIA.Common.Model
             SplitInvoiceRow newsplitrow = new SplitInvoiceRow()
             {
                 LineType = splitinvoicerowdal.LineType,
-                UserIsEditing = true,
+                UserIsEditing = false,
                 ID = splitinvoicerowdal.ID,
                 LineKingVATCode = splitinvoicerowdal.KingVATCode,
                 LineLedgerNumber = splitinvoicerowdal.LineLedgerNumber,
@@ -419,6 +419,7 @@ namespace SELVINIA.Common.Model
                 ProjectCategories = splitinvoicerowdal.ProjectCategories,
                 ProjectMutationNumber = splitinvoicerowdal.ProjectMutationNumber
             };
+            newsplitrow.UserIsEditing = true;
             return newsplitrow;
         }
 

@@ -84,6 +84,14 @@ namespace SELVINIA.Tests.Common
             Assert.True(edited.ApproverEdited);
             var change = JsonConvert.DeserializeObject<Changes[]>(edited.EditedSplitRowFields).Single(c => c.PropertyName == "LineLedgerNumber");
             Assert.Equal(new[] { "4100", "4200", "Jan Fiat" }, new[] { change.OldValue, change.NewValue, change.ApproverName });
+
+            // A new row comes back with the VAT it was stored with, not one worked out again.
+            var created = rows.CreateSplitInvoiceRow(new SplitInvoiceRow
+            {
+                DoNotPerformKingChecks = true, ScannedInvoiceID = invoiceID, LineLedgerNumber = "4100", LineTotal = 100m, LineVATTarriff = 21m,
+                LineVATTotal = 20.99m, LineKingVATCode = "2", RowDescription = "huur", LineType = "", RowBookingDate = DateTime.Today
+            });
+            Assert.Equal(20.99m, created.LineVATTotal);
         }
     }
 }
