@@ -337,7 +337,7 @@ namespace SELVINIA.ViewModel
                 }
                 else
                 {
-                    regex_string = new Regex(@"\b" + Regex.Escape(keyword) + @"\b", RegexOptions.IgnoreCase);
+                    regex_string = new Regex(@"(?<!\w)" + Regex.Escape(keyword) + @"(?!\w)", RegexOptions.IgnoreCase);
                 }
             }
             return regex_string;

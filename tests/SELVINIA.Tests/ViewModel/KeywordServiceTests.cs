@@ -79,6 +79,9 @@ namespace SELVINIA.Tests.ViewModel
             Assert.Null(RowKeyword("diesel"));
             Assert.Null(RowKeyword("vet"));
             Assert.Null(RowKeyword(" "));
+            // A word may end in a dot, as an abbreviation does.
+            Save("ROW", "BEVAT", "ca.", k => { k.SetLedger = true; k.LedgerNumber = "4800"; });
+            Assert.Equal("4800", RowKeyword("ca. 20 stuks"));
 
             // Without lines the invoice is left as it is.
             Save("INV", "BEVAT", "olie", k => { k.SetLedger = true; k.LedgerNumber = "4400"; });
