@@ -84,10 +84,10 @@ namespace SELVINIA.ViewModel
             set 
             { 
                 kingProject = value;
-                // The raised name is lower-case on purpose:
-                // NewProjectDialogViewModel_PropertyChanged matches exactly "kingProject", so
+                // The raised name is the property name:
+                // NewProjectDialogViewModel_PropertyChanged matches exactly "KingProject", so
                 // change both together or sub-projects stop reloading.
-                RaisePropertyChanged("kingProject");
+                RaisePropertyChanged("KingProject");
             }
         }
 
@@ -97,7 +97,7 @@ namespace SELVINIA.ViewModel
             set 
             { 
                 kingSubProject = value;
-                RaisePropertyChanged("kingSubProject");
+                RaisePropertyChanged("KingSubProject");
             }
         }
 
@@ -107,7 +107,7 @@ namespace SELVINIA.ViewModel
             set 
             { 
                 description = value;
-                RaisePropertyChanged("description");
+                RaisePropertyChanged("Description");
             }
         }
 
@@ -117,7 +117,7 @@ namespace SELVINIA.ViewModel
             set 
             { 
                 categories = value;
-                RaisePropertyChanged("categories");
+                RaisePropertyChanged("Categories");
             }
         }
 
@@ -128,7 +128,7 @@ namespace SELVINIA.ViewModel
             set
             {
                 kingProjectTariff = value;
-                RaisePropertyChanged("kingProjectTariff");
+                RaisePropertyChanged("KingProjectTariff");
 
                 // This yields null when no tariff in the loaded list has this code, such as when
                 // the list is still empty.
@@ -159,7 +159,7 @@ namespace SELVINIA.ViewModel
 
         private void NewProjectDialogViewModel_PropertyChanged(object sender, PropertyChangedEventArgs e)
         {
-            if (e.PropertyName == "kingProject")
+            if (e.PropertyName == "KingProject")
             {
                 // A null code leaves the current sub-project list and selection untouched. An
                 // empty string is not null and still triggers a reload.
