@@ -182,21 +182,24 @@ namespace SELVINIA.DAL
                             try
                             {
                                 string cmdText = "SELECT database_id FROM sys.databases WHERE Name = @name";
-                                SqlCommand cmd = new SqlCommand(cmdText, con);
-                                cmd.Parameters.AddWithValue("@name", con.Database);
-                                con.Open();
-                                // ExecuteScalar returns null when no row matches, and
-                                // Convert.ToInt32 turns that into 0. So "not found" and an id of 0
-                                // both lead to CREATE DATABASE.
-                                if (!(Convert.ToInt32(cmd.ExecuteScalar()) > 0))
+                                using (SqlConnection master = new SqlConnection(new SqlConnectionStringBuilder(ConnectionString) { InitialCatalog = "master" }.ConnectionString))
                                 {
-                                    // The database name is put in brackets with any ] doubled,
-                                    // because CREATE DATABASE cannot take a parameter. For
-                                    // example, a]b becomes [a]]b].
-                                    cmdText = "CREATE DATABASE [" + con.Database.Replace("]", "]]") + "]";
-                                    cmd = new SqlCommand(cmdText, con);
-                                    cmd.ExecuteScalar();
-                                    System.Console.WriteLine(string.Format("De database {0} is aangemaakt", con.Database));
+                                    SqlCommand cmd = new SqlCommand(cmdText, master);
+                                    cmd.Parameters.AddWithValue("@name", con.Database);
+                                    master.Open();
+                                    // ExecuteScalar returns null when no row matches, and
+                                    // Convert.ToInt32 turns that into 0. So "not found" and an id of 0
+                                    // both lead to CREATE DATABASE.
+                                    if (!(Convert.ToInt32(cmd.ExecuteScalar()) > 0))
+                                    {
+                                        // The database name is put in brackets with any ] doubled,
+                                        // because CREATE DATABASE cannot take a parameter. For
+                                        // example, a]b becomes [a]]b].
+                                        cmdText = "CREATE DATABASE [" + con.Database.Replace("]", "]]") + "]";
+                                        cmd = new SqlCommand(cmdText, master);
+                                        cmd.ExecuteScalar();
+                                        System.Console.WriteLine(string.Format("De database {0} is aangemaakt", con.Database));
+                                    }
                                 }
                             }
                             catch (Exception ex)
