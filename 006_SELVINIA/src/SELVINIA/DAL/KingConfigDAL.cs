@@ -912,6 +912,8 @@ namespace SELVINIA.DAL
                         PriceDiffLedgerNumber = defaultconfig.PriceDiffLedgerNumber,
 
                         ProjectKingDagboekCode = defaultconfig.ProjectKingDagboekCode,
+
+                        AnonimizeLogging = defaultconfig.AnonimizeLogging,
                     };
                     try
                     {
@@ -1081,6 +1083,8 @@ namespace SELVINIA.DAL
                         PriceDiffLedgerNumber = newConfig.PriceDiffLedgerNumber,
 
                         ProjectKingDagboekCode = newConfig.ProjectKingDagboekCode,
+
+                        AnonimizeLogging = newConfig.AnonimizeLogging ?? false,
                     };
                 }
                 return newConfigCreated;
