@@ -48,10 +48,10 @@ namespace PortalModel
         /// DataFormatString applies only when a display layer renders the value; on a string
         /// property no date formatting takes effect.
         /// </summary>
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public string InvoiceDate { get; set; }
 
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public string InvoiceDueDate { get; set; }
         public bool? DirectDebitInvoice { get; set; }
         public int InvoiceStatus { get; set; }
@@ -77,7 +77,7 @@ namespace PortalModel
 
         public string ApproveComments { get; set; }
         public string ApprovalStatus { get; set; }
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public DateTime ApproveBeforeDate { get; set; }
         public string ImageLocation { get; set; }
         public string ProcessorQuestion { get; set; }
