@@ -115,9 +115,9 @@ namespace PortalModel
         public string InvoiceGUID { get; set; }
 
         public string OnlinePDFLocation { get; set; }
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public DateTime AddedDate { get; set; }
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public DateTime LastUpdated { get; set; }
 
         public string InvoiceStatus { get; set; }
@@ -145,10 +145,10 @@ namespace PortalModel
 
         public string FileType { get; set; }
 
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public DateTime AddedDate { get; set; }
 
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public DateTime LastUpdated { get; set; }
         public bool Processed { get; set; }
 
