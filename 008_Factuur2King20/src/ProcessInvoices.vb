@@ -595,13 +595,12 @@ Public Class ProcessInvoices
                         ' CDate also follows the current culture and throws on an empty date.
                         customnewinvoice.InvoiceDate = CDate(journaalregel_rekening.InvoiceDate)
                         customnewinvoice.JournalRowDescription = journaalregel_rekening.jrdescription
-                        ' The dot is swapped for a comma before Convert.ToDecimal, which uses the
-                        ' current culture. "121.50" is read as 121.50 only when that culture's
-                        ' decimal separator is a comma.
-                        customnewinvoice.InvoiceTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceTotal.Replace(".", ","))
+                        ' A comma is swapped for a dot and the value is read with the invariant
+                        ' culture, so "121.50" is read as 121.50 whatever the current culture is.
+                        customnewinvoice.InvoiceTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceTotal.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
 
                         If String.IsNullOrWhiteSpace(customnewinvoice.KingVATCode) AndAlso Not String.IsNullOrWhiteSpace(journaalregel_rekening.KingVATCode) Then
-                            customnewinvoice.InvoiceVATTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceVATTotal.Replace(".", ","))
+                            customnewinvoice.InvoiceVATTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceVATTotal.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
                             customnewinvoice.KingVATCode = journaalregel_rekening.KingVATCode
                             customnewinvoice.InvoiceVATTarriff = KingDatabase.GetPercentage(journaalregel_rekening.KingVATCode)
                         End If
@@ -631,7 +630,7 @@ Public Class ProcessInvoices
                         customnewinvoice.VATNumber = journaalregel_rekening.VatNumber
                     ElseIf invoicerowcount = 2 Then
                         If String.IsNullOrWhiteSpace(customnewinvoice.KingVATCode) AndAlso Not String.IsNullOrWhiteSpace(journaalregel_rekening.KingVATCode) Then
-                            customnewinvoice.InvoiceVATTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceVATTotal.Replace(".", ","))
+                            customnewinvoice.InvoiceVATTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceVATTotal.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
                             customnewinvoice.KingVATCode = journaalregel_rekening.KingVATCode
                             customnewinvoice.InvoiceVATTarriff = KingDatabase.GetPercentage(journaalregel_rekening.KingVATCode)
                         End If
@@ -642,7 +641,7 @@ Public Class ProcessInvoices
                     ElseIf invoicerowcount > 2 Then
                         If String.IsNullOrWhiteSpace(customnewinvoice.KingVATCode) AndAlso Not String.IsNullOrWhiteSpace(journaalregel_rekening.KingVATCode) Then
                             customnewinvoice.KingVATCode = journaalregel_rekening.KingVATCode
-                            customnewinvoice.InvoiceVATTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceVATTotal.Replace(".", ","))
+                            customnewinvoice.InvoiceVATTotal = Convert.ToDecimal(journaalregel_rekening.InvoiceVATTotal.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
                             customnewinvoice.InvoiceVATTarriff = KingDatabase.GetPercentage(journaalregel_rekening.KingVATCode)
                         End If
                     End If
