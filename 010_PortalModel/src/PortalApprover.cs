@@ -15,7 +15,7 @@ namespace PortalModel
         public string Name { get; set; }
         public string EmailAddress { get; set; }
         public string ApprovalStatus { get; set; }
-        [DisplayFormat(DataFormatString = "{dd MMMM yyyy}")]
+        [DisplayFormat(DataFormatString = "{0:dd MMMM yyyy}")]
         public string ApproveBeforeDate { get; set; }
         /// <summary>
         /// Order, group and minimum counts are doubles here but nullable ints on InvoiceStatus, so
