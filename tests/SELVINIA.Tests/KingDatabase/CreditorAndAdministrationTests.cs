@@ -7,7 +7,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.King
 {
     /// <summary>
-    /// Job 1: creditor and debtor lists, and finding a creditor by IBAN, KvK and VAT number.
+    /// Creditor and debtor lists, and finding a creditor by IBAN, KvK and VAT number.
     /// </summary>
     public class CreditorTests : KingTest
     {
@@ -52,7 +52,7 @@ namespace SELVINIA.Tests.King
     }
 
     /// <summary>
-    /// Job 9: the administration's name, VAT number and decimals; a relation's name, code, place.
+    /// The administration's name, VAT number and decimals; a relation's name, code, place.
     /// </summary>
     public class AdministrationTests : KingTest
     {

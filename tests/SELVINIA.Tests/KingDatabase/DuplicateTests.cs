@@ -8,7 +8,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.King
 {
     /// <summary>
-    /// Job 6: an invoice already booked; a journal entry and archive document exist; a blocked invoice.
+    /// An invoice already booked; a journal entry and archive document exist; a blocked invoice.
     /// </summary>
     public class DuplicateTests : KingTest
     {

@@ -6,7 +6,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.King
 {
     /// <summary>
-    /// Job 7: King's import jobs, a job by type and number or name, and free-field values.
+    /// King's import jobs, a job by type and number or name, and free-field values.
     /// </summary>
     public class KingJobTests : KingTest
     {

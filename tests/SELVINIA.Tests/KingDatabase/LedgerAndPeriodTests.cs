@@ -8,7 +8,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.King
 {
     /// <summary>
-    /// Job 3: ledgers, cost places, cost carriers and buying ledgers; a blocked creditor ledger.
+    /// Ledgers, cost places, cost carriers and buying ledgers; a blocked creditor ledger.
     /// </summary>
     public class LedgerTests : KingTest
     {
@@ -63,7 +63,7 @@ namespace SELVINIA.Tests.King
     }
 
     /// <summary>
-    /// Job 5: booking years and periods: a closed year, a blocked date, the list of years.
+    /// Booking years and periods: a closed year, a blocked date, the list of years.
     /// </summary>
     public class BookingPeriodTests : KingTest
     {

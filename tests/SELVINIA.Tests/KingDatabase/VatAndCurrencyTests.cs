@@ -8,7 +8,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.King
 {
     /// <summary>
-    /// Job 2: King's VAT codes, the code of a row, the default codes and the high and low rates.
+    /// King's VAT codes, the code of a row, the default codes and the high and low rates.
     /// </summary>
     public class VatTests : KingTest
     {
@@ -105,7 +105,7 @@ namespace SELVINIA.Tests.King
     }
 
     /// <summary>
-    /// Job 4: currencies, and an amount converted by King's rate for the booking period.
+    /// Currencies, and an amount converted by King's rate for the booking period.
     /// </summary>
     public class CurrencyTests : KingTest
     {

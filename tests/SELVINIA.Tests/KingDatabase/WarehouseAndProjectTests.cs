@@ -9,7 +9,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.King
 {
     /// <summary>
-    /// Job 8: a creditor's warehouse receipts and what remains on them; projects and their settings.
+    /// A creditor's warehouse receipts and what remains on them; projects and their settings.
     /// </summary>
     public class WarehouseAndProjectTests : KingTest
     {

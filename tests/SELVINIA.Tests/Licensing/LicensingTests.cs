@@ -94,7 +94,7 @@ namespace SELVINIA.Tests.Licensing
             }
         }
 
-        // Job 1: the check at start. 008 reads the file only when it exists (otherwise its own
+        // The check at start. 008 reads the file only when it exists (otherwise its own
         // reason "Er is geen licentie geïnstalleerd", without 004); a file without both lines
         // reaches KingLicensing, which throws instead of giving a reason.
         [Fact]
@@ -107,7 +107,7 @@ namespace SELVINIA.Tests.Licensing
             Assert.Throws<IndexOutOfRangeException>(() => new KingLicensing(File.ReadAllLines(_licenseFile)));
         }
 
-        // Job 1: broken signature; and tokens for another machine, not valid yet, or expired: the
+        // Broken signature; and tokens for another machine, not valid yet, or expired: the
         // signature check comes first, so they are refused there, with its reason, before the date,
         // machine and refresh rules; no refresh is asked and nothing is written.
         [Theory]
@@ -131,7 +131,7 @@ namespace SELVINIA.Tests.Licensing
             Assert.Equal(new[] { token, "refresh-token" }, File.ReadAllLines(_licenseFile));
         }
 
-        // Job 1: a line that is no RS256 token at all (damaged file, or a token in another
+        // A line that is no RS256 token at all (damaged file, or a token in another
         // algorithm) is not turned into a reason: the jose-jwt error leaves the check, and 008's
         // isValid does not catch it.
         [Fact]
@@ -143,7 +143,7 @@ namespace SELVINIA.Tests.Licensing
             Assert.ThrowsAny<JoseException>(() => new KingLicensing(new[] { hs256, "refresh-token" }).IsInstallationKeyValid());
         }
 
-        // Job 2: a token due for refresh asks the server, which refuses; the refresh fails with the
+        // A token due for refresh asks the server, which refuses; the refresh fails with the
         // client's reason and the licence file is not rewritten. (IsInstallationKeyValid reaches
         // this only with a validly signed token; it then keeps a not yet expired key and refuses an
         // expired one with this reason.)
@@ -160,7 +160,7 @@ namespace SELVINIA.Tests.Licensing
             Assert.False(File.Exists(_licenseFile));
         }
 
-        // Job 3: installing a licence (code and PIN) as the install dialog does: the server refuses
+        // Installing a licence (code and PIN) as the install dialog does: the server refuses
         // with a 400 and its text is the reason; no key, no refresh token, no licence file.
         [Fact]
         public async Task InstallationRefusedByTheServerGivesItsReasonAndWritesNothing()

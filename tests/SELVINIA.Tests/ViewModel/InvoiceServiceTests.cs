@@ -29,7 +29,7 @@ namespace SELVINIA.Tests.ViewModel
     }
 
     /// <summary>
-    /// Job 1: an invoice's lines, a temporary invoice, descriptions from a template and whether the
+    /// An invoice's lines, a temporary invoice, descriptions from a template and whether the
     /// invoice is ready for export.
     /// </summary>
     public class InvoiceServiceTests : AnalyzeFiles

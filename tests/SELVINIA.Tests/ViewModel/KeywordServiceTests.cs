@@ -10,7 +10,7 @@ using Xunit;
 namespace SELVINIA.Tests.ViewModel
 {
     /// <summary>
-    /// Job 2: keywords saved for a creditor correct its invoices and split rows.
+    /// Keywords saved for a creditor correct its invoices and split rows.
     /// </summary>
     public class KeywordServiceTests : AnalyzeFiles
     {

@@ -9,7 +9,7 @@ using Xunit;
 namespace SELVINIA.Tests.ViewModel
 {
     /// <summary>
-    /// Job 4: linking an invoice to a King project, subproject and tariff.
+    /// Linking an invoice to a King project, subproject and tariff.
     /// </summary>
     public class NewProjectDialogTests : KingTest
     {

@@ -15,7 +15,7 @@ using static SELVINIA.Enums.Enums;
 namespace SELVINIA.Tests.ViewModel
 {
     /// <summary>
-    /// Job 3: matching an invoice's Excel sheet with its creditor's warehouse receipts in King.
+    /// Matching an invoice's Excel sheet with its creditor's warehouse receipts in King.
     /// </summary>
     public class WarehouseReceiptMatchingTests : AnalyzeFiles
     {
