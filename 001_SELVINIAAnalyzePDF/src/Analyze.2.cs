@@ -280,7 +280,7 @@ namespace SELVINIA.AnalyzePDF
             foreach (XElement line in xmlinvoice.Elements(cacNamespace + "InvoiceLine"))
             {
                 var lineid = 0;
-                decimal InvoiceLineNetAmount = 0;
+                decimal InvoicedQuantity = 0;
                 decimal LineExtensionAmount = 0;
                 decimal LineExtensionTaxPercent = 0;
                 decimal LineExtensionTaxableAmount = 0;
@@ -294,9 +294,7 @@ namespace SELVINIA.AnalyzePDF
                 {
                     // A line ID that is not numeric text, or is empty, leaves lineid at 0.
                     int.TryParse(GetXElementValueOrEmptyString(line, "ID", cbcNamespace), out lineid);
-                    // The invoiced quantity is stored in this variable and mapped to
-                    // InvoicedQuantity below.
-                    InvoiceLineNetAmount = GetXElementValueOrEmptyDecimal(line, "InvoicedQuantity", cbcNamespace);
+                    InvoicedQuantity = GetXElementValueOrEmptyDecimal(line, "InvoicedQuantity", cbcNamespace);
                     LineExtensionAmount = GetXElementValueOrEmptyDecimal(line, "LineExtensionAmount", cbcNamespace);
                     // Only the first TaxSubtotal of a line is read. The Percent directly under it
                     // is preferred, with the one under TaxCategory used when it is zero, which is
@@ -314,7 +312,7 @@ namespace SELVINIA.AnalyzePDF
                     SellersItemIdentification = GetXElementValueOrEmptyString(line.Element(cacNamespace + "Item")?.Element(cacNamespace + "SellersItemIdentification"), "ID", cbcNamespace);
                     LineExtensionBasePriceAmount = GetXElementValueOrEmptyDecimal(line.Element(cacNamespace + "Price"), "PriceAmount", cbcNamespace);
                 }
-                invoicelines.Add(new InvoiceItemLine { BuyersItemIdentification = BuyersItemIdentification, InvoicedQuantity = InvoiceLineNetAmount, ItemTaxPercentage = LineExtensionTaxPercent, LineExtensionAmount = LineExtensionAmount, LineID = lineid, PriceAmount = LineExtensionBasePriceAmount, SellersItemDescription = SellersItemDescription, SellersItemName = SellersItemName, SellersItemIdentification = SellersItemIdentification, TaxableAmount = LineExtensionTaxableAmount, TaxAmount = LineExtensionTaxAmount });
+                invoicelines.Add(new InvoiceItemLine { BuyersItemIdentification = BuyersItemIdentification, InvoicedQuantity = InvoicedQuantity, ItemTaxPercentage = LineExtensionTaxPercent, LineExtensionAmount = LineExtensionAmount, LineID = lineid, PriceAmount = LineExtensionBasePriceAmount, SellersItemDescription = SellersItemDescription, SellersItemName = SellersItemName, SellersItemIdentification = SellersItemIdentification, TaxableAmount = LineExtensionTaxableAmount, TaxAmount = LineExtensionTaxAmount });
             }
             return invoicelines;
         }

@@ -174,7 +174,7 @@ namespace SELVINIA.ViewModel
             var chosen = WarehouseReceiptResultCollection.Where(x => x.WorkWithThisReceipt).Select(x => x.ReceiptNumber).ToList();
             if (!chosen.Any())
             {
-                chosen = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(ProcessWarehouseReceipt.Instance.ScannedInvoiceID);
+                chosen = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(ProcessWarehouseReceipt.Instance.ScannedInvoiceID);
             }
 
             WarehouseReceiptResultCollection.Clear();

@@ -1265,9 +1265,8 @@ namespace SELVINIA.Common.Model
                 if (!DoNotPerformKingChecks)
                 {
                     AreFieldsValid();
-                    // Despite its name, this variable saves UserIsEditing, which is restored
-                    // afterwards.
-                    bool _DoNotPerformKingCheckswasalreadytrue = UserIsEditing;
+                    // UserIsEditing is saved here and restored afterwards.
+                    bool _UserIsEditingwasalreadytrue = UserIsEditing;
                     UserIsEditing = false;
                     OnPropertyChanged("CreditorNumber");
                     OnPropertyChanged("CustomerName");
@@ -1288,7 +1287,7 @@ namespace SELVINIA.Common.Model
                     OnPropertyChanged("VATNumber");
                     OnPropertyChanged("isInvoiceAlreadyUsed");
                     OnPropertyChanged("CurrencyCode");
-                    UserIsEditing = _DoNotPerformKingCheckswasalreadytrue;
+                    UserIsEditing = _UserIsEditingwasalreadytrue;
 
                 }
             }

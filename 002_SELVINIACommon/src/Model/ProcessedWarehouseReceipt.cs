@@ -113,14 +113,14 @@ namespace SELVINIA.Common.Model
         /// <summary>
         /// Returns the DAL's string list as is. The list is empty if the call throws.
         /// </summary>
-        public static List<string> GetProcessedWarehouseReceiptByScannedInvoiceID(long ScannedInvoiceID)
+        public static List<string> GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(long ScannedInvoiceID)
         {
             ProcessedWarehouseReceiptDAL process = new ProcessedWarehouseReceiptDAL();
             List<string> sourceList = new List<string>();
             try
             {
 
-                sourceList = process.GetProcessedWarehouseReceiptByScannedInvoiceID(ScannedInvoiceID);
+                sourceList = process.GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(ScannedInvoiceID);
             }
             catch (Exception ex)
             {

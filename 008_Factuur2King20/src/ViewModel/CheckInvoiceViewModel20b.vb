@@ -100,9 +100,9 @@ Namespace ViewModel
           ' the list stays empty.
           If Not (_processType <> ImportProcessType.EditWorkflowInvoice AndAlso _processType <> ImportProcessType.ApproveInvoice) OrElse _processType = ImportProcessType.ShowWorkflowInvoice Then
             If ExportToKingConfig.Instance.DeleteThisInvoice IsNot Nothing Then
-              processedReceipts = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(ExportToKingConfig.Instance.DeleteThisInvoice.ID)
+              processedReceipts = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(ExportToKingConfig.Instance.DeleteThisInvoice.ID)
             ElseIf _processType = ImportProcessType.ShowWorkflowInvoice OrElse _processType = ImportProcessType.ApproveInvoice Then
-              processedReceipts = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(sender.ID)
+              processedReceipts = ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(sender.ID)
             End If
           End If
 

@@ -144,7 +144,7 @@ namespace SELVINIA.Tests.ViewModel
             // The invoice row carries the invoice's VAT: the purchase code of 9 %.
             var magfac = booked.Single(r => r.LineType == "MAGFAC");
             Assert.Equal(("2", 9m, 13.08m), (magfac.LineKingVATCode, magfac.LineVATTarriff, magfac.LineTotal + magfac.LineVATTotal));
-            Assert.Equal(new[] { "501" }, ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptByScannedInvoiceID(invoiceID));
+            Assert.Equal(new[] { "501" }, ProcessedWarehouseReceipt.GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(invoiceID));
         }
 
         [Fact]

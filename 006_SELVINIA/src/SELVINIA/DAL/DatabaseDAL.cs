@@ -310,12 +310,12 @@ namespace SELVINIA.DAL
         }
 
         /// <summary>
-        /// Despite the name, this creates the table when it is missing. It returns true if the
+        /// Creates the table when it is missing. It returns true if the
         /// table was already there or CreateTable succeeded. The name is matched against
         /// information_schema without a schema name, so a table of the same name in another schema
         /// also counts as existing.
         /// </summary>
-        private static bool TableExists(string tablename)
+        private static bool CreateTableIfMissing(string tablename)
         {
             if (DBType == Enums.DatabaseType.SQLCeCompact)
             {
@@ -829,18 +829,18 @@ namespace SELVINIA.DAL
                 EditColumn("ScanDataRedirect", "OldExternalCustomerID", "nvarchar(100)");
                 EditColumn("ScanDataRedirect", "NewExternalCustomerID", "nvarchar(100)");
                 //controleer of users tabel bestaat, anders aanmaken (maakt ook foreign key aan)
-                TableExists("Users");
-                TableExists("UserAccess");
+                CreateTableIfMissing("Users");
+                CreateTableIfMissing("UserAccess");
                 CheckColumnExistElseAdd("SplitInvoiceTotals", "RowBookingDate", "nvarchar(30)", null, false);
 
                 CheckColumnExistElseAdd("SplitInvoiceTotals", "RememberForThisCreditor", "bit", "0", false);
 
-                TableExists("WorkflowRules");
-                TableExists("Approvers");
-                TableExists("ApproverGroups");
-                TableExists("ApproverGroupMatch");
-                TableExists("ApproverRuleMatch");
-                TableExists("ApproveInvoices");
+                CreateTableIfMissing("WorkflowRules");
+                CreateTableIfMissing("Approvers");
+                CreateTableIfMissing("ApproverGroups");
+                CreateTableIfMissing("ApproverGroupMatch");
+                CreateTableIfMissing("ApproverRuleMatch");
+                CreateTableIfMissing("ApproveInvoices");
                 // These repeat columns that CreateTable already defines for Approvers. They only
                 // take effect on an Approvers table that existed before it was created here.
                 CheckColumnExistElseAdd("Approvers", "KingConfigID", "bigint", "0", false);
@@ -856,7 +856,7 @@ namespace SELVINIA.DAL
                 // to databases whose UserAccess table predates that constraint.
                 if (databaseversion < 212)
                 {
-                TableExists("UserAccess2");
+                CreateTableIfMissing("UserAccess2");
                 }
 
                 //add only if not exist
@@ -991,7 +991,7 @@ namespace SELVINIA.DAL
                 CheckColumnExistElseAdd("KingConfig", "WarehouseDifferenceNotAllowed", "bit", "0", true);
                 CheckColumnExistElseAdd("KingConfig", "WarehouseDifferenceLimit", "decimal(4,2)", null, false);
 
-                TableExists("Keyword");
+                CreateTableIfMissing("Keyword");
 
                 CheckColumnExistElseAdd("ApproverRuleMatch", "ApproverGroupOrder", "int", "0", true);
                 CheckColumnExistElseAdd("ApproveInvoices", "ApproverGroup", "int", "0", true);
@@ -1014,7 +1014,7 @@ namespace SELVINIA.DAL
 
                 CheckColumnExistElseAdd("BatchScannedInvoices", "ExcelLocation", "nvarchar(200)", null, false);
 
-                TableExists("SplitRowConfig");
+                CreateTableIfMissing("SplitRowConfig");
 
                 CheckColumnExistElseAdd("SplitInvoiceTotals", "LineCurrencyCode", "nvarchar(30)", null, false);
 
@@ -1069,7 +1069,7 @@ namespace SELVINIA.DAL
                 CheckColumnExistElseAdd("BatchScannedInvoices", "DirectDebitInvoice", "bit", "0", true);
 
                 //release 3.00 required database modifications
-                TableExists("ProcessedWarehouseReceipts");
+                CreateTableIfMissing("ProcessedWarehouseReceipts");
                 CheckColumnExistElseAdd("KingConfig", "UseWarehouseReceiptDate", "bit", "0", true);
                 CheckColumnExistElseAdd("KingConfig", "WarehouseReceiptNumberInDescription", "bit", "0", true);
                 CheckColumnExistElseAdd("KingConfig", "WarnForRequiredFields", "bit", "1", true);

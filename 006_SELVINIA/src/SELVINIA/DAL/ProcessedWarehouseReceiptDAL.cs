@@ -184,10 +184,10 @@ namespace SELVINIA.DAL
         }
 
         /// <summary>
-        /// Despite the name, this returns only the receipt numbers on the invoice, each once;
+        /// Returns only the receipt numbers on the invoice, each once;
         /// Distinct without orderby leaves their order to the database.
         /// </summary>
-        public List<string> GetProcessedWarehouseReceiptByScannedInvoiceID(long ScannedInvoiceID)
+        public List<string> GetProcessedWarehouseReceiptNumbersByScannedInvoiceID(long ScannedInvoiceID)
         {
             var processedwarehousereceipt = new List<string>();
             using (DataContext dc = DatabaseDAL.Context)
