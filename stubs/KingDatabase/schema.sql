@@ -1,5 +1,5 @@
 -- Stands in for the King ERP database (SQL Anywhere, tables and views owned by KingSystem) that the
--- program reads over ODBC: the tables and views that 002 KingDatabase*.cs, 001 Analyze.6.cs and the
+-- program reads over ODBC: the tables and views that 002 KingDatabase*.cs, 001 Analyze.RelationMatching.cs and the
 -- 008 dialogs (NewLedgerDialogViewModel, NewCredDebDialogViewModel) query, with the columns those
 -- queries read, filter and join on, and the SQL Anywhere functions they call that MariaDB lacks.
 -- Views are plain tables: the program only reads them. The server runs with lower_case_table_names=1
@@ -9,7 +9,7 @@ CREATE DATABASE KingSystem CHARACTER SET utf8mb4;
 USE KingSystem;
 
 -- STRING(a, b, c): SQL Anywhere concatenation of its arguments as text; NULL counts as ''.
--- The program calls it with three arguments only (KingDatabase.7.cs DoesJournaalpostExist).
+-- The program calls it with three arguments only (KingDatabase.ExportChecks.cs DoesJournaalpostExist).
 CREATE FUNCTION `STRING`(a TEXT, b TEXT, c TEXT) RETURNS TEXT DETERMINISTIC
   RETURN IF(COALESCE(a, b, c) IS NULL, NULL, CONCAT_WS('', a, b, c));
 

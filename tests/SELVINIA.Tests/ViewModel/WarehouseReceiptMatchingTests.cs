@@ -46,7 +46,7 @@ namespace SELVINIA.Tests.ViewModel
         }
 
         /// <summary>
-        /// What the invoice screen does before it opens the matching screen (CheckInvoiceViewModel20b).
+        /// What the invoice screen does before it opens the matching screen (CheckInvoiceViewModel.WarehouseActions).
         /// </summary>
         private static void Open(string ubl, string excel, long invoiceID = 0)
         {
@@ -132,7 +132,7 @@ namespace SELVINIA.Tests.ViewModel
             WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection.Clear();
 
             // The window's Closing (CreateNewMatchingScreen); then the invoice screen reads the
-            // result (CheckInvoiceViewModel20b) and saves each row for the invoice (ProcessWarehouseReceiptMatch).
+            // result (CheckInvoiceViewModel.WarehouseActions) and saves each row for the invoice (ProcessWarehouseReceiptMatch).
             screen.HandBackMatch();
             var booked = WarehouseReceiptMatchingResult.Instance.SplitInvoiceCollection.Select(r => { r.ScannedInvoiceID = invoiceID; return r.CreateSplitInvoiceRow(r); }).ToList();
 

@@ -1,4 +1,0 @@
-Partial Public Class ConfigKingAdministrations
-    Inherits System.Windows.Controls.UserControl
-
-End Class
