@@ -132,7 +132,7 @@ namespace SELVINIA.AnalyzePDF
                                 // invoice, so the tariff has to be set before this runs. A "-" in
                                 // the returned code marks it as uncertain. It is flagged on the
                                 // invoice and stripped before the code is stored.
-                                dynamic kingVATCode = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
+                                string kingVATCode = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
                                 if (kingVATCode.Contains("-"))
                                 {
                                     invoice.NotSureAboutVATCode = true;
@@ -186,7 +186,7 @@ namespace SELVINIA.AnalyzePDF
                                     invoice.LedgerNumber = debtor.defaultledger;
                                 }
 
-                                dynamic kingVATCode = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
+                                string kingVATCode = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
                                 if (kingVATCode.Contains("-"))
                                 {
                                     invoice.NotSureAboutVATCode = true;

@@ -680,7 +680,7 @@ namespace SELVINIA.AnalyzePDF
         /// </summary>
         private static bool CheckInvoiceNumberFoundValid(string FoundInvoiceNumber)
         {
-            dynamic returnval = true;
+            bool returnval = true;
 
             if (InvoiceNumberContainsDot && FoundInvoiceNumber.Contains("."))
             {

@@ -40,7 +40,7 @@ namespace SELVINIA.AnalyzePDF
                 // Splitting on whitespace lets the patterns run on single tokens. A number printed
                 // with internal spaces therefore fails here and is left to the second pass over
                 // whole lines.
-                dynamic splitedstring = line.Split();
+                string[] splitedstring = line.Split();
                 foreach (string VATString in splitedstring)
                 {
                     string stringvat = VATString as string;
@@ -424,7 +424,7 @@ namespace SELVINIA.AnalyzePDF
                             {
                                 invoice.LedgerNumber = debtor.defaultledger;
                             }
-                            dynamic KingVATTariff = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
+                            string KingVATTariff = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
                             // A "-" in the returned code means the VAT code is uncertain. It sets
                             // NotSureAboutVATCode, and the "-" is removed before the code is
                             // stored.

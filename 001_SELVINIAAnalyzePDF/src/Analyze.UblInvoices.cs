@@ -663,7 +663,7 @@ namespace SELVINIA.AnalyzePDF
         /// </summary>
         static string GetKingVatCode(decimal? KingVattarriff, string CreditorNumber, bool NoneVATCompany)
         {
-            dynamic KingVATCode = "";
+            string KingVATCode = "";
             if (KingVattarriff != null && !string.IsNullOrWhiteSpace(CreditorNumber) && NoneVATCompany == false)
             {
                 KingVATCode = _kingdatabase.GetKingVATCode(KingVattarriff, CreditorNumber, NoneVATCompany);

@@ -46,7 +46,7 @@ namespace SELVINIA.Workflow
                 // records start deactivated, so the rule match only has to switch them on.
                 if (invoiceApprovers.FirstOrDefault(x => x.ApproverID == approver.ID) == null)
                 {
-                    dynamic approveinvoice = new WorkflowApproveInvoice { ApproverID = approver.ID, InvoiceID = InvoiceID, ApprovalStatus = ApproveInvoiceStatus.Geannuleerd };
+                    WorkflowApproveInvoice approveinvoice = new WorkflowApproveInvoice { ApproverID = approver.ID, InvoiceID = InvoiceID, ApprovalStatus = ApproveInvoiceStatus.Geannuleerd };
                     SaveOrUpdateWorkflowApproveInvoice(approveinvoice);
                 }
                 if (Logging.IsLoggingEnabled())

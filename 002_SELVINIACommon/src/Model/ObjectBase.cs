@@ -47,7 +47,7 @@ namespace SELVINIA.Common.Model
                 #region Customer AzureADAccountSetForUser
                 // The lookup returns the user holding the account, or a blank value when nobody
                 // holds it. Unlike the two methods below, this runs even for a blank account.
-                dynamic User = UserDAL.AzureADAccountSetForUser(AzureADAccount);
+                string User = UserDAL.AzureADAccountSetForUser(AzureADAccount);
                 #endregion
 
                 if (!String.IsNullOrWhiteSpace(User))
@@ -74,7 +74,7 @@ namespace SELVINIA.Common.Model
                 if (DoNotSkipCheck)
                 {
                     #region Customer Go2UBLAzureADAccountSetForAdministration
-                    dynamic User = KingConfigDAL.AzureADAccountSetForGo2UBL(Go2UBLAzureADAccount);
+                    string User = KingConfigDAL.AzureADAccountSetForGo2UBL(Go2UBLAzureADAccount);
                     #endregion
 
                     if (!String.IsNullOrWhiteSpace(User))
@@ -100,7 +100,7 @@ namespace SELVINIA.Common.Model
                 if (DoNotSkipCheck)
                 {
                     #region Customer InvoiceSharingAccountSet
-                    dynamic User = KingConfigDAL.InvoiceSharingAccountSet(InvoiceSharingAccount);
+                    string User = KingConfigDAL.InvoiceSharingAccountSet(InvoiceSharingAccount);
                     #endregion
 
                     if (!String.IsNullOrWhiteSpace(User))

@@ -45,9 +45,7 @@ namespace SELVINIA.DAL
                 // ApproverGroup column.
                 long queryGroupID = kcadcontext.GetTable<SQL.ApproverGroup>().Where(approvergroup => approvergroup.Name == approverrulematch.ApproverGroup).Select(approvergroup => approvergroup.ID).FirstOrDefault();
 
-                // Typed dynamic so that the null and found branches can share the property
-                // assignments below; those assignments bind at run time.
-                dynamic queryApproverRuleMatch;
+                SQL.ApproverRuleMatch queryApproverRuleMatch;
                 
                 if (approverrulematch.MatchType == "ApproverGroup")
                 {
