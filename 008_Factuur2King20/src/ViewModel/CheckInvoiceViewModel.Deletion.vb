@@ -186,7 +186,7 @@ Partial Public Class CheckInvoiceViewModel
                 If Logging.IsLoggingEnabled() Then _logger.Info("START LOADING INVOICE " & DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID & " FROM " & DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).CreditorNumber)
 
                 ' UBL imports of either kind are not processed again here.
-                If (DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = 0) And (_processType <> ImportProcessType.ImportUBLInvoice) And (_processType <> ImportProcessType.ImportUBLSalesInvoice) Then
+                If (DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd) And (_processType <> ImportProcessType.ImportUBLInvoice) And (_processType <> ImportProcessType.ImportUBLSalesInvoice) Then
                     'Process unprocessed invoice
                     If Logging.IsLoggingEnabled() Then _logger.Info("    Process unprocessed invoice")
                     ProcessNewInvoice(_processType)
@@ -194,7 +194,7 @@ Partial Public Class CheckInvoiceViewModel
 
                 ' Workflow rules are applied only for purchase UBL imports and not for UBL sales
                 ' imports.
-                If (DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = 0) And (_processType = ImportProcessType.ImportUBLInvoice) Then
+                If (DirectCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd) And (_processType = ImportProcessType.ImportUBLInvoice) Then
                     If LastInvoiceDeleted Then
                         If Logging.IsLoggingEnabled() Then _logger.Info("    Apply workflow rules")
                         ValueOfInterestToWorkflowChanged()

@@ -53,14 +53,14 @@ Partial Public Class CheckInvoiceViewModel
             End If
 
             ' An unprocessed invoice (status 0) is processed when reached, except for UBL imports.
-            If TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = 0 AndAlso
+            If TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd AndAlso
                 Not _processType = ImportProcessType.ImportUBLInvoice AndAlso
                 Not _processType = ImportProcessType.ImportUBLSalesInvoice Then
                 ProcessNewInvoice(_processType)
             End If
 
             ' For UBL purchase invoices, the workflow values are rechecked and saved instead.
-            If TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = 0 AndAlso
+            If TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd AndAlso
                 _processType = ImportProcessType.ImportUBLInvoice Then
                 ValueOfInterestToWorkflowChanged()
                 If SELVINIA.Helpers.Logging.IsLoggingEnabled Then _logger.Info("     Save changes")

@@ -34,10 +34,10 @@ Namespace ViewModel
             If syncResult.Success Or DoNotCareAboutError Then
                 ' Only statuses 50 and 99 set a flag and save the row. Any other status changes
                 ' nothing locally.
-                If ApprovalStatus = 50 Then
+                If ApprovalStatus = ApproveInvoiceStatus.Verwerkt Then
                     approveinvoice.SentFinishedToPortal = True
                     WorkflowApproveInvoice.SaveApproveInvoice(approveinvoice, approveinvoice.LastUpdated)
-                ElseIf ApprovalStatus = 99 Then
+                ElseIf ApprovalStatus = ApproveInvoiceStatus.Geannuleerd Then
                     approveinvoice.SentDeletedToPortal = True
                     WorkflowApproveInvoice.SaveApproveInvoice(approveinvoice, approveinvoice.LastUpdated)
                 End If

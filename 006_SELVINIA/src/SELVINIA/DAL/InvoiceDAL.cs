@@ -222,7 +222,7 @@ namespace SELVINIA.DAL
                     // returned whatever InvoiceType is passed, so the caller gets those types
                     // alongside the requested one.
                     result = (from invoice in db.GetTable<BatchScannedInvoice>()
-                              where invoice.KingConfigID == KingConfigID && (invoice.InvoiceType == InvoiceType || invoice.InvoiceType == "UBL" || invoice.InvoiceType == "ZENNEDEX" || invoice.InvoiceType == "UBLSALES") && invoice.FactuurStatus != 4 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 7 && invoice.FactuurStatus != 99
+                              where invoice.KingConfigID == KingConfigID && (invoice.InvoiceType == InvoiceType || invoice.InvoiceType == "UBL" || invoice.InvoiceType == "ZENNEDEX" || invoice.InvoiceType == "UBLSALES") && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geexporteerd && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.TijdelijkeFactuur && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geannuleerd
                               orderby invoice.ID
                               select new InvoiceDAL()
                               {
@@ -426,7 +426,7 @@ namespace SELVINIA.DAL
                 {
                     // The excluded statuses match those in GetInvoicesByKingConfigID, so these
                     // counts agree with the lists that screen shows.
-                    result = (from invoice in db.GetTable<BatchScannedInvoice>().Where(invoice => invoice.FactuurStatus != 4 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 7 && invoice.FactuurStatus != 99)
+                    result = (from invoice in db.GetTable<BatchScannedInvoice>().Where(invoice => invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geexporteerd && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.TijdelijkeFactuur && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geannuleerd)
                               group invoice by invoice.KingConfigID
                                   into Group
                                   join user in db.GetTable<UserAccess>()
@@ -450,7 +450,7 @@ namespace SELVINIA.DAL
                 {
                     // Without a user ID (zero or negative), every administration with open
                     // invoices is counted, with no access filter.
-                    result = (from invoice in db.GetTable<BatchScannedInvoice>().Where(invoice => invoice.FactuurStatus != 4 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 7 && invoice.FactuurStatus != 99)
+                    result = (from invoice in db.GetTable<BatchScannedInvoice>().Where(invoice => invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geexporteerd && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.TijdelijkeFactuur && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geannuleerd)
                               group invoice by invoice.KingConfigID
                                   into Group
                               select new ToProcessCountDAL()

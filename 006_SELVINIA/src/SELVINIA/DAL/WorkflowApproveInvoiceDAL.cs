@@ -391,7 +391,7 @@ namespace SELVINIA.DAL
                                                 (from invoice in invoices
                                                  join approveinvoice in approveinvs
                                                  on invoice.ID equals approveinvoice.InvoiceID
-                                                 where approveinvoice.ApprovalStatus != 99
+                                                 where approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                                                  && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                                                  where invoice.KingConfigID == KingConfigID
                                                  where invoice.InvoiceType == InvoiceType
@@ -452,8 +452,8 @@ namespace SELVINIA.DAL
                                                  on approvers.InvoiceID equals invoice.ID
                                                  where invoice.KingConfigID == KingConfigID
                                                  && !approvals.Any(a => a.InvoiceID == invoice.ID && a.ApproveInvoiceGUID != null && a.ApproveInvoiceGUID.Trim() != string.Empty)
-                                                 && invoice.FactuurStatus == 4
-                                                 && approvers.ApprovalStatus != 99
+                                                 && invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.Geexporteerd
+                                                 && approvers.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                                                  && approvers.ApproverID != SELVINIAAdminID
                                                  && approvers.SyncToPortal == false
                                      && (invoice.InvoiceType == "CRED" || invoice.InvoiceType == "UBL")
@@ -517,7 +517,7 @@ namespace SELVINIA.DAL
                                                  on approvers.InvoiceID equals invoice.ID
                                                  where invoice.KingConfigID == KingConfigID
                                                  && approvers.SyncToPortal == true
-                                                 && invoice.FactuurStatus == 4
+                                                 && invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.Geexporteerd
                                                  orderby invoice.ID
                                                  select approvers)
                                             select new WorkflowApproveInvoiceDAL
@@ -559,7 +559,7 @@ namespace SELVINIA.DAL
                                            where invoice.KingConfigID == KingConfigID
                                            && (approveinvoice.ApproveInvoiceGUID != null
                                            && approveinvoice.ApproveInvoiceGUID.Trim() != string.Empty)
-                                           && invoice.FactuurStatus == 6
+                                           && invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing
                                            && approveinvoice.SentFinishedToPortal == false
                                            && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                                            orderby approveinvoice.ID
@@ -628,8 +628,8 @@ namespace SELVINIA.DAL
                                            where invoice.KingConfigID == KingConfigID
                                            && (approveinvoice.ApproveInvoiceGUID != null
                                            && approveinvoice.ApproveInvoiceGUID.Trim() != string.Empty)
-                                           && ((invoice.FactuurStatus == 4 && approveinvoice.ApprovalStatus == 99)
-                                           || invoice.FactuurStatus == 99)
+                                           && ((invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.Geexporteerd && approveinvoice.ApprovalStatus == (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd)
+                                           || invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.Geannuleerd)
                                            && approveinvoice.SentDeletedToPortal == false
                                            && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                                            orderby approveinvoice.ID
@@ -695,7 +695,7 @@ namespace SELVINIA.DAL
                                           (from approveinvoice in approvals
                                            join invoice in invoices
                                            on approveinvoice.InvoiceID equals invoice.ID
-                                           where invoice.FactuurStatus == 6
+                                           where invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing
                                            && approveinvoice.InvoicePortalLastUpdated != null
                                            orderby approveinvoice.ID
                                            select approveinvoice)
@@ -744,7 +744,7 @@ namespace SELVINIA.DAL
             using (DataContext m_DataContext = DatabaseDAL.Context)
             {
                 var approvelist = m_DataContext.GetTable<SQL.ApproveInvoice>().Where(approveinvoice => approveinvoice.InvoiceID == InvoiceID
-                    && approveinvoice.ApprovalStatus != 99
+                    && approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                     && (approveinvoice.Archived == false || approveinvoice.Archived == null)).ToList();
 
                 return GetApproveInvoiceStatus(approvelist);
@@ -761,7 +761,7 @@ namespace SELVINIA.DAL
         {
             if (approvelist.Count > 0)
             {
-                IEnumerable<int> ApprovalStatuses = approvelist.Where(approveinvoice => approveinvoice.ApprovalStatus != 99).Select(approveinvoice => approveinvoice.ApprovalStatus).Distinct();
+                IEnumerable<int> ApprovalStatuses = approvelist.Where(approveinvoice => approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd).Select(approveinvoice => approveinvoice.ApprovalStatus).Distinct();
                 // With more than one distinct status, Geblokkeerd wins over everything else. Only
                 // a mix that contains Wachten is evaluated further. A mix with neither of them
                 // (for example only approved plus other values) falls out of this block and ends
@@ -779,7 +779,7 @@ namespace SELVINIA.DAL
                         // own before the invoice counts as approved.
                         if (approvelist.Sum(x => x.ApproverGroup) <= 0 || approvelist.Sum(x => x.ApproverGroupOrder) == 0)
                         {
-                            var groups = approvelist.Where(approveinvoice => approveinvoice.ApprovalStatus != 99).
+                            var groups = approvelist.Where(approveinvoice => approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd).
                                     GroupBy(approveinvoice => new SQL.ApproveInvoice
                                     {
                                         ApproverGroup = approveinvoice.ApproverGroup,
@@ -862,7 +862,7 @@ namespace SELVINIA.DAL
             using (DataContext m_DataContext = DatabaseDAL.Context)
             {
                 var approvelist = m_DataContext.GetTable<SQL.ApproveInvoice>().Where(approveinvoice => approveinvoice.InvoiceID == InvoiceID
-                    && approveinvoice.ApprovalStatus != 99
+                    && approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                     && (approveinvoice.Archived == false || approveinvoice.Archived == null)).ToList();
 
                 return ShowToApproveInvoiceToApprover(approvelist, approverid);
@@ -878,19 +878,19 @@ namespace SELVINIA.DAL
         /// </summary>
         public static bool RequiredMinApproversReached(List<SQL.ApproveInvoice> queryApproveOrder, int approvegroupid)
         {
-            if (queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).Count(x => x.ApproverGroup == approvegroupid && x.ApprovalStatus == 1)
-                == queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).Count(x => x.ApproverGroup == approvegroupid))
+            if (queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).Count(x => x.ApproverGroup == approvegroupid && x.ApprovalStatus == (int)Enums.Enums.ApproveInvoiceStatus.Goedgekeurd)
+                == queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).Count(x => x.ApproverGroup == approvegroupid))
             {
                 return true;
             }
             else
             {
-                int? minapproversreached = Convert.ToInt32(queryApproveOrder.Where(x => x.ApprovalStatus != 99 && ((x.Archived == null || x.Archived == false))).FirstOrDefault(x => x.ApproverGroup == approvegroupid).MinimumApprovers);
+                int? minapproversreached = Convert.ToInt32(queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && ((x.Archived == null || x.Archived == false))).FirstOrDefault(x => x.ApproverGroup == approvegroupid).MinimumApprovers);
                 int approvalsreached = 0;
                 if (minapproversreached > 0)
                 {
-                    approvalsreached = Convert.ToInt32(queryApproveOrder.Where(x => x.ApprovalStatus != 99 && ((x.Archived == null || x.Archived == false))).FirstOrDefault(x => x.ApproverGroup == approvegroupid).MinimumApprovers);
-                    if (queryApproveOrder.Count(x => x.ApproverGroup == approvegroupid && x.ApprovalStatus == 1) >= approvalsreached)
+                    approvalsreached = Convert.ToInt32(queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && ((x.Archived == null || x.Archived == false))).FirstOrDefault(x => x.ApproverGroup == approvegroupid).MinimumApprovers);
+                    if (queryApproveOrder.Count(x => x.ApproverGroup == approvegroupid && x.ApprovalStatus == (int)Enums.Enums.ApproveInvoiceStatus.Goedgekeurd) >= approvalsreached)
                         return true;
                 }
             }
@@ -914,15 +914,15 @@ namespace SELVINIA.DAL
             // than one group order. Rows are sorted by CalculateApprovalOrder of group order and
             // matching rules, then by group and order. The first row belonging to the approver
             // returns true.
-            if ((queryApproveOrder.Where(x => x.ApprovalStatus != 99 && ((x.Archived == null || x.Archived == false))).GroupBy(x => x.ApproverGroup).Select(x => x.First()).ToList().Count > 1)
+            if ((queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && ((x.Archived == null || x.Archived == false))).GroupBy(x => x.ApproverGroup).Select(x => x.First()).ToList().Count > 1)
                 && queryApproveOrder.GroupBy(x => x.ApproverGroupOrder).Select(x => x.First()).ToList().Count > 1)
             {
-                foreach (SQL.ApproveInvoice approval in queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).OrderBy(x => (CalculateApprovalOrder(Convert.ToDecimal(x.ApproverGroupOrder), Convert.ToDecimal(x.MatchingRules)))).ThenBy(x => x.ApproverGroup).ThenBy(x => x.ApproverGroup).ThenBy(x => x.ApproveOrder))
+                foreach (SQL.ApproveInvoice approval in queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).OrderBy(x => (CalculateApprovalOrder(Convert.ToDecimal(x.ApproverGroupOrder), Convert.ToDecimal(x.MatchingRules)))).ThenBy(x => x.ApproverGroup).ThenBy(x => x.ApproverGroup).ThenBy(x => x.ApproveOrder))
                 {
                     if (approval.ApproverID != approverid)
                     {
                         //wie is de aanvrager?
-                        var currentapproval = queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).FirstOrDefault(x => x.ApproverID == approverid);
+                        var currentapproval = queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).FirstOrDefault(x => x.ApproverID == approverid);
                         // If a row of another approver shares the approver's group and order, both
                         // are parallel approvers, so the approver sees the invoice as well.
                         if (approval.ApproverGroup == currentapproval.ApproverGroup
@@ -942,7 +942,7 @@ namespace SELVINIA.DAL
 
                         // The lowest-ordered active row of the visited group must have status 1.
                         // Otherwise the approver is still blocked.
-                        if (queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).Where(x => x.ApproverGroup == approval.ApproverGroup).OrderBy(x => x.ApproveOrder).FirstOrDefault().ApprovalStatus != 1)
+                        if (queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).Where(x => x.ApproverGroup == approval.ApproverGroup).OrderBy(x => x.ApproveOrder).FirstOrDefault().ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Goedgekeurd)
                         {
                             return false;
                         }
@@ -962,13 +962,13 @@ namespace SELVINIA.DAL
             }
             else
             {
-                foreach (SQL.ApproveInvoice approval in queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).OrderBy(x => x.ApproveOrder))
+                foreach (SQL.ApproveInvoice approval in queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).OrderBy(x => x.ApproveOrder))
                 {
                     int? currentapprovalorder = approval.ApproveOrder;
 
                     // First throws when the approver has no active row in the list; the caller
                     // must pass an invoice the approver is part of.
-                    int? approverapprovalorder = queryApproveOrder.Where(x => x.ApprovalStatus != 99 && (x.Archived == null || x.Archived == false)).First(x => x.ApproverID == approverid).ApproveOrder;
+                    int? approverapprovalorder = queryApproveOrder.Where(x => x.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd && (x.Archived == null || x.Archived == false)).First(x => x.ApproverID == approverid).ApproveOrder;
 
                     if (currentapprovalorder == approverapprovalorder)
                     {
@@ -1238,7 +1238,7 @@ namespace SELVINIA.DAL
                                                    on approveinvoice.ApproverID equals approver.ID
                                                    where approveinvoice.InvoiceID == InvoiceID
                                                    && approver.UserID == UserID
-                                                   && approveinvoice.ApprovalStatus != 99
+                                                   && approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                                                    && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                                                    orderby approveinvoice.ID descending
                                                    select approveinvoice).FirstOrDefault();
@@ -1345,9 +1345,9 @@ namespace SELVINIA.DAL
                     queryapproveinvoices = GetInvoicesAllFields(m_DataContext, m_DataContext.GetTable<SQL.BatchScannedInvoice>().Where(invoice =>
                         invoice.KingConfigID == KingConfigID
                         && invoice.InvoiceType == InvoiceType
-                        && (invoice.FactuurStatus == 3 || invoice.FactuurStatus == 6)
+                        && (invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.Goedgekeurd || invoice.FactuurStatus == (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing)
                         && approveinvs.Any(approveinvoice => approveinvoice.InvoiceID == invoice.ID
-                            && approveinvoice.ApprovalStatus != 99
+                            && approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                             && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                             && (ApproverID == 0 || approveinvoice.ApproverID == ApproverID))));
                 }
@@ -1371,7 +1371,7 @@ namespace SELVINIA.DAL
             var approveinvs = m_DataContext.GetTable<SQL.ApproveInvoice>();
             return m_DataContext.GetTable<SQL.BatchScannedInvoice>().Where(invoice =>
                 invoice.KingConfigID == KingConfigID
-                && invoice.FactuurStatus != 3 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 99
+                && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Goedgekeurd && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geannuleerd
                 && approveinvs.Any(approveinvoice => approveinvoice.InvoiceID == invoice.ID
                     && approveinvoice.ApprovalStatus < 50
                     && (approveinvoice.Archived == false || approveinvoice.Archived == null)
@@ -1447,7 +1447,7 @@ namespace SELVINIA.DAL
             List<SQL.ApproveInvoice> approvals = (from approveinvoice in m_DataContext.GetTable<SQL.ApproveInvoice>()
                                                   join invoice in invoices
                                                   on approveinvoice.InvoiceID equals invoice.ID
-                                                  where approveinvoice.ApprovalStatus != 99
+                                                  where approveinvoice.ApprovalStatus != (int)Enums.Enums.ApproveInvoiceStatus.Geannuleerd
                                                   && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                                                   orderby approveinvoice.ID
                                                   select approveinvoice).ToList();
@@ -1527,7 +1527,7 @@ namespace SELVINIA.DAL
                          where approver.UserID == UserID
                          && approveinvoice.ApprovalStatus == (int)Enums.Enums.ApproveInvoiceStatus.Nieuw
                          && (approveinvoice.Archived == false || approveinvoice.Archived == null)
-                         && invoice.FactuurStatus != 3 && invoice.FactuurStatus != 6 && invoice.FactuurStatus != 99
+                         && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Goedgekeurd && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geannuleerd
                          && InvoiceTypes.Contains(invoice.InvoiceType)
                          orderby approveinvoice.ID
                          select new WorkflowApproveInvoiceDAL
