@@ -831,7 +831,7 @@ Public Class CheckInvoice
 #Region "Regelherkenning via Keywordfilter toevoegen: Magic"
 
     Private Sub TableViewKeywords_ShownEditor(sender As Object, e As EditorEventArgs)
-        If TableView.FocusedRowHandle = -2147483647 Then
+        If DirectCast(sender, TableView).FocusedRowHandle = -2147483647 Then
             e.Editor.RaiseEvent(New EditValueChangedEventArgs(e.Editor.EditValue, e.Editor.EditValue))
 
             e.Editor.EditValue = KeywordListGrid.GetCellValue(e.RowHandle, e.Column)
