@@ -167,7 +167,7 @@ Public Partial Class CheckInvoiceFields
         If (combobox IsNot Nothing) Then
             Dim popupresult = combobox.GetPopupBoxSelectedItem()
             If popupresult IsNot Nothing Then
-                If popupresult.GetType() Is GetType(Ledger) Then
+                If popupresult.GetType() Is GetType(SELVINIA.Common.Model.Currency) Then
                     combobox.SelectedItem = popupresult
                 Else
                     ' Fallback match on currencycode against the typed text. No match clears
