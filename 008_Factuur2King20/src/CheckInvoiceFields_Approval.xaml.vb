@@ -68,9 +68,9 @@ Public Class CheckInvoiceFields_Approval
                         Case "InvoiceDueDate"
                             InvoiceDueDateTextBox.IsReadOnly = Not field.AllowedToEdit
                         Case "InvoiceDescription"
-                            JournalRowDescriptionTextBox.IsReadOnly = Not field.AllowedToEdit
-                        Case "JournalRowDescription"
                             InvoiceDescriptionTextBox.IsReadOnly = Not field.AllowedToEdit
+                        Case "JournalRowDescription"
+                            JournalRowDescriptionTextBox.IsReadOnly = Not field.AllowedToEdit
                         Case "PaymentDescription"
                             PaymentDescriptionTextBox.IsReadOnly = Not field.AllowedToEdit
                         Case "CurrencyCode"
