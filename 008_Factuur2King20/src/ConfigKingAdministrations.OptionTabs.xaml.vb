@@ -302,6 +302,8 @@ Partial Public Class ConfigKingAdministrations
             End If
         Catch ex As Exception
 
+        Finally
+            cancelselectionchange = False
         End Try
 
     End Sub
@@ -478,6 +480,8 @@ Partial Public Class ConfigKingAdministrations
                 ConfigTabs.SelectFirst()
             Catch ex As Exception
 
+            Finally
+                cancelselectionchange = False
             End Try
         End If
     End Sub
