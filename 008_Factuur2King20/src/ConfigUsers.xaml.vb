@@ -415,10 +415,10 @@ Partial Public Class ConfigUsers
     Private Sub MyComboBox_ProcessNewValue(sender As System.Windows.DependencyObject, e As DevExpress.Xpf.Editors.ProcessNewValueEventArgs)
 
         ' Runs when the typed approver group text is not one of the lookup items. Only when it
-        ' matches an existing group name is the selected rights row given the group from
+        ' matches no existing group name is the selected rights row given the group from
         ' AddNewApproverGroup and the editor closed; otherwise nothing changes. The selected row
         ' must be a KingConfigUserRight present in UserConfigRightsCollection.
-        If (DirectCast(Me.DataContext, ConfigUsersViewModel).ApproverGroupCollection.Where(Function(x) x.Name = e.DisplayText).Count > 0) Then
+        If (DirectCast(Me.DataContext, ConfigUsersViewModel).ApproverGroupCollection.Where(Function(x) x.Name = e.DisplayText).Count = 0) Then
             Dim existing As KingConfigUserRight = DirectCast(Me.DataContext, ConfigUsersViewModel).UserConfigRightsCollection.FirstOrDefault(Function(x) x.ID = DirectCast(dgvUserConfigRights.SelectedItem, KingConfigUserRight).ID)
             existing.WorkflowApproverApproverGroup = DirectCast(Me.DataContext, ConfigUsersViewModel).AddNewApproverGroup()
             dgvUserConfigRights.View.CloseEditor()
