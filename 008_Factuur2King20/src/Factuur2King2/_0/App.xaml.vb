@@ -249,7 +249,7 @@ Public Class App
 
         SendCrashLogToApplicationInsights(Exception)
 
-        Shutdown()
+        Dispatcher.Invoke(Sub() Shutdown())
     End Sub
 
     ''' <summary>
