@@ -19,7 +19,7 @@ Public Class CreateNewKeywordScreen
         If DirectCast(sender, Factuur2King20.ViewModel.KeywordMatchingViewModel).CloseWindow = True Then
             ' Unsubscribe before closing so further property changes on this view model cannot
             ' call Close again.
-            RemoveHandler ViewModel.PropertyChanged, AddressOf CloseWindow
+            RemoveHandler DirectCast(sender, Factuur2King20.ViewModel.KeywordMatchingViewModel).PropertyChanged, AddressOf CloseWindow
             Try
                 Me.Close()
             Catch ex As InvalidOperationException
