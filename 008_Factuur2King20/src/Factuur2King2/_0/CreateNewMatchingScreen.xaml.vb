@@ -33,7 +33,7 @@ Public Class CreateNewMatchingScreen
         If DirectCast(sender, WarehouseReceiptMatchingViewModel).CloseWindow = True Then
             ' Detach first so that later property changes do not call Close again; the
             ' InvalidOperationException Close can raise is ignored.
-            RemoveHandler WarehouseReceipt_ViewModel.PropertyChanged, AddressOf CloseWindow
+            RemoveHandler DirectCast(sender, WarehouseReceiptMatchingViewModel).PropertyChanged, AddressOf CloseWindow
             Try
                 Me.Close()
             Catch ex As InvalidOperationException
