@@ -25,7 +25,7 @@ Partial Public Class InvoicePortalSync
         ' at the end.
         If Not IsNothing(authenticationResult) Then
             Try
-                Dim httpClient = New HttpClient()
+                Using httpClient = New HttpClient()
                 httpClient.Timeout = HttpClientTimeout
                 Dim client = httpClient
                 client.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue(authenticationResult.AccessTokenType, authenticationResult.AccessToken)
@@ -36,7 +36,7 @@ Partial Public Class InvoicePortalSync
                     Dim contentString = Newtonsoft.Json.JsonConvert.SerializeObject(syncRequest)
                     Dim multiPart = New MultipartFormDataContent()
                     multiPart.Add(New StringContent(contentString))
-                    Dim message = Await client.PostAsync(requestUri, multiPart)
+                    Using message = Await client.PostAsync(requestUri, multiPart)
                     ' The body is read as text first so it is still available for the error
                     ' deserialization below when the status is not successful.
                     Dim result = message.Content.ReadAsStringAsync().Result
@@ -128,6 +128,11 @@ Partial Public Class InvoicePortalSync
                         ' On a non-success status the body is expected to be a serialized result
                         ' carrying the portal's own error message.
                         Dim SyncResult = Newtonsoft.Json.JsonConvert.DeserializeObject(Of PortalModel.SyncInvoiceResult)(result)
+                        If SyncResult Is Nothing Then
+                            SyncResult = New PortalModel.SyncInvoiceResult
+                            SyncResult.Success = False
+                            SyncResult.ErrorMessage = "Onbekende fout"
+                        End If
                         Return SyncResult
                     Catch ex As Exception
                         Dim SyncResult = New PortalModel.SyncInvoiceResult
@@ -135,12 +140,14 @@ Partial Public Class InvoicePortalSync
                         SyncResult.ErrorMessage = "Onbekende fout"
                         Return SyncResult
                     End Try
+                    End Using
                 Else
                     Dim SyncResult = New PortalModel.SyncInvoiceResult
                     SyncResult.Success = False
                     SyncResult.ErrorMessage = "go2UBL webservice accountnaam niet ingevuld"
                     Return SyncResult
                 End If
+                End Using
 
             Catch ex As TaskCanceledException
                 Dim SyncResult = New PortalModel.SyncInvoiceResult
