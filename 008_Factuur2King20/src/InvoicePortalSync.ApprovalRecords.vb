@@ -161,7 +161,7 @@ Partial Public Class InvoicePortalSync
                 ' An archive-only status (99) keeps the stored comments and forwarding data as
                 ' they are.
                 If Not apiresult.ApprovalStatus = 99 Then
-                    wif.Comments = apiresult.Comments
+                    wif.Comments = apiresult.Comments?.Left(4000)
                     wif.LockForwarding = apiresult.LockForwarding.GetValueOrDefault(False)
                     ' An account that is not found gives 0, the same value
                     ' CreateNewApprovalStatus treats as no approver.
