@@ -55,9 +55,10 @@ Partial Public Class InvoicePortalSync
             Dim HttpContent As New MultipartFormDataContent()
             Dim PDFGUID As String = ""
             Dim InvoiceAdded As Boolean = False
+            Dim _HttpClient As HttpClient = Nothing
 
             Try
-              Dim _HttpClient = New HttpClient()
+              _HttpClient = New HttpClient()
             _HttpClient.Timeout = Me.HttpClientTimeout
             Dim HttpClient As HttpClient = _HttpClient
             HttpClient.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue(AuthResult.AccessTokenType, AuthResult.AccessToken)
@@ -140,7 +141,11 @@ Partial Public Class InvoicePortalSync
                 Dim syncInvoiceResultString As String = response.Content.ReadAsStringAsync().Result
 
                 ' An empty body deserializes to Nothing and is reported as an unknown error.
-                Dim syncInvoiceResult As SyncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(syncInvoiceResultString)
+                Dim syncInvoiceResult As SyncInvoiceResult = Nothing
+                Try
+                    syncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(syncInvoiceResultString)
+                Catch ex As JsonException
+                End Try
 
                 If Not syncInvoiceResult Is Nothing Then
 
@@ -209,6 +214,12 @@ Partial Public Class InvoicePortalSync
               retval.StopSync = True
               Return retval
 
+            Finally
+
+              If response IsNot Nothing Then response.Dispose()
+              HttpContent.Dispose()
+              If _HttpClient IsNot Nothing Then _HttpClient.Dispose()
+
             End Try
 
         End If
@@ -270,7 +281,11 @@ Partial Public Class InvoicePortalSync
 
                 Dim syncInvoiceResultString As String = response.Content.ReadAsStringAsync().Result
 
-                Dim syncInvoiceResult As SyncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(syncInvoiceResultString)
+                Dim syncInvoiceResult As SyncInvoiceResult = Nothing
+                Try
+                    syncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(syncInvoiceResultString)
+                Catch ex As JsonException
+                End Try
 
                 If Not syncInvoiceResult Is Nothing Then
 
@@ -293,6 +308,11 @@ Partial Public Class InvoicePortalSync
                 timeoutResult.ErrorMessage = "Time-out bij maken verbinding"
 
                 Return timeoutResult
+
+            Finally
+
+                FormContent.Dispose()
+                HttpClient.Dispose()
 
             End Try
 
