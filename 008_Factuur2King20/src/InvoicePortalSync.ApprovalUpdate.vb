@@ -26,7 +26,7 @@ Partial Public Class InvoicePortalSync
 
 
         Try
-            Dim httpClient As New HttpClient
+            Using httpClient As New HttpClient
             ' When this timeout elapses, the request fails with TaskCanceledException, which
             ' becomes the time-out message.
             httpClient.Timeout = HttpClientTimeout
@@ -36,7 +36,7 @@ Partial Public Class InvoicePortalSync
             Dim url = New Uri(WebAPIUri, "api/invoices/setapprovalstatus")
 
             '-- JSON data aanmaken met JSON.NET
-            Dim reqContent As New MultipartFormDataContent
+            Using reqContent As New MultipartFormDataContent
 
             Dim updatesApprovalStatus = New UpdateApprovalStatus
             updatesApprovalStatus.AzureAccountID = AppAzureAccount
@@ -58,14 +58,17 @@ Partial Public Class InvoicePortalSync
                 ' parsed as the result. A connection failure raises HttpRequestException, which
                 ' the outer Catch handles.
                 HttpResponseMessage = Await httpClient.PostAsync(url, reqContent)
+                Using HttpResponseMessage
 
                 Dim HttpRespons = HttpResponseMessage.Content.ReadAsStringAsync().Result
 
                 Dim invoiceUploadResult As SyncInvoiceResult
 
-                ' An empty body deserializes to Nothing and is reported as an unknown error. A
-                ' body that is not JSON throws, and that exception is not caught here.
-                invoiceUploadResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(HttpRespons)
+                ' An empty body, or one that is not JSON, is reported as an unknown error.
+                Try
+                    invoiceUploadResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(HttpRespons)
+                Catch ex As JsonException
+                End Try
 
                 If Not invoiceUploadResult Is Nothing Then
                     Return invoiceUploadResult
@@ -77,6 +80,7 @@ Partial Public Class InvoicePortalSync
                     Return ReturnResult
 
                 End If
+                End Using
 
 
             Catch ex As TaskCanceledException
@@ -87,6 +91,8 @@ Partial Public Class InvoicePortalSync
                 Return ReturnResult
 
             End Try
+            End Using
+            End Using
 
         Catch ex As HttpRequestException
 
