@@ -33,7 +33,7 @@ Partial Public Class InvoicePortalSync
 
         End If
         Try
-            Dim client As New HttpClient()
+            Using client As New HttpClient()
             client.Timeout = HttpClientTimeout
             client.DefaultRequestHeaders.Authorization = New System.Net.Http.Headers.AuthenticationHeaderValue(authResult.AccessTokenType, authResult.AccessToken)
             Dim webapiurl As New Uri(WebAPIUri, "api/invoices/approvalstatus")
@@ -52,10 +52,12 @@ Partial Public Class InvoicePortalSync
             ' The JSON request is sent as one unnamed part of a multipart form body.
             multiContent.Add(New StringContent(requestString))
 
-            Dim accountResponse As HttpResponseMessage = Await client.PostAsync(webapiurl, multiContent)
-            ' The body is parsed whatever the HTTP status is. Portal errors arrive as a result
-            ' with Success set to False.
-            Dim accountInfo As String = accountResponse.Content.ReadAsStringAsync().Result
+            Dim accountInfo As String
+            Using accountResponse As HttpResponseMessage = Await client.PostAsync(webapiurl, multiContent)
+                ' The body is parsed whatever the HTTP status is. Portal errors arrive as a result
+                ' with Success set to False.
+                accountInfo = accountResponse.Content.ReadAsStringAsync().Result
+            End Using
             Dim SyncResult As SyncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(accountInfo)
 
             ' An empty body or a JSON null gives Nothing here.
@@ -73,6 +75,7 @@ Partial Public Class InvoicePortalSync
                 If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"   PROCESS INVOICE APPROVALSTATUS SYNC RESULT"))
                 Dim SameUpdatingAzureAccount As String = ""
                 Dim SameUpdatingAzureAccountCount As Integer = 0
+                Dim SameUpdatingInvoiceGUID As Object = Nothing
                 ' An empty batch counts as success and leaves the stored sync time unchanged.
                 If SyncResult.InvoiceStatusCollection.Count > 0 Then
                     If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"      Results returned: " & SyncResult.InvoiceStatusCollection.Count))
@@ -86,15 +89,15 @@ Partial Public Class InvoicePortalSync
                             _logger.Info(String.Format($"      ApprovalStatus: " & ApprovalStatusRow.ApprovalStatus))
                             _logger.Info(String.Format($"      ApproveBeforeDate: " & ApprovalStatusRow.ApproveBeforeDate))
                             _logger.Info(String.Format($"      ApproveOrder: " & ApprovalStatusRow.ApproveOrder))
-                            _logger.Info(String.Format($"      ApproverCommentForNextApprover: " & ApprovalStatusRow.ApproverCommentForNextApprover))
-                            _logger.Info(String.Format($"      ApproverGroup: " & ApprovalStatusRow.ApproverGroup))
-                            _logger.Info(String.Format($"      ApproverGroupOrder: " & ApprovalStatusRow.ApproverGroupOrder))
-                            _logger.Info(String.Format($"      Archived: " & ApprovalStatusRow.Archived))
-                            _logger.Info(String.Format($"      AzureAccountName: " & ApprovalStatusRow.AzureAccountName))
-                            _logger.Info(String.Format($"      Comments: " & ApprovalStatusRow.Comments))
-                            _logger.Info(String.Format($"      createdByApproverAccountName: " & ApprovalStatusRow.createdByApproverAccountName))
-                            _logger.Info(String.Format($"      CreatedByApproverComment: " & ApprovalStatusRow.CreatedByApproverComment))
-                            _logger.Info(String.Format($"      ForwardToAzureAccountName: " & ApprovalStatusRow.ForwardToAzureAccountName))
+                            _logger.Info(String.Format("      ApproverCommentForNextApprover: {0}", ApprovalStatusRow.ApproverCommentForNextApprover))
+                            _logger.Info(String.Format("      ApproverGroup: {0}", ApprovalStatusRow.ApproverGroup))
+                            _logger.Info(String.Format("      ApproverGroupOrder: {0}", ApprovalStatusRow.ApproverGroupOrder))
+                            _logger.Info(String.Format("      Archived: {0}", ApprovalStatusRow.Archived))
+                            _logger.Info(String.Format("      AzureAccountName: {0}", ApprovalStatusRow.AzureAccountName))
+                            _logger.Info(String.Format("      Comments: {0}", ApprovalStatusRow.Comments))
+                            _logger.Info(String.Format("      createdByApproverAccountName: {0}", ApprovalStatusRow.createdByApproverAccountName))
+                            _logger.Info(String.Format("      CreatedByApproverComment: {0}", ApprovalStatusRow.CreatedByApproverComment))
+                            _logger.Info(String.Format("      ForwardToAzureAccountName: {0}", ApprovalStatusRow.ForwardToAzureAccountName))
                             _logger.Info(String.Format($"      InvoiceGUID: " & ApprovalStatusRow.InvoiceGUID))
                             _logger.Info(String.Format($"      LastUpdated: " & ApprovalStatusRow.LastUpdated))
                             _logger.Info(String.Format($"      LockForwarding: " & ApprovalStatusRow.LockForwarding))
@@ -113,10 +116,11 @@ Partial Public Class InvoicePortalSync
                             If ApproveInvoiceCollectionList.Count = 1 Then
                                 If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"      Found 1 ApproveInvoice result, UpdateApprovalStatus"))
                                 Me.UpdateApprovalStatus(ApproveInvoiceCollectionList, ApprovalStatusRow, SyncResult, KingConfiguration, MessageBoxService, SplashScreenService)
-                                If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName Then
+                                If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName AndAlso Object.Equals(SameUpdatingInvoiceGUID, ApprovalStatusRow.InvoiceGUID) Then
                                     SameUpdatingAzureAccountCount = SameUpdatingAzureAccountCount + 1
                                 Else
                                     SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName
+                                    SameUpdatingInvoiceGUID = ApprovalStatusRow.InvoiceGUID
                                     SameUpdatingAzureAccountCount = 0
                                 End If
 
@@ -139,13 +143,14 @@ Partial Public Class InvoicePortalSync
                                 If SyncResult.InvoiceStatusCollection.Where(Function(x) x.ApprovalGUID = ApprovalStatusRow.ApprovalGUID).Count > 1 Then
                                     If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"      Found multiple ApproveInvoice results"))
                                     ' The counter is the row's position within a run of
-                                    ' consecutive rows for the same account. It starts at 0 when
-                                    ' the account changes. The branch for a direct ApprovalGUID
+                                    ' consecutive rows for the same invoice and account. It starts at 0 when
+                                    ' the invoice or account changes. The branch for a direct ApprovalGUID
                                     ' match moves the same counter.
-                                    If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName Then
+                                    If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName AndAlso Object.Equals(SameUpdatingInvoiceGUID, ApprovalStatusRow.InvoiceGUID) Then
                                         SameUpdatingAzureAccountCount = SameUpdatingAzureAccountCount + 1
                                     Else
                                         SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName
+                                        SameUpdatingInvoiceGUID = ApprovalStatusRow.InvoiceGUID
                                         SameUpdatingAzureAccountCount = 0
                                     End If
                                     ' Worked example: three local rows for this invoice and
@@ -171,11 +176,11 @@ Partial Public Class InvoicePortalSync
                             End If
                         End If
 
-                        ' The sync time is saved after every row, so an exception part way through
-                        ' keeps the progress made so far. The stored value is the LastUpdated of
-                        ' the last row in the sort order above, not the latest time in the batch.
-                        KingConfig.SaveLastInvoicePortalSync(KingConfiguration.ID, ApprovalStatusRow.LastUpdated)
                     Next
+
+                    ' The sync time is saved once the whole batch is processed. The stored value
+                    ' is the latest LastUpdated in the batch, as the sort order above is not by time.
+                    KingConfig.SaveLastInvoicePortalSync(KingConfiguration.ID, SyncResult.InvoiceStatusCollection.Max(Function(x) x.LastUpdated))
 
                 End If
 
@@ -183,6 +188,7 @@ Partial Public Class InvoicePortalSync
                 SyncInvoiceResult.Success = True
                 Return SyncInvoiceResult
             End If
+            End Using
 
         Catch ex As TaskCanceledException
             Dim res As New SyncInvoiceResult
