@@ -29,7 +29,7 @@ Partial Public Class InvoicePortalSync
 
         If authResult IsNot Nothing Then
 
-            Dim newHttpClient As HttpClient
+            Dim newHttpClient As HttpClient = Nothing
             Dim httpRequestClient As HttpClient
             Dim requestUri As Uri
 
@@ -56,12 +56,15 @@ Partial Public Class InvoicePortalSync
 
                         Dim serializedString As String = JsonConvert.SerializeObject(request)
 
-                        Dim formData As New MultipartFormDataContent()
-                        formData.Add(New StringContent(serializedString))
+                        Dim jsonString As String
 
-                        Dim r1 As HttpResponseMessage = Await httpRequestClient.PostAsync(requestUri, formData)
+                        Using formData As New MultipartFormDataContent()
+                            formData.Add(New StringContent(serializedString))
 
-                        Dim jsonString As String = r1.Content.ReadAsStringAsync().Result
+                            Using r1 As HttpResponseMessage = Await httpRequestClient.PostAsync(requestUri, formData)
+                                jsonString = r1.Content.ReadAsStringAsync().Result
+                            End Using
+                        End Using
                         Dim syncResult As SyncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(jsonString)
 
                         If syncResult IsNot Nothing Then
@@ -90,6 +93,8 @@ Partial Public Class InvoicePortalSync
                 Return -4
             Catch ex2 As System.Net.Http.HttpRequestException
                 Return -4
+            Finally
+                If newHttpClient IsNot Nothing Then newHttpClient.Dispose()
             End Try
 
         End If
@@ -117,7 +122,7 @@ Partial Public Class InvoicePortalSync
 
         If authResult IsNot Nothing Then
 
-            Dim newHttpClient As HttpClient
+            Dim newHttpClient As HttpClient = Nothing
             Dim httpRequestClient As HttpClient
             Dim requestUri As Uri
 
@@ -139,12 +144,15 @@ Partial Public Class InvoicePortalSync
 
                     Dim serializedString As String = JsonConvert.SerializeObject(request)
 
-                    Dim formData As New MultipartFormDataContent()
-                    formData.Add(New StringContent(serializedString))
+                    Dim jsonString As String
 
-                    Dim r1 As HttpResponseMessage = Await httpRequestClient.PostAsync(requestUri, formData)
+                    Using formData As New MultipartFormDataContent()
+                        formData.Add(New StringContent(serializedString))
 
-                    Dim jsonString As String = r1.Content.ReadAsStringAsync().Result
+                        Using r1 As HttpResponseMessage = Await httpRequestClient.PostAsync(requestUri, formData)
+                            jsonString = r1.Content.ReadAsStringAsync().Result
+                        End Using
+                    End Using
                     Dim syncResult As SyncInvoiceResult = JsonConvert.DeserializeObject(Of SyncInvoiceResult)(jsonString)
 
                     If syncResult IsNot Nothing Then
@@ -169,6 +177,8 @@ Partial Public Class InvoicePortalSync
                 Return -4
             Catch ex2 As System.Net.Http.HttpRequestException
                 Return -4
+            Finally
+                If newHttpClient IsNot Nothing Then newHttpClient.Dispose()
             End Try
 
         End If
