@@ -206,7 +206,7 @@ Partial Public Class InvoicePortalSync
     Public Shared Function AddPDFToContent(ByRef content As MultipartFormDataContent, invoice As Invoice, AppAzureAccount As String) As String
         Dim newuniquefilename As String = ""
         Dim fileinfo As New FileInfo(invoice.KingPDFLocation)
-        Dim fs As FileStream = fileinfo.OpenRead()
+        Using fs As FileStream = fileinfo.OpenRead()
         Dim numBytesToRead As Long = fs.Length
         ' An empty file adds no part and returns "", so callers must treat "" as nothing uploaded.
         If numBytesToRead > 0 Then
@@ -219,14 +219,16 @@ Partial Public Class InvoicePortalSync
             newuniquefilename = $"{invoice.ExternalInvoiceID}_{Path.GetFileName(invoice.KingPDFLocation)}"
             content.Add(fileContent, AppAzureAccount, newuniquefilename)
         End If
+        End Using
         Return newuniquefilename
     End Function
     Public Shared Function AddPNGToContent(ByRef content As MultipartFormDataContent, invoice As Invoice, AppAzureAccount As String, uniquefilename As String) As String
         Dim newuniquefilename As String = ""
         Dim fileinfo As New FileInfo(invoice.KingPDFLocation)
         If fileinfo IsNot Nothing Then
+            Using pdfStream As FileStream = fileinfo.OpenRead()
             Using pdfDoc As New PdfDocumentProcessor()
-                pdfDoc.LoadDocument(fileinfo.OpenRead())
+                pdfDoc.LoadDocument(pdfStream)
 
                 pdfDoc.ImageCacheSize = 100
 
@@ -251,6 +253,7 @@ Partial Public Class InvoicePortalSync
                         End If
                     End Using
                 End Using
+            End Using
             End Using
         End If
         Return newuniquefilename
