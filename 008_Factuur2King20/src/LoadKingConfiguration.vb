@@ -453,7 +453,7 @@ Public Class LoadKingConfiguration
                 ServiceSettings.AccessCode = selectconfig.PasswordTest
                 ServiceSettings.KingWebserviceLocation = selectconfig.KingWebserviceLocation
                 ServiceSettings.AdministratieCode = KingConfiguration.AdministratieCode
-                Dim errormsg = .WebService.IsWebServiceValid(ServiceSettings, selectconfig.PasswordOsp, selectconfig.PasswordRemoveInvoice, selectconfig.EnableWorkflow.Value)
+                Dim errormsg = .WebService.IsWebServiceValid(ServiceSettings, selectconfig.PasswordOsp, selectconfig.PasswordRemoveInvoice, selectconfig.EnableWorkflow.GetValueOrDefault(False))
 
                 If ComplainAboutThis Then
                     If Not String.IsNullOrWhiteSpace(errormsg) Then
