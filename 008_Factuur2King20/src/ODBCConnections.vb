@@ -73,7 +73,7 @@ Public Class ODBCConnections
                     ' the ODBC singleton.
                     config.ODBCConnectionString = odbc.ConnectionString
 
-                    ' UseCustomConfig is nullable (see the Value call in MatchKingConfigsToODBC).
+                    ' UseCustomConfig is nullable (see MatchKingConfigsToODBC).
                     ' When it is Nothing, "Not" gives Nothing, which If treats as False, so the
                     ' own-config branch runs.
                     If Not config.UseCustomConfig Then
@@ -284,9 +284,9 @@ Public Class ODBCConnections
 
             If config IsNot Nothing Then
                 If Logging.IsLoggingEnabled Then _logger.Info("      Existing SELVINIA configuration for " & odbc.AdminName)
-                ' IsActivated is the inverse of UseCustomConfig. Value throws when UseCustomConfig
-                ' is Nothing.
-                If config.UseCustomConfig.Value Then
+                ' IsActivated is the inverse of UseCustomConfig. A UseCustomConfig of Nothing
+                ' counts as False.
+                If config.UseCustomConfig.GetValueOrDefault() Then
                 ''not use default config
                     odbc.IsActivated = False
                     odbc.useCustomConfiguration = config.UseCustomConfig
@@ -387,8 +387,8 @@ Public Class ODBCConnections
 
         Dim list As New SortedList
 
-        ' If any subkey in the chain is missing, key is Nothing and an empty list is returned.
-        Using key As RegistryKey = Registry.LocalMachine?.OpenSubKey("Software")?.OpenSubKey("ODBC")?.OpenSubKey("ODBC.INI")?.OpenSubKey("ODBC Data Sources")
+        ' If any subkey in the path is missing, key is Nothing and an empty list is returned.
+        Using key As RegistryKey = Registry.LocalMachine?.OpenSubKey("Software\ODBC\ODBC.INI\ODBC Data Sources")
             If key IsNot Nothing Then
                 If Logging.IsLoggingEnabled Then _logger.Info("  Reading HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ODBC\ODBC.INI\ODBC Data Sources")
                 For Each aName In key.GetValueNames
@@ -422,7 +422,7 @@ Public Class ODBCConnections
     Public Shared Function GetODBCServerName(KingName As String) As String
         Dim Engine As String = Nothing
         ' Nothing is returned when the DSN key or its EngineName value does not exist.
-        Using ODBCKing As RegistryKey = Registry.LocalMachine?.OpenSubKey("Software")?.OpenSubKey("ODBC")?.OpenSubKey("ODBC.INI")?.OpenSubKey(KingName)
+        Using ODBCKing As RegistryKey = Registry.LocalMachine?.OpenSubKey("Software\ODBC\ODBC.INI\" & KingName)
             If ODBCKing IsNot Nothing Then
                 Engine = CStr(ODBCKing.GetValue("EngineName"))
             End If
@@ -433,7 +433,7 @@ Public Class ODBCConnections
     Public Shared Function GetODBCUID(KingName As String) As String
         Dim UID As String = Nothing
         ' Nothing is returned when the DSN key or its UID value does not exist.
-        Using ODBCkey As RegistryKey = Registry.LocalMachine?.OpenSubKey("Software")?.OpenSubKey("ODBC")?.OpenSubKey("ODBC.INI")?.OpenSubKey(KingName)
+        Using ODBCkey As RegistryKey = Registry.LocalMachine?.OpenSubKey("Software\ODBC\ODBC.INI\" & KingName)
             If ODBCkey IsNot Nothing Then
                 UID = CStr(ODBCkey.GetValue("UID"))
             End If
