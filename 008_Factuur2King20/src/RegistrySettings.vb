@@ -118,6 +118,7 @@ Public Class RegistrySettings
             Key = Registry.LocalMachine.OpenSubKey(CheckKey, True)
             Key = Registry.LocalMachine.CreateSubKey(CheckKey)
         End If
+        If Key IsNot Nothing Then Key.Close()
         Return True
     End Function
 
@@ -132,9 +133,13 @@ Public Class RegistrySettings
                 ' is skipped without an error.
                 SW = Registry.LocalMachine.OpenSubKey("Software", True)
                 If SW IsNot Nothing Then
+                    Dim Parent As RegistryKey = SW
                     SW = SW.OpenSubKey("LanvaNo Business Software", True)
+                    Parent.Close()
                     If SW IsNot Nothing Then
+                        Parent = SW
                         SW = SW.OpenSubKey("Factuur2King MU 2.0", True)
+                        Parent.Close()
                         If SW IsNot Nothing Then
                             ' A String value is stored as REG_SZ, and an empty string stores an
                             ' empty value rather than deleting it.
@@ -151,9 +156,13 @@ Public Class RegistrySettings
                 Dim SW As RegistryKey
                 SW = Registry.LocalMachine.OpenSubKey("Software", True)
                 If SW IsNot Nothing Then
+                    Dim Parent As RegistryKey = SW
                     SW = SW.OpenSubKey("LanvaNo Business Software", True)
+                    Parent.Close()
                     If SW IsNot Nothing Then
+                        Parent = SW
                         SW = SW.OpenSubKey("Factuur2King 2.0", True)
+                        Parent.Close()
                         If SW IsNot Nothing Then
                             SW.SetValue(ValueName, Value)
                             SW.Close()
@@ -181,11 +190,17 @@ Public Class RegistrySettings
                 Dim SW As RegistryKey
                 SW = Registry.LocalMachine.OpenSubKey("Software", False)
                 If SW IsNot Nothing Then
+                    Dim Parent As RegistryKey = SW
                     SW = SW.OpenSubKey("LanvaNo Business Software", False)
+                    Parent.Close()
                     If SW IsNot Nothing Then
+                        Parent = SW
                         SW = SW.OpenSubKey("Factuur2King MU 2.0", False)
+                        Parent.Close()
                         If SW IsNot Nothing Then
-                            Return SW.GetValue(ValueName)
+                            Dim Result As Object = SW.GetValue(ValueName)
+                            SW.Close()
+                            Return Result
                         End If
                     End If
                 End If
@@ -197,11 +212,17 @@ Public Class RegistrySettings
                 Dim SW As RegistryKey
                 SW = Registry.LocalMachine.OpenSubKey("Software", False)
                 If SW IsNot Nothing Then
+                    Dim Parent As RegistryKey = SW
                     SW = SW.OpenSubKey("LanvaNo Business Software", False)
+                    Parent.Close()
                     If SW IsNot Nothing Then
+                        Parent = SW
                         SW = SW.OpenSubKey("Factuur2King 2.0", False)
+                        Parent.Close()
                         If SW IsNot Nothing Then
-                            Return SW.GetValue(ValueName)
+                            Dim Result As Object = SW.GetValue(ValueName)
+                            SW.Close()
+                            Return Result
                         End If
                     End If
                 End If
