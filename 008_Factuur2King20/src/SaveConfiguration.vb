@@ -92,10 +92,9 @@ Public Class SaveConfiguration
             originalconfig.GAccountVRName = FillWithStringDefaultOrCurrentConfig(CurrentConfig.z_GAccountVRNameComboBoxCheckBox, CurrentConfig.GAccountVRName, DefaultConfig.GAccountVRName)
             originalconfig.GAccountPercentageVRName = FillWithStringDefaultOrCurrentConfig(CurrentConfig.z_GAccountPercentageVRNameComboBoxCheckBox, CurrentConfig.GAccountPercentageVRName, DefaultConfig.GAccountPercentageVRName)
             originalconfig.GAccountDefaultDescription = FillWithStringDefaultOrCurrentConfig(CurrentConfig.z_GAccountDefaultDescriptionTextBoxCheckBox, CurrentConfig.GAccountDefaultDescription, DefaultConfig.GAccountDefaultDescription)
-            ' Value, unlike GetValueOrDefault on the neighbouring lines, requires
-            ' ProcessSalesInvoices to be set on both the current and the default configuration; if
-            ' either is null this throws before anything is saved.
-            originalconfig.ProcessSalesInvoices = FillWithBooleanDefaultOrCurrentConfig(CurrentConfig.z_ProcessSalesInvoicesCheckBoxCheckBox, CStr(CurrentConfig.ProcessSalesInvoices.Value), CStr(DefaultConfig.ProcessSalesInvoices.Value))
+            ' As on the neighbouring lines, GetValueOrDefault turns a missing ProcessSalesInvoices
+            ' on either the current or the default configuration into False.
+            originalconfig.ProcessSalesInvoices = FillWithBooleanDefaultOrCurrentConfig(CurrentConfig.z_ProcessSalesInvoicesCheckBoxCheckBox, CStr(CurrentConfig.ProcessSalesInvoices.GetValueOrDefault), CStr(DefaultConfig.ProcessSalesInvoices.GetValueOrDefault))
             originalconfig.ArchiveJobNumber = FillWithStringDefaultOrCurrentConfig(CurrentConfig.z_ArchiveJobNumberComboBoxCheckBox, CurrentConfig.ArchiveJobNumber, DefaultConfig.ArchiveJobNumber)
             originalconfig.JournalJobNumber = FillWithStringDefaultOrCurrentConfig(CurrentConfig.z_JournalJobNumberComboBoxCheckBox, CurrentConfig.JournalJobNumber, DefaultConfig.JournalJobNumber)
             originalconfig.CreditorJobNumber = FillWithStringDefaultOrCurrentConfig(CurrentConfig.z_CreditorJobNumberComboBoxCheckBox, CurrentConfig.CreditorJobNumber, DefaultConfig.CreditorJobNumber)
@@ -159,10 +158,9 @@ Public Class SaveConfiguration
             originalconfig.WorkflowCommentRequired = FillWithStringCurrentConfigOrNothing(CurrentConfig.z_WorkflowCommentRequiredComboBoxCheckBox, CurrentConfig.WorkflowCommentRequired, DefaultConfig.WorkflowCommentRequired)
             originalconfig.HideReferenceWhenBookingMade = FillWithBooleanCurrentConfigOrNothing(CurrentConfig.z_HideReferenceWhenBookingMadeCheckBoxCheckBox, CurrentConfig.HideReferenceWhenBookingMade, DefaultConfig.HideReferenceWhenBookingMade.GetValueOrDefault, False)
             originalconfig.WarehouseDifferenceNotAllowed = FillWithBooleanCurrentConfigOrNothing(CurrentConfig.z_WarehouseDifferenceNotAllowedCheckBoxCheckBox, CurrentConfig.WarehouseDifferenceNotAllowed, DefaultConfig.WarehouseDifferenceNotAllowed.GetValueOrDefault, False)
-            ' GetValueOrDefault turns an empty limit into 0 before the helper sees it. With the
-            ' box checked and no default limit, an empty limit is therefore stored as 0 rather
-            ' than Nothing.
-            originalconfig.WarehouseDifferenceLimit = FillWithDecimalCurrentConfigOrNothing(CurrentConfig.z_WarehouseDifferenceLimitTextBoxCheckBox, CurrentConfig.WarehouseDifferenceLimit.GetValueOrDefault, DefaultConfig.WarehouseDifferenceLimit)
+            ' The nullable limit is passed as it is, so an empty limit reaches the helper as
+            ' Nothing and is not stored as an override.
+            originalconfig.WarehouseDifferenceLimit = FillWithDecimalCurrentConfigOrNothing(CurrentConfig.z_WarehouseDifferenceLimitTextBoxCheckBox, CurrentConfig.WarehouseDifferenceLimit, DefaultConfig.WarehouseDifferenceLimit)
             originalconfig.WarehouseEnterQuantities = FillWithBooleanCurrentConfigOrNothing(CurrentConfig.z_WarehouseEnterQuantitiesCheckBoxCheckBox, CurrentConfig.WarehouseEnterQuantities, DefaultConfig.WarehouseEnterQuantities.GetValueOrDefault, False)
             originalconfig.WebserviceVersion = FillWithStringCurrentConfigOrNothing(CurrentConfig.z_WebserviceVersionComboBoxCheckBox, CurrentConfig.WebserviceVersion, DefaultConfig.WebserviceVersion)
             originalconfig.WebserviceProtocol = FillWithStringCurrentConfigOrNothing(CurrentConfig.z_WebserviceProtocolComboBoxCheckBox, CurrentConfig.WebserviceProtocol, DefaultConfig.WebserviceProtocol)
