@@ -51,8 +51,9 @@ Public Class SaveUserConfiguration
                                            "Gebruikersnaam gewijzigd", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes)
 
          If resp = MessageBoxResult.Yes Then
+             Dim previousPassword As String = SaveUserConfiguration.Password
              EditPassword(True, SaveUserConfiguration, MessageBoxService, DialogService_EditPassword)
-             If String.IsNullOrWhiteSpace(SaveUserConfiguration.Password) Then
+             If String.IsNullOrWhiteSpace(SaveUserConfiguration.Password) OrElse SaveUserConfiguration.Password = previousPassword Then
                  Return False
              End If
          Else
