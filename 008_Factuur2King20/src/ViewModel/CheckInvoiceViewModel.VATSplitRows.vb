@@ -85,7 +85,7 @@ Partial Public Class CheckInvoiceViewModel
         If Not DevExpress.Mvvm.ViewModelBase.IsInDesignMode Then
             ' Split rows are created in ascending VAT tariff order. Rows with the same tariff are
             ' not merged; each one gives its own split row.
-            Dim sortedUniqueRows As IEnumerable(Of FoundInvoiceVATRow) = FoundInvoiceVATRows.OrderBy(Function(x) x.InvoiceVATTarriff.Value)
+            Dim sortedUniqueRows As IEnumerable(Of FoundInvoiceVATRow) = FoundInvoiceVATRows.OrderBy(Function(x) x.InvoiceVATTarriff.GetValueOrDefault())
             For Each item In sortedUniqueRows
                 Dim dbSplitInvoice As New SplitInvoiceRow
                 dbSplitInvoice.LineType = "FAC"
