@@ -40,6 +40,7 @@ Namespace ViewModel
                             End If
                         End If
                     Catch ex As Exception
+                        If Logging.IsErrorLoggingEnabled() Then _logger.Error("Error matching approvers to invoice", ex)
                     Finally
                         CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = True
                         lastchecked = DateTime.Now
@@ -160,7 +161,7 @@ Namespace ViewModel
                         Dim InvoiceApproveRecord As WorkflowApproveInvoice = WorkflowApproveInvoice.GetApproveInvoiceByApproveInvoiceID(CurrentInvoice.ApproveInvoiceID)
                         ' With ApproverID 0, the invoice header is not updated at all on the
                         ' approver path.
-                        If InvoiceApproveRecord.ApproverID <> 0 Then
+                        If InvoiceApproveRecord IsNot Nothing AndAlso InvoiceApproveRecord.ApproverID <> 0 Then
                             Dim EditedInvoice As Invoice = UpdatedInvoice.UpdateInvoice(CurrentInvoice, UserEdited, False, True, InvoiceApproveRecord.ApproverID)
                             If EditedInvoice?.ApproverEdited IsNot Nothing Then
                                 ApproverEdited = EditedInvoice.ApproverEdited
@@ -221,7 +222,7 @@ Namespace ViewModel
                                     CurrentInvoice.SplitCollection = SplitInvoiceCollection
                                     ' ItemNumber is the trimmed text after the first "/" in
                                     ' FAingelezen. For example, "FA / 123" gives "123".
-                                    CurrentInvoice.ItemNumber = CurrentInvoice.FAingelezen?.Split("/")?(1)?.Trim()
+                                    CurrentInvoice.ItemNumber = CurrentInvoice.FAingelezen?.Split("/").Skip(1).FirstOrDefault()?.Trim()
                                     InvoiceCollection.Add(CurrentInvoice)
 
                                     ' The old journal reference is kept so the previous entry can
