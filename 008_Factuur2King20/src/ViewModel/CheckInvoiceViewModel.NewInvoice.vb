@@ -273,15 +273,18 @@ Partial Public Class CheckInvoiceViewModel
                 End Try
 
             Catch ex As Exception
-                ' The detailed message is shown only when the event source exists. If the event
-                ' log call itself throws, the fallback message shows that exception instead of the
-                ' original one.
+                ' The detailed message is shown only when the event source exists; otherwise the
+                ' fallback message shows the original exception. If the event log call itself
+                ' throws, the fallback message shows that exception instead of the original one.
                 Try
                     If EventLog.SourceExists("Factuur2King 2.0") Then
                         EventLog.WriteEntry("Factuur2King 2.0", ex.ToString(), EventLogEntryType.Error, 1)
 
                         SplashScreenService.HideSplashScreen()
                         MessageBoxService.Show(String.Format("Er heeft zich een onbekende fout voorgedaan in Factuur2King tijdens het inlezen van factuur ""{2}"" met de omschrijving ""{0}"".{1}{1}Deze fout is vastgelegd in het Toepassing logboek van Windows.{1}{1}Neem contact op met uw systeembeheerder of de King helpdesk voor verdere hulp.", ex.Message, vbCrLf, DirectCast(InvoiceCollectionView.View.CurrentItem, Model.Invoice).PDFLocation), "Onbekende fout", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK)
+                    Else
+                        SplashScreenService.HideSplashScreen()
+                        MessageBoxService.Show(String.Format("Er heeft zich een onbekende fout voorgedaan in Factuur2King. Neem contact op met uw systeembeheerder of de King helpdesk. Maak een screenshot van de foutmelding of kopieer de inhoud van deze foutmelding met de CTRL+C sneltoets en plak deze in een e-mail of tekstdocument.{0}{0}{1}", vbCrLf, ex), "Onbekende fout", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK)
                     End If
                 Catch exx As Exception
                     SplashScreenService.HideSplashScreen()
