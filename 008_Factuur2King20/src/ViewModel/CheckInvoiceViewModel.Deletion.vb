@@ -155,7 +155,7 @@ Partial Public Class CheckInvoiceViewModel
             NavigateToPreviousInvoice(deletefile, file, LastInvoiceDeleted)
         Else
             'Invoice could not be deleted.
-            MessageBoxService.Show("Door een onbekende fout was het niet mogelijk deze factuur te verwijderen.", "Onbekende fout", System.Windows.MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes)
+            MessageBoxService.Show("Door een onbekende fout was het niet mogelijk deze factuur te verwijderen.", "Onbekende fout", System.Windows.MessageBoxButton.OK, MessageBoxImage.Error)
 
             If Logging.IsErrorLoggingEnabled() Then _logger.Error("DeleteInvoiceFromTable - Unknown error messagebox shown")
         End If
