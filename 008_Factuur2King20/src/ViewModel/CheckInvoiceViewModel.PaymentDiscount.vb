@@ -98,10 +98,10 @@ Partial Public Class CheckInvoiceViewModel
                     'Loop the rows so only the vat codes are shown where the total of the vat lines should be credited
                     For Each VatCode In SplitInvoiceCollection.Where(Function(x) x.LineType <> "KOR" AndAlso x.LineType <> "MAGTUS" AndAlso x.LineType <> "MAGGRP").Select(Function(x) x.LineKingVATCode).Distinct
                         'Start with almost original total
-                        grandTotal = SplitInvoiceCollection.Where(Function(x) x.LineKingVATCode = VatCode).Sum(Function(x) If(x.VATIncluded, x.LineTotal.GetValueOrDefault(0), x.LineTotal.GetValueOrDefault(0) + x.LineVATTotal.GetValueOrDefault(0)))
+                        grandTotal = SplitInvoiceCollection.Where(Function(x) x.LineKingVATCode = VatCode AndAlso x.LineType <> "MAGTUS" AndAlso x.LineType <> "MAGGRP").Sum(Function(x) If(x.VATIncluded, x.LineTotal.GetValueOrDefault(0), x.LineTotal.GetValueOrDefault(0) + x.LineVATTotal.GetValueOrDefault(0)))
                         ' The VAT total is recomputed per VAT code, so the value worked out before
                         ' the loop is not used here.
-                        totalvatdebiting = SplitInvoiceCollection.Where(Function(x) x.LineKingVATCode = VatCode).Sum(Function(x) x.LineVATTotal.GetValueOrDefault(0))
+                        totalvatdebiting = SplitInvoiceCollection.Where(Function(x) x.LineKingVATCode = VatCode AndAlso x.LineType <> "MAGTUS" AndAlso x.LineType <> "MAGGRP").Sum(Function(x) x.LineVATTotal.GetValueOrDefault(0))
 
                         ' The discount is taken over the VAT-included amount only when the
                         ' discount is configured on tax-included amounts and split rows include
