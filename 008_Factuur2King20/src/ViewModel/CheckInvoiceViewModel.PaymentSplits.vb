@@ -193,6 +193,7 @@ Namespace ViewModel
                                 CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountPercentage > 100 Then
                                 MessageBoxService.Show(String.Format("U kunt niet meer dan 100% toewijzen aan een g-rekening.{0}Pas het percentage aan in het % veld of bij de crediteur in King.", Environment.NewLine), "Toewijzing bedrag g-rekening meer dan 100%", MessageBoxButton.OK, MessageBoxImage.Warning, MessageBoxResult.OK)
                                 CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountApplied = False
+                                SetMouseNormalCursor()
                                 Exit Sub
                             End If
 
@@ -201,6 +202,7 @@ Namespace ViewModel
                             If String.IsNullOrWhiteSpace(CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountCreditorNumber) OrElse LedgerCollection_GAccount.Where(Function(x) x.rksnummer = CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountCreditorNumber).Count <= 0 Then
                                 MessageBoxService.Show(String.Format("Het G-Rekening crediteurnummer ""{0}"" is niet gevonden in de King administratie.{1}Controleer dat dit crediteurnummer correct is en de bijbehorende grootboekrekening niet is geblokkeerd.", CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountCreditorNumber, Environment.NewLine), "G-rekening crediteurnummer niet gevonden", MessageBoxButton.OK, MessageBoxImage.Error, MessageBoxResult.OK)
                                 CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountApplied = False
+                                SetMouseNormalCursor()
                                 Exit Sub
                             End If
 
@@ -222,7 +224,7 @@ Namespace ViewModel
                                         .CurrencyCode = CType(InvoiceCollectionView.View.CurrentItem, Invoice).CurrencyCode,
                                         .KingVATCode = "NVT",
                                         .LedgerNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).CreditorNumber,
-                                        .InvoiceTotal = Math.Round((_facorticedit - ((_facorticedit / 100) * _percentage)), 2, MidpointRounding.AwayFromZero),
+                                        .InvoiceTotal = Math.Round((_facorticedit - Math.Round(((_facorticedit / 100) * _percentage), 2, MidpointRounding.AwayFromZero)), 2, MidpointRounding.AwayFromZero),
                                         .InvoiceDescription = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalRowDescription,
                                         .ExternalInvoiceID = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID,
                                         .JournalrowReferenceNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalrowReferenceNumber,
