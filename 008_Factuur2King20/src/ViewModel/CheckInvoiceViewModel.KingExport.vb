@@ -77,7 +77,7 @@ Namespace ViewModel
                 lastSplitRow = SplitInvoiceCollection.Last
                 ' The last row is replaced, not kept. It is removed first, so
                 ' AddNewSplitInvoiceRow sees the collection without it. On an empty collection,
-                ' Last throws and the empty Catch swallows it, so no row is added and nothing is
+                ' Last throws and the Catch logs it, so no row is added and nothing is
                 ' recalculated.
                 SplitInvoiceCollection.Remove(lastSplitRow)
                 SplitInvoiceCollection.Add(_SplitInvoiceRow.AddNewSplitInvoiceRow(CType(InvoiceCollectionView.View.CurrentItem, Invoice), SplitInvoiceCollection, False, False, "FAC", Nothing, 0L, True, False))
@@ -90,7 +90,7 @@ Namespace ViewModel
                 ValueOfInterestToWorkflowChanged()
 
             Catch e As Exception
-
+                If Logging.IsErrorLoggingEnabled Then _logger.Error("AddNewSplitRow", e)
             End Try
         End Sub
         Public ReadOnly Property UseMiscCreditorCommand() As ICommand
@@ -221,8 +221,8 @@ Namespace ViewModel
                 End If
 
                 If Logging.IsLoggingEnabled Then _logger.Info("    Remove handlers")
-                ' The handlers are removed here and are not added back anywhere in this method,
-                ' even on the paths below that stay on this screen.
+                ' The handlers are removed here and are added back on the paths below that
+                ' stay on this screen.
                 RemoveHandler InvoiceCollection.ItemPropertyChanged, AddressOf Invoicecollection_ItemPropertyChanged
                 RemoveHandler SplitInvoiceCollection.ItemPropertyChanged, AddressOf splitInvoicecollection_ItemPropertyChanged
 
@@ -305,11 +305,16 @@ Namespace ViewModel
                         Else
                             CType(System.Windows.Application.Current.MainWindow, MainWindow).MainWindowViewNavigation.Content = New KingFeedback
                         End If
+                    Else
+                        AddHandler InvoiceCollection.ItemPropertyChanged, AddressOf Invoicecollection_ItemPropertyChanged
+                        AddHandler SplitInvoiceCollection.ItemPropertyChanged, AddressOf splitInvoicecollection_ItemPropertyChanged
                     End If
 
 
                 Else
                     If Logging.IsLoggingEnabled Then _logger.Info("    No invoices to export")
+                    AddHandler InvoiceCollection.ItemPropertyChanged, AddressOf Invoicecollection_ItemPropertyChanged
+                    AddHandler SplitInvoiceCollection.ItemPropertyChanged, AddressOf splitInvoicecollection_ItemPropertyChanged
                     ' The splash screen is hidden first so the message is not covered.
                     SplashScreenService.HideSplashScreen()
                     Me.MessageBoxService.Show($"Er zijn geen facturen om te exporteren,{vbCrLf}controleer dat de gewenste facturen niet als overslaan zijn gemarkeerd.", "Geen facturen om te exporteren", MessageBoxButton.OK, MessageBoxImage.Warning, MessageBoxResult.OK)
