@@ -411,6 +411,7 @@ Partial Public Class CheckInvoiceViewModel
             CreateNewRelation.Instance.CreateType = CreateNewRelation.CreateTypeEnum.Ledger
             CreateNewRelation.Instance.ScreenClosed = False
             CreateNewRelation.Instance.NewlyCreatedValue = ""
+            currentsplitinvoicerow = Nothing
             OpenLedgerDialog()
         End If
     End Sub
