@@ -49,10 +49,16 @@ Namespace ViewModel
             ' Loading row, so old entries are not shown while the query runs.
             Me.JournalRowCollection.Add(New JournalRow() With {.combined = "Bezig met ophalen..."})
 
-            Dim JournalRows As List(Of JournalRow) = SELVINIA.Common.KingDatabase.LoadOpenJournalRowList(LedgerForMatching, _processType, HideReferenceWhenBookingMade)
+            Dim JournalRows As List(Of JournalRow)
+            Try
+                JournalRows = SELVINIA.Common.KingDatabase.LoadOpenJournalRowList(LedgerForMatching, _processType, HideReferenceWhenBookingMade)
+            Catch ex As Exception
+                Me.JournalRowCollection.Clear()
+                Return
+            End Try
 
-            ' Drops the loading row before the results are added. If the query throws, the loading
-            ' row stays.
+            ' Drops the loading row before the results are added. If the query throws, the list
+            ' is left empty.
             Me.JournalRowCollection.Clear()
             For Each JR In JournalRows
                 Me.JournalRowCollection.Add(JR)
