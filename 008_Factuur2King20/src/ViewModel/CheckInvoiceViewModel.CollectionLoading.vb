@@ -307,8 +307,8 @@ Namespace ViewModel
           End If
         End If
 
-        ' CancelLoad is tested only here. If either Try below fails, it sets CancelLoad, but the
-        ' rest of this block still runs: the view is refreshed, positioned and the invoice is
+        ' CancelLoad is tested here and again after both Try blocks below. If either Try fails, it
+        ' sets CancelLoad, and the view is then not refreshed or positioned, and no invoice is
         ' loaded.
         If Not CancelLoad Then
           Try
@@ -453,6 +453,8 @@ Namespace ViewModel
             CancelLoadError = "Tijdens het maken van de ODBC verbinding met de King administratie is een fout opgetreden: " & vbNewLine & ex.Message
           End Try
 
+          If Not CancelLoad Then
+
           If Helpers.Logging.IsLoggingEnabled() Then _logger.Info("    Refresh view")
           InvoiceCollectionView.View.Refresh()
 
@@ -520,6 +522,7 @@ Namespace ViewModel
             SaveChanges(False)
           End If
           LoadInvoice(True)
+          End If
         End If
       End If
 
