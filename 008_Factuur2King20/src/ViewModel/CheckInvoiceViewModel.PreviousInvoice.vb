@@ -88,9 +88,8 @@ Partial Public Class CheckInvoiceViewModel
             Try
                 ' Matches case-insensitively and compares only the first match in the batch. A hit
                 ' counts only for the same creditor and a different ID. An invoice in the batch
-                ' with a Nothing ExternalInvoiceID makes ToLower throw, and the Catch then leaves
-                ' the flags unchanged.
-                Dim currentInvoice = InvoiceCollection.FirstOrDefault(Function(s) s.ExternalInvoiceID.ToLower() = TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID.ToLower())
+                ' with a Nothing ExternalInvoiceID is skipped.
+                Dim currentInvoice = InvoiceCollection.FirstOrDefault(Function(s) s.ExternalInvoiceID IsNot Nothing AndAlso s.ExternalInvoiceID.ToLower() = TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID.ToLower())
                 If currentInvoice IsNot Nothing Then
                     If currentInvoice.CreditorNumber = TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).CreditorNumber AndAlso Not currentInvoice.ID = TryCast(InvoiceCollectionView.View.CurrentItem, Invoice).ID Then
                         ' The batch flag replaces the general already-used flag.
