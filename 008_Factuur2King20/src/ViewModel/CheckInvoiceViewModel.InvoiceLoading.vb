@@ -319,8 +319,8 @@ Partial Public Class CheckInvoiceViewModel
         InvoiceReadyForExport = CType(InvoiceCollectionView.View.CurrentItem, Invoice).isReadyForExport
 
         If _processType = enums.ImportProcessType.ApproveInvoice Then
-            ' Any exception while loading approval data is ignored, and loading the invoice
-            ' continues.
+            ' Any exception while loading approval data is reported to the user, and loading the
+            ' invoice continues.
             Try
 
                 If Helpers.Logging.IsLoggingEnabled() Then _logger.Info("     Load approval data")
@@ -340,7 +340,12 @@ Partial Public Class CheckInvoiceViewModel
                     End If
                 End If
             Catch ex As Exception
-                'Do nothing 
+                If Helpers.Logging.IsErrorLoggingEnabled() Then _logger.Error("     Error loading approval data", ex)
+                SplashScreenService.HideSplashScreen()
+                MessageBoxService.ShowMessage("Er was een fout bij het ophalen van de goedkeuringsgegevens:" & Environment.NewLine & ex.Message,
+                                              "Fout bij ophalen goedkeuringsgegevens", MessageButton.OK, MessageIcon.Error, MessageResult.OK)
+                If Not SplashScreenService.IsSplashScreenActive Then SplashScreenService.ShowSplashScreen()
+                SplashScreenService.SetSplashScreenState("Laden factuur...")
             End Try
         End If
 
