@@ -132,8 +132,8 @@ Partial Public Class CheckInvoiceViewModel
         ' For UBL the split-row settings are read once for all lines, while the Excel path reads
         ' them again for every line.
         Dim tempsplitrowconfig As SELVINIA.Common.Model.SplitRowConfig = SELVINIA.Common.Model.SplitRowConfig.GetSplitRowConfigByCreditorAndAdministratieCode(SELVINIA.Common.Singletons.KingConfigSingleton.Instance.AdministratieCode, CreditorNumber, "INV", "UBL")
-        ' An empty UBL result adds nothing and shows no message.
-        If tempsplitinvoiceitemlines.Count > 0 Then
+        ' An empty UBL result, or no saved UBL settings, adds nothing and shows no message.
+        If tempsplitrowconfig IsNot Nothing AndAlso tempsplitinvoiceitemlines.Count > 0 Then
             For Each il As InvoiceItemLine In tempsplitinvoiceitemlines
                 Dim tempLineDescription As String = ""
 
