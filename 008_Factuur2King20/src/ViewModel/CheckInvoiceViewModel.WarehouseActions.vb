@@ -24,6 +24,7 @@ Namespace ViewModel
 #End Region
 
 #Region "Private fields"
+    Private _matchingWarehouseReceiptInvoice As Invoice
 #End Region
 
 #Region "Commands"
@@ -225,6 +226,7 @@ Namespace ViewModel
 
       ' All data is handed to the matching screen through shared singletons, taken from the
       ' invoice that is current at this moment.
+      _matchingWarehouseReceiptInvoice = CType(InvoiceCollectionView.View.CurrentItem, Invoice)
       ProcessWarehouseReceipt.Instance.ScannedInvoiceID = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ID
       ' A warehouse creditor, when set, overrides the invoice's own creditor.
       If Not String.IsNullOrWhiteSpace(CType(InvoiceCollectionView.View.CurrentItem, Invoice).WarehouseCreditorNumber) Then
@@ -296,11 +298,11 @@ Namespace ViewModel
       End If
 
       ' Checks this view model's own SplitInvoiceCollection, not the singleton's. The flag is set
-      ' on whichever invoice is current when the window closes.
+      ' on the invoice for which the window was opened.
       If SplitInvoiceCollection.Any(Function(x) x.LineType = "MAGFAC" OrElse x.LineType = "MAGTUS" OrElse x.LineType = "MAGGRP") = True Then
-        CType(InvoiceCollectionView.View.CurrentItem, Invoice).WarehouseReceiptMatched = True
+        _matchingWarehouseReceiptInvoice.WarehouseReceiptMatched = True
       Else
-        CType(InvoiceCollectionView.View.CurrentItem, Invoice).WarehouseReceiptMatched = False
+        _matchingWarehouseReceiptInvoice.WarehouseReceiptMatched = False
       End If
     End Sub
 
