@@ -143,8 +143,10 @@ Namespace ViewModel
                     SplashScreenService.HideSplashScreen()
                     MessageBoxService.ShowMessage(sDbCheck, "Fout bij benaderen database", MessageButton.OK, MessageIcon.Error)
                     ' On error, the previous folder is written back so the rejected location does
-                    ' not stay in the registry.
-                    If SELVINIAVersion.Instance.Type = SELVINIAType.MU And SELVINIAVersion.Instance.DBType = DatabaseType.SQLCeCompact Then
+                    ' not stay in the registry. With no previous folder the location is cleared.
+                    If String.IsNullOrEmpty(sVal) Then
+                        RegistrySettings.SaveRegistrySetting("ConnectionString", "")
+                    ElseIf SELVINIAVersion.Instance.Type = SELVINIAType.MU And SELVINIAVersion.Instance.DBType = DatabaseType.SQLCeCompact Then
                         Dim _SetDatabaseLocationDialog As SetDatabaseLocationDialog = SetDatabaseLocationDialog.GetInstance
                         _SetDatabaseLocationDialog.DatabaseLocation = String.Format("Data Source={0}\Factuur2KingMU.sdf", sVal)
                         RegistrySettings.SaveRegistrySetting("ConnectionString", EncryptValue(_SetDatabaseLocationDialog.DatabaseLocation))
