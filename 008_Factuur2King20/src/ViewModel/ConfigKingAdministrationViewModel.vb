@@ -255,7 +255,7 @@ Public Class ConfigKingAdministrationViewModel
                                 conn = ODBCSingleton.Instance.KingODBCConnection
                             Else
                                 ODBCSingleton.Instance.KingODBCConnection.ConnectionString = ODBCSingleton.Instance.ConnectionString & "autostop=YES;"
-                                conn.ConnectionString = ODBCSingleton.Instance.ConnectionString
+                                conn.ConnectionString = ODBCSingleton.Instance.ConnectionString & "autostop=YES;"
                             End If
                             conn.Open()
                         Catch ex As Exception
@@ -717,9 +717,9 @@ Public Class ConfigKingAdministrationViewModel
                 End If
 
             End If
-            ' Copies the value resolved above into the ConfigValidation singleton. .Value requires
-            ' AllowBlockInvoices to hold a value at this point.
-            ConfigValidation.Instance.AllowBlockInvoices = config.AllowBlockInvoices.Value
+            ' Copies the value resolved above into the ConfigValidation singleton. A value of
+            ' Nothing, taken from an empty default, counts as False.
+            ConfigValidation.Instance.AllowBlockInvoices = config.AllowBlockInvoices.GetValueOrDefault
 
 
             If Not config.KingWebserviceLocation Is Nothing Then
@@ -1885,7 +1885,7 @@ Public Class ConfigKingAdministrationViewModel
                             conn = ODBCSingleton.Instance.KingODBCConnection
                         Else
                             ODBCSingleton.Instance.KingODBCConnection.ConnectionString = ODBCSingleton.Instance.ConnectionString + "autostop=YES;"
-                            conn.ConnectionString = ODBCSingleton.Instance.ConnectionString
+                            conn.ConnectionString = ODBCSingleton.Instance.ConnectionString + "autostop=YES;"
                         End If
                         ' A failed open is ignored here without a message, unlike when an
                         ' administration is edited. The lists below are loaded anyway.
@@ -1963,9 +1963,13 @@ Public Class ConfigKingAdministrationViewModel
                         ' The group is stored with KingConfigID 0.
                         newid = WorkflowApproverGroup.AddWorkflowApproverGroupForKingConfigID(newworkflowapprovergroup).ID
 
-                        ' The list is rebuilt from the database. The blank ID 0 entry added when
-                        ' an administration is opened is not added here.
+                        ' The list is rebuilt from the database, with the blank ID 0 entry first,
+                        ' as when an administration is opened.
                         ApproverGroupCollection.Clear()
+                        ApproverGroupCollection.Add(New WorkflowApproverGroup With {
+                            .ID = 0,
+                            .Name = ""
+                        })
                         For Each item In WorkflowApproverGroup.GetWorkflowApproverGroups()
                             ApproverGroupCollection.Add(item)
                         Next
