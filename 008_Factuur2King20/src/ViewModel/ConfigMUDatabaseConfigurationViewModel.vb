@@ -87,7 +87,11 @@ Namespace ViewModel
         Public Sub New()
             If SELVINIAVersion.Instance.DBType = Enums.DatabaseType.SQLServer Then
                 SetSQLDatabaseLocationDialog.Instance.DatabaseName = RegistrySettings.GetRegistryValue("DatabaseName")
-                SetSQLDatabaseLocationDialog.Instance.DatabasePassword = RegistrySettings.GetRegistryValue("DatabasePassword")
+                Try
+                    SetSQLDatabaseLocationDialog.Instance.DatabasePassword = RegistrySettings.Decryptvalue(RegistrySettings.GetRegistryValue("DatabasePassword"))
+                Catch ex As Exception
+                    SetSQLDatabaseLocationDialog.Instance.DatabasePassword = RegistrySettings.GetRegistryValue("DatabasePassword")
+                End Try
                 SetSQLDatabaseLocationDialog.Instance.DatabaseServer = RegistrySettings.GetRegistryValue("DatabaseServer")
                 SetSQLDatabaseLocationDialog.Instance.DatabaseUsername = RegistrySettings.GetRegistryValue("DatabaseUsername")
 
