@@ -58,6 +58,7 @@ Public Class ConfigSupportViewModel
         Select Case sbox
             Case MessageResult.Yes
                 SplashScreenService.ShowSplashScreen()
+                Try
                 SplashScreenService.SetSplashScreenState("Ophalen facturen die in gebruik zijn...")
 
                 Dim invs As List(Of Invoice) = Invoice.GetInUseInvoiceIDList()
@@ -81,7 +82,9 @@ Public Class ConfigSupportViewModel
                 ' closes.
                 Thread.Sleep(1000)
 
+                Finally
                 SplashScreenService.HideSplashScreen()
+                End Try
         End Select
     End Sub
 
