@@ -137,9 +137,9 @@ Public Class ConfigUsersViewModel
             ' matching config is used.
             matchedConfig = KingConfigCollection.Where(Function(x) x.AdministratieCode.ToLower = odbcItem.AdminName.ToLower).Select(Function(config) config).FirstOrDefault
             If Not matchedConfig Is Nothing Then
-                ' UseCustomConfig must hold a value here. IsActivated is always the opposite of
+                ' A UseCustomConfig of Nothing counts as False. IsActivated is always the opposite of
                 ' UseCustomConfig.
-                If matchedConfig.UseCustomConfig.Value Then
+                If matchedConfig.UseCustomConfig.GetValueOrDefault() Then
                     'admin is based on own config. In case default is switched return it to default
                     odbcItem.IsActivated = False
                     odbcItem.useCustomConfiguration = matchedConfig.UseCustomConfig
@@ -252,7 +252,11 @@ Public Class ConfigUsersViewModel
                     SelectedUserItem.UserConfigRightsCollection = UserConfigRightsCollection
 
                     EditUserCollection.Clear()
-                    SelectedUserItem.KingConfigCollection = KingConfigCollection
+                    Dim userKingConfigs As New FullyObservableCollection(Of KingConfig)
+                    For Each config As KingConfig In KingConfigCollection
+                        userKingConfigs.Add(config)
+                    Next
+                    SelectedUserItem.KingConfigCollection = userKingConfigs
                     SelectedUserItem.KingConfigCollection.Insert(0, (New KingConfig With {.AdministratieCode = ""}))
                     EditUserCollection.Add(SelectedUserItem)
 
@@ -356,7 +360,11 @@ Public Class ConfigUsersViewModel
             Dim NewCollectionItem As New User With {.ID = 0, .UserName = "", .Password = "", .UserEmail = "", .Admin = False, .Login = True, .WorkflowUser = False, .UserConfigRightsCollection = UserConfigRightsCollection, .isDirty = True,
                 .AzureADAccount = "", .PortalCustomer = False}
 
-            NewCollectionItem.KingConfigCollection = KingConfigCollection
+            Dim newUserKingConfigs As New FullyObservableCollection(Of KingConfig)
+            For Each config As KingConfig In KingConfigCollection
+                newUserKingConfigs.Add(config)
+            Next
+            NewCollectionItem.KingConfigCollection = newUserKingConfigs
 
             NewCollectionItem.KingConfigCollection.Insert(0, (New KingConfig With {.AdministratieCode = ""}))
 
@@ -592,6 +600,7 @@ Public Class ConfigUsersViewModel
 
                         'Clear the collection and update list
                         ApproverGroupCollection.Clear()
+                        ApproverGroupCollection.Add(New WorkflowApproverGroup() With {.ID = 0, .Name = ""})
 
                         For Each item As WorkflowApproverGroup In WorkflowApproverGroup.GetWorkflowApproverGroups
                             ApproverGroupCollection.Add(item)
