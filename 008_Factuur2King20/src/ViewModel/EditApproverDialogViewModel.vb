@@ -60,7 +60,7 @@ Namespace ViewModel
             approver.WorkflowApproverName = myWorkflowApproverFromDB.WorkflowApproverName
 
             WorkflowApproverGroupCollection.Clear()
-            For Each myApproverGroup As WorkflowApproverGroup In WorkflowApproverGroup.GetWorkflowApproverGroupsByKingConfigID(myWorkflowApprover.KingConfigID)
+            For Each myApproverGroup As WorkflowApproverGroup In WorkflowApproverGroup.GetWorkflowApproverGroupsByKingConfigID(myWorkflowApproverFromDB.KingConfigID)
                 WorkflowApproverGroupCollection.Add(myApproverGroup)
             Next
 
