@@ -701,6 +701,7 @@ Namespace ViewModel
                                                       MessageBoxService.ShowMessage($"Alle succesvol ingelezen facturen met magazijnontvangsten worden nu ook verwerkt{Environment.NewLine}op de Tussenrekening Inkopen {KingConfigSingleton.Instance.WarehouseReceiptSettings.PurchasesLedgerNumber} in King administratie {KingConfiguration.CustomDev_AdmiCode}.", "Extra King Job wordt gestart", MessageButton.OK, MessageIcon.Information)
                                                       SplashScreenService.SetSplashScreenState($"Journaalposten exporteren naar {KingConfiguration.CustomDev_AdmiCode}...")
                                                   End Sub)
+            Dim OriginalWarehouseKingDagboekCode As String = KingConfigSingleton.Instance.WarehouseKingDagboekCode
 
             For Each KingBookyear In bookyearlist
                 Dim InvoicesPerBookyear = (From invoice In InvoiceCollection
@@ -720,14 +721,15 @@ Namespace ViewModel
                     ' KingConfigCollection entry whose AdministratieCode matches
                     ' CustomDev_AdmiCode.
                     Application.Current.Dispatcher.Invoke(Sub() KingConfigForExtraExport = (New LoadKingConfiguration(MessageBoxService, SplashScreenService)).loadConfiguration(ExportToKingConfig.Instance.KingConfigCollection.FirstOrDefault(Function(x) x.AdministratieCode = KingConfiguration.CustomDev_AdmiCode), ImportProcessType.ImportInvoice, False, False, False, ODBCSingleton.Instance.PridevikCustomDevConnectionString))
-                    ' This overwrites the shared KingConfigSingleton setting for the rest of the
-                    ' session. UpdateCommentAndBlockStatus later reads it when it picks the
-                    ' journal code for MAGFAC, MAGTUS and MAGGRP invoices.
+                    ' This overwrites the shared KingConfigSingleton setting during the extra
+                    ' export. The previous value is restored at the end of this sub, because
+                    ' UpdateCommentAndBlockStatus later reads it when it picks the journal code
+                    ' for MAGFAC, MAGTUS and MAGGRP invoices.
                     KingConfigSingleton.Instance.WarehouseKingDagboekCode = KingConfigForExtraExport.WarehouseKingDagboekCode 'Verkrijg de Journaalcode die gebruikt moet worden voor de Magazijnontvangsten (Journaalpostlijnen met 'MAGTUS')
 
                     'verwijder alle factuurregels die geen MAGTUS bevat, en stuur de MAGTUS regels door naar de tussenrekening, vervolgens de invoice. xml bestand aanmaken en daarna de journaalpostjob laden
                     Dim FilteredInvoiceCollection As New FullyObservableCollection(Of Invoice)
-                    For Each invoice In InvoiceCollection
+                    For Each invoice In InvoicesPerBookyear
                         If invoice.SplitCollection.Any(Function(x) x.LineType = "MAGTUS") Then
                             If Logging.IsLoggingEnabled Then _logger.Info($"    Invoice {invoice.ID} has MAGTUS line")
                             Dim filteredsplitinvoicelines As New FullyObservableCollection(Of SplitInvoiceRow)
@@ -801,6 +803,7 @@ Namespace ViewModel
                     End If
                 End If
             Next
+            KingConfigSingleton.Instance.WarehouseKingDagboekCode = OriginalWarehouseKingDagboekCode
         End Sub
 
         'maak ZENNEDEX XML bestand aan, daarna wordt pas de Journaalposten job geladen
@@ -822,7 +825,7 @@ Namespace ViewModel
                         ' The resource name must match the embedded XSLT. If the stream is
                         ' Nothing, XmlReader.Create throws, and the Catch below reports it.
                         Dim xslStream As Stream = Assembly.GetExecutingAssembly.GetManifestResourceStream("Factuur2King20.ConvertXML.xslt")
-                        Using xsltReader As XmlReader = XmlReader.Create(xslStream)
+                        Using xsltReader As XmlReader = XmlReader.Create(xslStream, New XmlReaderSettings With {.CloseInput = True})
                             'create an custom xslt for creating a custom xml for pridevik
 
                             If Logging.IsLoggingEnabled Then _logger.Info("    Transform ZENNEDEX XML File")
