@@ -139,7 +139,7 @@ Namespace ViewModel
                 If String.IsNullOrWhiteSpace(columnName) Or columnName = "LogFilename" Then
                     If String.IsNullOrWhiteSpace(LogFilename) Then message.Append("Verplicht veld mag niet leeg zijn" & vbNewLine)
                 End If
-                If MakeJoblog = False Then
+                If (String.IsNullOrWhiteSpace(columnName) Or columnName = "MakeJoblog") And MakeJoblog = False Then
                     message.Append("Verplicht veld mag niet leeg zijn" & vbNewLine)
                 End If
                 ' Nothing rather than an empty string, so bindings show no error state.
