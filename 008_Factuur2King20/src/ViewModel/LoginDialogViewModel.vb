@@ -123,13 +123,13 @@ Namespace ViewModel
         End Property
         Public Property FocusPasswordField As Boolean
             Get
-                Return _isAdmin
+                Return _focusPasswordField
             End Get
             Set(value As Boolean)
-                _isAdmin = value
-                user.isAdmin = value
+                _focusPasswordField = value
             End Set
         End Property
+        Private _focusPasswordField As Boolean
         Private _isAdmin As Boolean
         Private _allowedLogin As Boolean
         Private _userName As String
