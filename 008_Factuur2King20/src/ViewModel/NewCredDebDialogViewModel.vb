@@ -200,7 +200,7 @@ Public Class NewCredDebDialogViewModel
                     ' Error text is read, including from CanExecute. A match is only a warning,
                     ' but it still makes IsValid False and disables the export command.
                     Dim doesnotexist = DoesNewRelationExist(New Relation With {.CompanyName = Me.CompanyName})
-                    If doesnotexist IsNot Nothing Then
+                    If Not String.IsNullOrEmpty(doesnotexist) Then
                         result.Append("Deze relatie komt mogelijk al voor in de administratie" & vbNewLine)
                     End If
                 End If
@@ -586,9 +586,10 @@ Public Class NewCredDebDialogViewModel
                     ' A Windows Forms RichTextBox converts the RTF log to plain text. If the file
                     ' is not valid RTF, setting Rtf throws and the catch below appends the raw
                     ' file text instead.
-                    Dim test As New System.Windows.Forms.RichTextBox()
-                    test.Rtf = System.IO.File.ReadAllText(importlog)
-                    answer = vbNewLine & vbNewLine & test.Text
+                    Using test As New System.Windows.Forms.RichTextBox()
+                        test.Rtf = System.IO.File.ReadAllText(importlog)
+                        answer = vbNewLine & vbNewLine & test.Text
+                    End Using
                 Catch ex As Exception
                     Using reader As System.IO.StreamReader = System.IO.File.OpenText(importlog)
                         answer = vbNewLine & vbNewLine & reader.ReadToEnd
