@@ -347,6 +347,7 @@ Public Class NewLedgerDialogViewModel
         Set(value As String)
             _Type = value
             SetProperty(_Type, value, Function() Type)
+            RaisePropertyChanged()
         End Set
     End Property
     Private _Type As String
@@ -357,6 +358,7 @@ Public Class NewLedgerDialogViewModel
         Set(value As String)
             _BookingSide = value
             SetProperty(_BookingSide, value, Function() BookingSide)
+            RaisePropertyChanged()
         End Set
     End Property
     Private _BookingSide As String
@@ -367,6 +369,7 @@ Public Class NewLedgerDialogViewModel
         Set(value As String)
             _PrintingSide = value
             SetProperty(_PrintingSide, value, Function() PrintingSide)
+            RaisePropertyChanged()
         End Set
     End Property
     Private _PrintingSide As String
@@ -377,6 +380,7 @@ Public Class NewLedgerDialogViewModel
         Set(value As Boolean)
             _FieldEnabled = value
             SetProperty(_FieldEnabled, value, Function() FieldEnabled)
+            RaisePropertyChanged()
         End Set
     End Property
     Private _FieldEnabled As Boolean
@@ -407,10 +411,11 @@ Public Class NewLedgerDialogViewModel
                 Dim logText As String = ""
                 Try
                     'Get file locked text
-                    Dim LogTextBox As New System.Windows.Forms.RichTextBox
-                    ' The log file is RTF. Loading it into a RichTextBox turns it into plain text.
-                    LogTextBox.Rtf = File.ReadAllText(KingJobsLog)
-                    logText = vbCrLf & vbCrLf & LogTextBox.Text
+                    Using LogTextBox As New System.Windows.Forms.RichTextBox
+                        ' The log file is RTF. Loading it into a RichTextBox turns it into plain text.
+                        LogTextBox.Rtf = File.ReadAllText(KingJobsLog)
+                        logText = vbCrLf & vbCrLf & LogTextBox.Text
+                    End Using
                 Catch ex As Exception
                     'Get text the standard way
                     Using sr As StreamReader = System.IO.File.OpenText(KingJobsLog)
@@ -497,7 +502,7 @@ Public Class NewLedgerDialogViewModel
                 ElseIf String.IsNullOrEmpty(newLedgerObject.KDNumber) And Not String.IsNullOrEmpty(newLedgerObject.KPNumber) Then
                     CreateNewRelation.Instance.NewlyCreatedValue = String.Format("{0}.{1}", newledgernumber, newLedgerObject.KPNumber)
                     CloseWindow = True
-                ElseIf Not String.IsNullOrEmpty(newLedgerObject.KDNumber) And Not String.IsNullOrEmpty(newLedgerObject.KPNumber) Then
+                ElseIf Not String.IsNullOrEmpty(newLedgerObject.KDNumber) Then
                     CreateNewRelation.Instance.NewlyCreatedValue = String.Format("{0}.{1}.{2}", newledgernumber, newLedgerObject.KPNumber, newLedgerObject.KDNumber)
                     CloseWindow = True
                 End If
