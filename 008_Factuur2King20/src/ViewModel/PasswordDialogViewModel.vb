@@ -26,6 +26,10 @@ Namespace ViewModel
             End Get
             Set(value As String)
                 SetProperty(_txtPassword1, value, Function() txtPassword1)
+                ' Assigning the second entry to itself publishes or withdraws the password again,
+                ' and the change notification revalidates the second entry.
+                txtPassword2 = _txtPassword2
+                RaisePropertyChanged("txtPassword2")
             End Set
         End Property
 
@@ -35,13 +39,15 @@ Namespace ViewModel
             End Get
             Set(value As String)
                 SetProperty(_txtPassword2, value, Function() txtPassword2)
-                ' Only a change to the second entry publishes the password, and only when both
-                ' entries are non-blank and equal. Changing the first entry afterwards leaves
-                ' UserSingleton as it was.
+                ' A change to either entry publishes the password when both entries are
+                ' non-blank and equal, and withdraws it otherwise. Changing the first entry
+                ' also revalidates the second entry.
                 If (Not String.IsNullOrWhiteSpace(_txtPassword1)) And
                     (Not String.IsNullOrWhiteSpace(_txtPassword2)) And
                     (_txtPassword1 = _txtPassword2) Then
                     UserSingleton.Instance.Password = _txtPassword2
+                Else
+                    UserSingleton.Instance.Password = Nothing
                 End If
             End Set
         End Property
