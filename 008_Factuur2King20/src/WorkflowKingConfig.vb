@@ -23,6 +23,22 @@ Public NotInheritable Class SetSQLDatabaseLocationDialog
     Public Property DatabaseUsername As String
     Public Property DatabasePassword As String
     Public Property DatabaseName As String
+
+    ''' <summary>
+    ''' The SQL Server connection string of these values. The builder quotes a value that holds a
+    ''' separator, such as a password with a semicolon.
+    ''' </summary>
+    Public ReadOnly Property ConnectionString As String
+        Get
+            Return New System.Data.SqlClient.SqlConnectionStringBuilder With {
+                .DataSource = If(DatabaseServer, ""),
+                .InitialCatalog = If(DatabaseName, ""),
+                .PersistSecurityInfo = True,
+                .UserID = If(DatabaseUsername, ""),
+                .Password = If(DatabasePassword, "")
+            }.ConnectionString
+        End Get
+    End Property
 End Class
 
 Public NotInheritable Class CreateNewRelation

@@ -115,7 +115,7 @@ Namespace ViewModel
                 ' Example: server "srv", database "selvinia", user "sa" and password "pw" give "Data
                 ' Source=srv;Initial Catalog=selvinia;Persist Security Info=True;User
                 ' ID=sa;Password=pw".
-                Dim ConnectionstringNew = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3}", databaseserversettingsWindow.DatabaseServer, databaseserversettingsWindow.DatabaseName, databaseserversettingsWindow.DatabaseUsername, databaseserversettingsWindow.DatabasePassword)
+                Dim ConnectionstringNew = databaseserversettingsWindow.ConnectionString
                 ' The whole string, including the password, is encrypted before it is saved.
                 RegistrySettings.SaveRegistrySetting("ConnectionString", RegistrySettings.EncryptValue(ConnectionstringNew))
                 ' The unencrypted connection string is exposed on the OK command's Tag.
@@ -136,6 +136,7 @@ Namespace ViewModel
             End Get
             Set(value As String)
                 SetProperty(_databaseserver, value, Function() DatabaseServer)
+                testsuccessful = False
                 ' Each setter mirrors its value onto the dialog singleton, which the register and
                 ' test commands read. Writing the backing field directly would leave those reads
                 ' stale.
@@ -149,6 +150,7 @@ Namespace ViewModel
             End Get
             Set(value As String)
                 SetProperty(_databaseusername, value, Function() DatabaseUsername)
+                testsuccessful = False
                 SetSQLDatabaseLocationDialog.Instance.DatabaseUsername = value
             End Set
         End Property
@@ -159,6 +161,7 @@ Namespace ViewModel
             End Get
             Set(value As String)
                 SetProperty(_databasepassword, value, Function() DatabasePassword)
+                testsuccessful = False
                 SetSQLDatabaseLocationDialog.Instance.DatabasePassword = value
             End Set
         End Property
@@ -169,6 +172,7 @@ Namespace ViewModel
             End Get
             Set(value As String)
                 SetProperty(_databasename, value, Function() DatabaseName)
+                testsuccessful = False
                 SetSQLDatabaseLocationDialog.Instance.DatabaseName = value
             End Set
         End Property
@@ -194,7 +198,7 @@ Namespace ViewModel
             ' The connection string uses the same format that Instellen saves, filled from the
             ' dialog singleton.
             Dim x As New Database With {
-                .ConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3}", databaseserversettingsWindow.DatabaseServer, databaseserversettingsWindow.DatabaseName, databaseserversettingsWindow.DatabaseUsername, databaseserversettingsWindow.DatabasePassword),
+                .ConnectionString = databaseserversettingsWindow.ConnectionString,
                 .DBType = SELVINIAVersion.Instance.DBType
             }
 
