@@ -1423,6 +1423,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
     Private Sub FillTilesWithCount()
 
         WorkflowCountRunning = True
+        Try
 
 
         Dim toapproveinvoices = WorkflowApproveInvoice.GetToApproveInvoicesByKingConfigIDForTiles(CInt(SelectedConfiguration.ID), "CRED")
@@ -1434,7 +1435,9 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
                                         Where toapproveinvoice.SendToKing = True
                                         Select toapproveinvoice).Count
 
-        WorkflowCountRunning = False
+        Finally
+            WorkflowCountRunning = False
+        End Try
     End Sub
 
 #End Region
@@ -1573,10 +1576,13 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
     Private Sub KingConfigCollection_UpdateApprovalCount(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles _approvebgworker.DoWork
 
         ApprovalCountRunning = True
+        Try
         GetDatabaseToApproveTotals()
 
 
-        ApprovalCountRunning = False
+        Finally
+            ApprovalCountRunning = False
+        End Try
     End Sub
 
 
@@ -2045,10 +2051,10 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
             request.Headers("Authorization") = "Basic " + Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(String.Format("{0}:{1}", SelectedConfiguration.InvoiceSharingUser, SelectedConfiguration.InvoiceSharingPassword)))
 
 
-            Dim response As System.Net.HttpWebResponse = request.GetResponse()
+            Using response As System.Net.HttpWebResponse = request.GetResponse()
             Dim responseStream As System.IO.Stream
             responseStream = response.GetResponseStream()
-            Dim responseStreamReader As New IO.StreamReader(responseStream)
+            Using responseStreamReader As New IO.StreamReader(responseStream)
 
             Dim responseMessage = responseStreamReader.ReadToEnd()
             If Not String.IsNullOrWhiteSpace(responseMessage) Then
@@ -2073,6 +2079,8 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
             Else
                 Return False
             End If
+            End Using
+            End Using
         Catch ex As Net.WebException
             ''//unauthorized
 
