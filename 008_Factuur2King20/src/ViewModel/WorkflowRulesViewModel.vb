@@ -37,7 +37,7 @@ Public Class WorkflowRulesViewModel
     Public WithEvents KingConfigCollection As FullyObservableCollection(Of KingConfig) = New FullyObservableCollection(Of KingConfig)
     Public shownonce As Boolean = False
     Private shownotice As Integer = 0
-    Dim Shared _logger As log4net.ILog = LogManager.GetLogger(GetType(Factuur2King20.ViewModel.WorkflowStatusViewModel).ToString())
+    Dim Shared _logger As log4net.ILog = LogManager.GetLogger(GetType(Factuur2King20.ViewModel.WorkflowRulesViewModel).ToString())
     ''' <summary>
     ''' Gets the DialogService.
     ''' </summary>
@@ -89,7 +89,8 @@ Public Class WorkflowRulesViewModel
                         sb.Append("De waarde mag niet langer dan 200 tekens zijn" & vbCrLf)
                     End If
                 End If
-            ElseIf String.IsNullOrWhiteSpace(columnName) Or columnName = "FilterCriteria" Then
+            End If
+            If String.IsNullOrWhiteSpace(columnName) Or columnName = "FilterCriteria" Then
                 If FilterCriteria Is Nothing Then
                     sb.Append("Verplicht veld mag niet leeg zijn" & vbCrLf)
                 End If
