@@ -221,7 +221,7 @@ Namespace ViewModel
                             Dim oriComment = form.Comments
 
                             If form.CreatedByApproverID > 0 Then
-                                form.Comments = form.Comments.Split(commentsSplit, StringSplitOptions.None)(0).TrimEnd
+                                form.Comments = form.Comments?.Split(commentsSplit, StringSplitOptions.None)(0).TrimEnd
                             End If
 
                             form.SyncToPortal = True
