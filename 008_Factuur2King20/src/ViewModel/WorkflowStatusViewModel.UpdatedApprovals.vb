@@ -65,7 +65,7 @@ Namespace ViewModel
                    MessageBoxButton.OK,
                    MessageBoxImage.Error)
             End If
-            Return New SyncInvoiceResult With {.Success = True}
+            Return result
         End Function
         ''' <summary>
         ''' Sends only for the MU type with an invoice portal license. In every other case it
