@@ -227,8 +227,8 @@ Namespace ViewModel
             If Logging.IsLoggingEnabled Then _logger.Info("     Fill in current itemnumber, so we can replace it in the King db")
             copiedinvoice.FAingelezen = Nothing
             ' Takes the trimmed text after the first "/". For example, "A / 42" gives "42". When
-            ' FAingelezen is Nothing, ItemNumber stays Nothing.
-            copiedinvoice.ItemNumber = invoice.FAingelezen?.Split("/")?(1).Trim
+            ' FAingelezen is Nothing or holds no "/", ItemNumber stays Nothing.
+            copiedinvoice.ItemNumber = invoice.FAingelezen?.Split("/").Skip(1).FirstOrDefault()?.Trim
 
 
             If Logging.IsLoggingEnabled Then _logger.Info("     Save copy to database")
@@ -372,7 +372,8 @@ Namespace ViewModel
                 Me.ShowAllProcessedInvoices = False
                 ' Matching is by ID. With no match, SelectedConfiguration stays Nothing and none
                 ' of the collections below are loaded.
-                Me.SelectedConfiguration = Me.KingConfigCollection.Where(Function(x) x.ID = LoadWorkflow.Instance.selectedadmin.ID).FirstOrDefault
+                Dim matchedConfiguration = Me.KingConfigCollection.Where(Function(x) LoadWorkflow.Instance.selectedadmin IsNot Nothing AndAlso x.ID = LoadWorkflow.Instance.selectedadmin.ID).FirstOrDefault
+                If matchedConfiguration IsNot Nothing Then Me.SelectedConfiguration = matchedConfiguration
 
                 If Me.SelectedConfiguration IsNot Nothing Then
                     Me.KingAdministratieCode = Me.SelectedConfiguration.AdministratieCode
