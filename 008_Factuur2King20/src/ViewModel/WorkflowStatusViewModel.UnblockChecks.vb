@@ -48,7 +48,7 @@ Namespace ViewModel
         Public Shared Property KingConfig As SELVINIA.Common.Model.KingConfig
 
         Private Function IsBlockingInvoicesActive(Default_KingConfiguration As SELVINIA.Common.Model.KingConfig, AdministratieCode As String) As Boolean
-            Dim CurrentKingConfig As Boolean? = KingConfigCollection.FirstOrDefault(Function(x) x.AdministratieCode = AdministratieCode).AllowBlockInvoices
+            Dim CurrentKingConfig As Boolean? = KingConfigCollection.FirstOrDefault(Function(x) x.AdministratieCode = AdministratieCode)?.AllowBlockInvoices
             ' A value set for this administration overrides the default, and if both are unset
             ' blocking counts as off. For example, a per-administration Nothing with a default
             ' True allows blocking.
