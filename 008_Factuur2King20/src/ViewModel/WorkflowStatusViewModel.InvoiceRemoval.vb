@@ -54,9 +54,10 @@ Namespace ViewModel
                     invoice.UpdateInvoiceStatus(invoice.ID, 99)
                     If Logging.IsLoggingEnabled Then _logger.Info("     Status set to 99")
                 Catch ex As Exception
-                    ' A failure to set status 99 is only logged, and the remaining steps still run
+                    ' A failure to set status 99 is logged, and the remaining steps are skipped
                     ' for this invoice.
                     If Logging.IsErrorLoggingEnabled Then _logger.Error("UpdateInvoiceStatus", ex)
+                    Exit Sub
                 End Try
 
                 If Logging.IsLoggingEnabled Then _logger.Info("     UPDATE COMMENTS")
@@ -176,6 +177,7 @@ Namespace ViewModel
                         Call SELVINIA.Common.Model.WorkflowApproveInvoice.SaveApproveInvoice(approveInvoice, DateTime.Now)
                     Catch ex As Exception
                         If Logging.IsErrorLoggingEnabled Then _logger.Error("SaveApproveInvoice - Set status to cancelled", ex)
+                        Continue For
                     End Try
 
                     ' Status ook bijwerken op de factuurportal
@@ -252,9 +254,9 @@ Namespace ViewModel
             ' Refresh invoices
             SelectedConfiguration = SelectedConfiguration
 
-            ' The function returns True even when res.Success is False, so callers cannot detect a
-            ' failed fetch from the return value.
-            Return True
+            ' The function returns res.Success, so callers can detect a failed fetch from the
+            ' return value.
+            Return res.Success
         End Function
 
     End Class
