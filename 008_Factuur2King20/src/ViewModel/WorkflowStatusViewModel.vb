@@ -197,12 +197,15 @@ Partial Public Class WorkflowStatusViewModel : Inherits NavigationViewModelBase
         Try
             If Logging.IsLoggingEnabled Then _logger.Info("             Load King configuration")
 
-            ' Errors while loading are swallowed. CurrentConfiguration then stays Nothing, and the
-            ' method ends with emptied lists and restrictive rights, without any message.
+            ' Errors while loading are logged and shown to the user. CurrentConfiguration then stays
+            ' Nothing, and the method ends with emptied lists and restrictive rights.
             Dim loadConfiguration As New LoadKingConfiguration(MessageBoxService, SplashScreenService)
             CurrentConfiguration = loadConfiguration.loadConfiguration(_selectedConfiguration, Enums.ImportProcessType.ApproveInvoice, True, False, True, ODBCSingleton.Instance.ConnectionString)
         Catch ex As Exception
-
+            If Logging.IsErrorLoggingEnabled Then _logger.Error("             Load King configuration failed", ex)
+            SplashScreenService.HideSplashScreen()
+            Me.MessageBoxService.Show($"Er was een probleem bij het laden van de configuratie van de ""{SelectedConfiguration.AdministratieCode}"" administratie: {Environment.NewLine}{Environment.NewLine}{ex.Message}", "Probleem met configuratie",
+                          MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
 
 
@@ -329,6 +332,10 @@ Partial Public Class WorkflowStatusViewModel : Inherits NavigationViewModelBase
             End If
         Catch ex As Exception
             Console.WriteLine(ex.Message)
+            If Logging.IsErrorLoggingEnabled Then _logger.Error("             Get all processed invoices failed", ex)
+            SplashScreenService.HideSplashScreen()
+            Me.MessageBoxService.Show($"Er was een probleem bij het ophalen van de verwerkte facturen: {Environment.NewLine}{Environment.NewLine}{ex.Message}", "Probleem met verwerkte facturen",
+                          MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
 
         ' This sits outside the Try so the count matches the collection even after a failed load,
