@@ -60,8 +60,8 @@ Partial Public Class WorkflowRules
     End Sub
 
     Private Sub EditWorkflowRuleButton_Click(sender As Object, e As RoutedEventArgs)
-        LoadWorkflowEditForm()
         If WorkflowRulesList.SelectedItem IsNot Nothing Then
+            LoadWorkflowEditForm()
             EditedRow = WorkflowRulesList.SelectedItem
             CType(DataContext, ViewModel.WorkflowRulesViewModel).EditWorkflowRule(CType(WorkflowRulesList.SelectedItem, WorkflowRule))
             ' Approvers already active for this rule are preselected, because saving rebuilds
@@ -71,8 +71,8 @@ Partial Public Class WorkflowRules
     End Sub
 
     Private Sub CopyWorkflowRuleButton_Click(sender As Object, e As RoutedEventArgs)
-        LoadWorkflowEditForm()
         If WorkflowRulesList.SelectedItem IsNot Nothing Then
+            LoadWorkflowEditForm()
             EditedRow = WorkflowRulesList.SelectedItem
             CType(DataContext, ViewModel.WorkflowRulesViewModel).CopyWorkflowRule(CType(WorkflowRulesList.SelectedItem, WorkflowRule))
             ApproverSelectionGrid.SelectedItems = CType(DataContext, ViewModel.WorkflowRulesViewModel).WorkflowApproverCollection.Where(Function(x) x.ActiveForThisWorkflow = True).ToList
@@ -109,9 +109,10 @@ Partial Public Class WorkflowRules
             ' The Tag holds the group row's display text. With this prefix removed it must equal
             ' ApproverGroupName exactly, or no approver matches and the value is dropped.
             Dim approverGroupName As String = CType(CType(sender, DevExpress.Xpf.Editors.TextEdit).Tag, String).Replace("Fiatteurs met kenmerk: ", "")
-            ' Non-numeric text throws here. Blank or whitespace-only text is skipped by the check
-            ' above.
-            Dim minApprovers As Integer = CType(CType(sender, DevExpress.Xpf.Editors.TextEdit).Text, Integer)
+            ' Non-numeric text, such as a lone minus sign, is ignored here. Blank or
+            ' whitespace-only text is skipped by the check above.
+            Dim minApprovers As Integer
+            If Not Integer.TryParse(CType(sender, DevExpress.Xpf.Editors.TextEdit).Text, minApprovers) Then Return
             For Each WorkflowApprover As WorkflowApprover In CType(DataContext, ViewModel.WorkflowRulesViewModel).WorkflowApproverCollection.Where(Function(x) x.ApproverGroupName = approverGroupName)
                 ' A negative entry is stored as its absolute value, so -2 becomes 2 for every
                 ' approver in the group.
@@ -124,8 +125,9 @@ Partial Public Class WorkflowRules
     Private Sub SetApproverGroupOrder_EditValueChanged(sender As Object, e As DevExpress.Xpf.Editors.EditValueChangedEventArgs)
         If Not String.IsNullOrWhiteSpace(CType(sender, DevExpress.Xpf.Editors.ComboBoxEdit).Text) Then
             Dim approverGroupName As String = CType(CType(sender, DevExpress.Xpf.Editors.ComboBoxEdit).Tag, String).Replace("Fiatteurs met kenmerk: ", "")
-            ' The combo text is cast to Integer, so it must hold a whole number.
-            Dim approverGroupOrder As Integer = CType(CType(sender, DevExpress.Xpf.Editors.ComboBoxEdit).Text, Integer)
+            ' Typed text that is not a whole number is ignored.
+            Dim approverGroupOrder As Integer
+            If Not Integer.TryParse(CType(sender, DevExpress.Xpf.Editors.ComboBoxEdit).Text, approverGroupOrder) Then Return
             For Each WorkflowApprover As WorkflowApprover In CType(DataContext, ViewModel.WorkflowRulesViewModel).WorkflowApproverCollection.Where(Function(x) x.ApproverGroupName = approverGroupName)
                 WorkflowApprover.ApproverGroupOrder = approverGroupOrder
             Next
