@@ -309,6 +309,10 @@ Public Class WorkflowStatus
                 NextSyncLabel.Visibility = Windows.Visibility.Collapsed
                 CountdownTimer.Visibility = Windows.Visibility.Collapsed
             End If
+        Else
+            _mytimer.Stop()
+            NextSyncLabel.Visibility = Windows.Visibility.Collapsed
+            CountdownTimer.Visibility = Windows.Visibility.Collapsed
         End If
 
     End Sub
