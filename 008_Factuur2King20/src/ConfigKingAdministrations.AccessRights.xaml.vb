@@ -264,15 +264,15 @@ Partial Public Class ConfigKingAdministrations
     End Sub
 
     ''' <summary>
-    ''' Acts only when the typed text equals the Name of an existing approver group; any other text
-    ''' is left to the combo box's default handling. The selected grid row is matched to its
+    ''' Acts only when the typed text equals the Name of no existing approver group; text that
+    ''' matches one is left to the combo box's default handling. The selected grid row is matched to its
     ''' KingConfigUserRight by ID, and that entry gets the group returned by AddNewApproverGroup.
     ''' CloseEditor then ends the edit so the cell shows the assigned group.
     ''' </summary>
     Private Sub MyComboBox_ProcessNewValue(sender As DependencyObject, e As ProcessNewValueEventArgs)
 
         If (From x In CType(Me.DataContext, ViewModel.ConfigKingAdministrationViewModel).ApproverGroupCollection
-            Where x.Name = CType(e.NewValue, String)).Count() > 0 Then
+            Where x.Name = CType(e.NewValue, String)).Count() = 0 Then
 
             CType(Me.DataContext, ViewModel.ConfigKingAdministrationViewModel).KingConfigUserRightCollection.FirstOrDefault(Function(x) x.ID = DirectCast(dgvUserAccessRights.SelectedItem, KingConfigUserRight).ID).WorkflowApproverApproverGroup = CType(Me.DataContext, ViewModel.ConfigKingAdministrationViewModel).AddNewApproverGroup()
             dgvUserAccessRights.View.CloseEditor()
