@@ -26,7 +26,7 @@ Partial Public Class InvoicePortalSync
 
             Try
 
-                Dim applicationHttpClient = New HttpClient() With {.Timeout = HttpClientTimeout}
+                Using applicationHttpClient = New HttpClient() With {.Timeout = HttpClientTimeout}
 
                 'Prepare application (=website) client authentication to API
                 applicationHttpClient.DefaultRequestHeaders.Authorization = New System.Net.Http.Headers.AuthenticationHeaderValue(TokenResult.AccessTokenType, TokenResult.AccessToken)
@@ -131,6 +131,7 @@ Partial Public Class InvoicePortalSync
                     End If
 
                 Next
+                End Using
 
             Catch ex As TaskCanceledException
 
