@@ -144,9 +144,7 @@ Namespace ViewModel
 
             Dim DatabaseLocationDialog As SetSQLDatabaseLocationDialog = SetSQLDatabaseLocationDialog.Instance
             Dim db As New Database() With {
-                .ConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3}",
-                                                  DatabaseLocationDialog.DatabaseServer, DatabaseLocationDialog.DatabaseName,
-                                                  DatabaseLocationDialog.DatabaseUsername, DatabaseLocationDialog.DatabasePassword),
+                .ConnectionString = DatabaseLocationDialog.ConnectionString,
                                                   .DBType = SELVINIAVersion.Instance.DBType
             }
 
@@ -189,9 +187,7 @@ Namespace ViewModel
             Try
                 Dim DatabaseLocationDialog As SetSQLDatabaseLocationDialog = SetSQLDatabaseLocationDialog.Instance
                 Dim db As New Database() With {
-                    .ConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3}",
-                                                      DatabaseLocationDialog.DatabaseServer, DatabaseLocationDialog.DatabaseName,
-                                                      DatabaseLocationDialog.DatabaseUsername, DatabaseLocationDialog.DatabasePassword),
+                    .ConnectionString = DatabaseLocationDialog.ConnectionString,
                                                       .DBType = SELVINIAVersion.Instance.DBType
                 }
                 RegistrySettings.SaveRegistrySetting("DatabaseName", DatabaseLocationDialog.DatabaseName)
