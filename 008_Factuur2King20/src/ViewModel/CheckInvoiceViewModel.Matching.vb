@@ -66,33 +66,33 @@ Partial Public Class CheckInvoiceViewModel
                     End If
                     Dim invoice = New Invoice
                     If row.LineType = "MAGFAC" Then
-                        row.RowBookingDate = CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceBookingDate
-                        row.LineInvoiceReference = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID
+                        row.RowBookingDate = _matchingWarehouseReceiptInvoice.InvoiceBookingDate
+                        row.LineInvoiceReference = _matchingWarehouseReceiptInvoice.ExternalInvoiceID
                         ' The MAGFAC description comes from the first MAGTUS row in the incoming
                         ' collection, so the order of the rows does not matter. With no MAGTUS row
                         ' the description becomes Nothing.
                         If KingConfigSingleton.Instance.WarehouseReceiptNumberInDescription = True Then
                             row.RowDescription = splitcollection.Where(Function(x) x.LineType = "MAGTUS").FirstOrDefault?.RowDescription
                         Else
-                            row.RowDescription = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalRowDescription
+                            row.RowDescription = _matchingWarehouseReceiptInvoice.JournalRowDescription
                         End If
                     End If
                     If row.LineType = "MAGTUS" OrElse row.LineType = "MAGGRP" Then
                         ' When UseWarehouseReceiptDate is on, MAGTUS and MAGGRP rows keep the date
                         ' they came with. Only MAGFAC is always moved to the invoice booking date.
                         If Not KingConfigSingleton.Instance.UseWarehouseReceiptDate Then
-                            row.RowBookingDate = CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceBookingDate
+                            row.RowBookingDate = _matchingWarehouseReceiptInvoice.InvoiceBookingDate
                         End If
                     End If
                     If row.LineType = "MAGTUS" Then
                         If KingConfigSingleton.Instance.WarehouseReceiptNumberInDescription = True Then
                             ' The invoice's journal description follows the receipt row, so the
                             ' header and the MAGFAC line show the same text.
-                            CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalRowDescription = row.RowDescription
+                            _matchingWarehouseReceiptInvoice.JournalRowDescription = row.RowDescription
                         End If
                     End If
 
-                    row.ScannedInvoiceID = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ID
+                    row.ScannedInvoiceID = _matchingWarehouseReceiptInvoice.ID
                     ' The collection gets the row returned by CreateSplitInvoiceRow, not the
                     ' incoming row itself.
                     SplitInvoiceCollection.Add(row.CreateSplitInvoiceRow(row))
@@ -121,7 +121,7 @@ Partial Public Class CheckInvoiceViewModel
                     End If
                     ShowControls = False
                     ' NotSureAboutVATCode is cleared whenever split rows exist.
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).NotSureAboutVATCode = False
+                    _matchingWarehouseReceiptInvoice.NotSureAboutVATCode = False
                 Else
                     If Logging.IsLoggingEnabled Then
                         _logger.Info("    Show controls right side")
@@ -141,18 +141,18 @@ Partial Public Class CheckInvoiceViewModel
                     ' SetBlockInKingValuesWhenApproveInvoiceCollectionChanged does nothing then
                     ' unless it is told to ignore editing. Afterwards the flag is always set back
                     ' to True, whatever it was before.
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = False
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).WarehouseReceiptMatched = True
+                    _matchingWarehouseReceiptInvoice.UserIsEditing = False
+                    _matchingWarehouseReceiptInvoice.WarehouseReceiptMatched = True
                     ' A matched receipt clears the journal-row reference number.
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalrowReferenceNumber = ""
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = True
+                    _matchingWarehouseReceiptInvoice.JournalrowReferenceNumber = ""
+                    _matchingWarehouseReceiptInvoice.UserIsEditing = True
                 Else
                     If Logging.IsLoggingEnabled Then
                         _logger.Info("    Set WarehouseReceiptMatched = False")
                     End If
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = False
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).WarehouseReceiptMatched = False
-                    CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = True
+                    _matchingWarehouseReceiptInvoice.UserIsEditing = False
+                    _matchingWarehouseReceiptInvoice.WarehouseReceiptMatched = False
+                    _matchingWarehouseReceiptInvoice.UserIsEditing = True
                 End If
 
             Catch ex As Exception
