@@ -188,6 +188,17 @@ Namespace Portal
                 Await Task.Delay(1100)
                 Assert.True((Await StatusSync()).Success)
                 Assert.Equal(ApproveInvoiceStatus.Goedgekeurd, WorkflowApproveInvoice.GetApproveInvoiceByApproveInvoiceID(Row.ID).ApprovalStatus)
+
+                ' A comment with braces, synced with the file log on, is logged as it stands.
+                Await Task.Delay(1100)
+                Portal.Admin("approval", New With {.ApprovalGUID = Row.PortalApprovalGUID, .ApprovalStatus = ApproveInvoiceStatus.Goedgekeurd, .Comments = "akkoord {1}"})
+                SELVINIA.Helpers.Logging.EnableFileLogging(Path.Combine(Path.GetTempPath(), "Factuur2King20.Tests.Logging"))
+                Try
+                    Assert.True((Await StatusSync()).Success)
+                Finally
+                    SELVINIA.Helpers.Logging.DisableFileLogging()
+                End Try
+                Assert.Equal("akkoord {1}", WorkflowApproveInvoice.GetApproveInvoiceByApproveInvoiceID(Row.ID).Comments)
             End Using
 
             ' Removing the approver (status 99) and finishing the invoice (status 50).
