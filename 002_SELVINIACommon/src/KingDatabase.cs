@@ -67,10 +67,14 @@ namespace SELVINIA.Common
                                         if (Logging.IsErrorLoggingEnabled()) _logger.Error("GetKingInstallDir", pizza);
                                     }
                                 }
+                                regKey.Close();
                             }
                         }
+                        king.Close();
                     }
+                    quadrant.Close();
                 }
+                software.Close();
             }
 
             return result;
