@@ -87,7 +87,11 @@ Namespace ViewModel
         Public Sub New()
             If SELVINIAVersion.Instance.DBType = Enums.DatabaseType.SQLServer Then
                 SetSQLDatabaseLocationDialog.Instance.DatabaseName = RegistrySettings.GetRegistryValue("DatabaseName")
-                SetSQLDatabaseLocationDialog.Instance.DatabasePassword = RegistrySettings.GetRegistryValue("DatabasePassword")
+                Try
+                    SetSQLDatabaseLocationDialog.Instance.DatabasePassword = RegistrySettings.Decryptvalue(RegistrySettings.GetRegistryValue("DatabasePassword"))
+                Catch ex As Exception
+                    SetSQLDatabaseLocationDialog.Instance.DatabasePassword = RegistrySettings.GetRegistryValue("DatabasePassword")
+                End Try
                 SetSQLDatabaseLocationDialog.Instance.DatabaseServer = RegistrySettings.GetRegistryValue("DatabaseServer")
                 SetSQLDatabaseLocationDialog.Instance.DatabaseUsername = RegistrySettings.GetRegistryValue("DatabaseUsername")
 
@@ -140,9 +144,7 @@ Namespace ViewModel
 
             Dim DatabaseLocationDialog As SetSQLDatabaseLocationDialog = SetSQLDatabaseLocationDialog.Instance
             Dim db As New Database() With {
-                .ConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3}",
-                                                  DatabaseLocationDialog.DatabaseServer, DatabaseLocationDialog.DatabaseName,
-                                                  DatabaseLocationDialog.DatabaseUsername, DatabaseLocationDialog.DatabasePassword),
+                .ConnectionString = DatabaseLocationDialog.ConnectionString,
                                                   .DBType = SELVINIAVersion.Instance.DBType
             }
 
@@ -185,9 +187,7 @@ Namespace ViewModel
             Try
                 Dim DatabaseLocationDialog As SetSQLDatabaseLocationDialog = SetSQLDatabaseLocationDialog.Instance
                 Dim db As New Database() With {
-                    .ConnectionString = String.Format("Data Source={0};Initial Catalog={1};Persist Security Info=True;User ID={2};Password={3}",
-                                                      DatabaseLocationDialog.DatabaseServer, DatabaseLocationDialog.DatabaseName,
-                                                      DatabaseLocationDialog.DatabaseUsername, DatabaseLocationDialog.DatabasePassword),
+                    .ConnectionString = DatabaseLocationDialog.ConnectionString,
                                                       .DBType = SELVINIAVersion.Instance.DBType
                 }
                 RegistrySettings.SaveRegistrySetting("DatabaseName", DatabaseLocationDialog.DatabaseName)
