@@ -62,9 +62,9 @@ namespace SELVINIA.Common
                                             }
                                         }
                                     }
-                                    catch (Exception pizza)
+                                    catch (Exception ex)
                                     {
-                                        if (Logging.IsErrorLoggingEnabled()) _logger.Error("GetKingInstallDir", pizza);
+                                        if (Logging.IsErrorLoggingEnabled()) _logger.Error("GetKingInstallDir", ex);
                                     }
                                 }
                                 regKey.Close();
