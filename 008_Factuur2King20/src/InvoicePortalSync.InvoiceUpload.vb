@@ -55,12 +55,11 @@ Partial Public Class InvoicePortalSync
             Dim HttpContent As New MultipartFormDataContent()
             Dim PDFGUID As String = ""
             Dim InvoiceAdded As Boolean = False
-            Dim _HttpClient As HttpClient = Nothing
+            Dim HttpClient As HttpClient = Nothing
 
             Try
-              _HttpClient = New HttpClient()
-            _HttpClient.Timeout = Me.HttpClientTimeout
-            Dim HttpClient As HttpClient = _HttpClient
+              HttpClient = New HttpClient()
+            HttpClient.Timeout = Me.HttpClientTimeout
             HttpClient.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue(AuthResult.AccessTokenType, AuthResult.AccessToken)
 
             Dim PDFName As String = AddPDFToContent(HttpContent, invoice, AppAzureAccount)
@@ -218,7 +217,7 @@ Partial Public Class InvoicePortalSync
 
               If response IsNot Nothing Then response.Dispose()
               HttpContent.Dispose()
-              If _HttpClient IsNot Nothing Then _HttpClient.Dispose()
+              If HttpClient IsNot Nothing Then HttpClient.Dispose()
 
             End Try
 
@@ -256,9 +255,8 @@ Partial Public Class InvoicePortalSync
 
         Try
 
-            Dim _HttpClient = New HttpClient()
-            _HttpClient.Timeout = Me.HttpClientTimeout
-            Dim HttpClient As HttpClient = _HttpClient
+            Dim HttpClient As New HttpClient()
+            HttpClient.Timeout = Me.HttpClientTimeout
             HttpClient.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue(AuthResult.AccessTokenType, AuthResult.AccessToken)
 
             Dim postUri As New Uri(WebAPIUri, "api/invoices/updateapprovalstatus")

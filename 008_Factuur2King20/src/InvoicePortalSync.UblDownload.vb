@@ -25,9 +25,8 @@ Partial Public Class InvoicePortalSync
         ' at the end.
         If Not IsNothing(authenticationResult) Then
             Try
-                Using httpClient = New HttpClient()
-                httpClient.Timeout = HttpClientTimeout
-                Dim client = httpClient
+                Using client = New HttpClient()
+                client.Timeout = HttpClientTimeout
                 client.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue(authenticationResult.AccessTokenType, authenticationResult.AccessToken)
                 Dim requestUri = New Uri(WebAPIUri, "api/InvoicesUBLWebservices/DownloadUBLInvoices")
                 If Not String.IsNullOrWhiteSpace(Go2UBLAzureAccount) Then
