@@ -196,9 +196,7 @@ Partial Public Class InvoicePortalSync
                 invoiceUploaded.InvoiceGUID = InvoiceGUID
                 invoiceUploaded.InvoiceStatus = "1" ' Internet banking
 
-                Dim postInvoiceUploaded = invoiceUploaded
-
-                Dim invoiceJsonString As String = JsonConvert.SerializeObject(postInvoiceUploaded)
+                Dim invoiceJsonString As String = JsonConvert.SerializeObject(invoiceUploaded)
                 ' The JSON is sent as one unnamed part of a multipart form body.
                 multipartContent.Add(New StringContent(invoiceJsonString))
 
@@ -258,9 +256,7 @@ Partial Public Class InvoicePortalSync
                 ublInvoice.SELVINIAVersion = SELVINIAVersionNumber
 
 
-                Dim postUBLInvoice = ublInvoice
-
-                Dim invoiceJsonString As String = JsonConvert.SerializeObject(postUBLInvoice)
+                Dim invoiceJsonString As String = JsonConvert.SerializeObject(ublInvoice)
 
                 multipartContent.Add(New StringContent(invoiceJsonString))
 
