@@ -73,7 +73,7 @@ namespace SELVINIA.Common
         /// </summary>
         public static string GetDefaultCurrencyCode(string Type, string CreditorNumber)
         {
-            string KingSoftwareLedgerNumber = null;
+            string currencyCode = null;
             if (!String.IsNullOrWhiteSpace(Type) && !String.IsNullOrWhiteSpace(CreditorNumber))
             {
                 using (var con = new OdbcConnection(KingDatabase.ConnectionString))
@@ -99,7 +99,7 @@ namespace SELVINIA.Common
                             // Convert.ToString turns both null (no row) and DBNull into an empty
                             // string. So after a successful query the result is never null, and an
                             // unmatched number returns "" rather than "Eur".
-                            KingSoftwareLedgerNumber = Convert.ToString(cmd.ExecuteScalar());
+                            currencyCode = Convert.ToString(cmd.ExecuteScalar());
                         }
                     }
                     catch (OdbcException ex)
@@ -120,9 +120,9 @@ namespace SELVINIA.Common
                 }
                 // The result stays null only if the query threw an OdbcException. That case falls
                 // through to the "Eur" default.
-                if (KingSoftwareLedgerNumber != null)
+                if (currencyCode != null)
                 {
-                    return KingSoftwareLedgerNumber;
+                    return currencyCode;
                 }
             }
             // Blank Type or creditor number skips the database and uses the "Eur" default.

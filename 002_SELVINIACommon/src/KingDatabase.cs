@@ -87,7 +87,7 @@ namespace SELVINIA.Common
         /// </summary>
         public static List<KingVATCode> LoadKingVATCodes(ImportProcessType process)
         {
-            var vatcodelogger = new List<KingVATCode>();
+            var vatcodes = new List<KingVATCode>();
 
             try
             {
@@ -138,7 +138,7 @@ namespace SELVINIA.Common
                                     // blank. For example, code 2 at 21 with account name X gives
                                     // "2 - 21% - X". The exact digits follow the decimal's own
                                     // ToString.
-                                    vatcodelogger.Add(new KingVATCode
+                                    vatcodes.Add(new KingVATCode
                                     {
                                         vatcode = reader.GetValue(0).ToString(),
                                         vatpercentage = Convert.IsDBNull(reader.GetValue(1)) ? 0 : Convert.ToDecimal(reader.GetValue(1)),
@@ -167,9 +167,9 @@ namespace SELVINIA.Common
             }
 
             // Add an extra blank record to the list.
-            vatcodelogger.Insert(0, new KingVATCode { vatcode = "NVT", vatpercentage = 0, description = "NVT - Niet van toepassing" });
+            vatcodes.Insert(0, new KingVATCode { vatcode = "NVT", vatpercentage = 0, description = "NVT - Niet van toepassing" });
 
-            return vatcodelogger;
+            return vatcodes;
         }
 
         /// <summary>
@@ -629,9 +629,9 @@ namespace SELVINIA.Common
 
                         // If no journal matches, ExecuteScalar returns null, Convert.ToInt32 turns
                         // that into 0, and the result is true.
-                        int tbooksime = Convert.ToInt32(cmd.ExecuteScalar());
+                        int btwboeken = Convert.ToInt32(cmd.ExecuteScalar());
 
-                        hulprekeningwithcreditor = tbooksime == 0 ? true : false;
+                        hulprekeningwithcreditor = btwboeken == 0 ? true : false;
                     }
                 }
                 catch (OdbcException odbcException)

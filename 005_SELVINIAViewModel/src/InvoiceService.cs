@@ -120,7 +120,7 @@ namespace SELVINIA.ViewModel
             var naam = "";
             var creditornummer = "";
             var klantnummer = "";
-            var ordernummer = "";
+            var factuurnummer = "";
             if (!string.IsNullOrWhiteSpace(DefaultDescription))
             {
                 if (Type == "GREK")
@@ -147,13 +147,13 @@ namespace SELVINIA.ViewModel
                 }
                 zoekcode = invoice.CompanyShortCode;
                 klantnummer = invoice.ExternalCustomerID;
-                ordernummer = invoice.ExternalInvoiceID;
+                factuurnummer = invoice.ExternalInvoiceID;
                 return DefaultDescription
                     .Replace("<bedrijfsnaam>", naam)
                     .Replace("<zoekcode>", zoekcode)
                     .Replace("<crediteurnummer>", creditornummer)
                     .Replace("<klantnummer>", klantnummer)
-                    .Replace("<factuurnummer>", ordernummer)
+                    .Replace("<factuurnummer>", factuurnummer)
                     .Replace("<leeg>", "");
             }
             else

@@ -136,20 +136,20 @@ namespace SELVINIA.Workflow
 
             // Only approvers that already have a record on this invoice are written.
             // LoadApproversList creates those records for every approver in the configuration.
-            foreach (WorkflowApprover matchedrule in WorkflowApproverCollectionWorkingSet)
+            foreach (WorkflowApprover matchedapprover in WorkflowApproverCollectionWorkingSet)
             {
-                WorkflowApproveInvoice approveinvoice = invoice.ApproveInvoiceCollection.FirstOrDefault(x => x.ApproverID == matchedrule.ID);
+                WorkflowApproveInvoice approveinvoice = invoice.ApproveInvoiceCollection.FirstOrDefault(x => x.ApproverID == matchedapprover.ID);
                 if (approveinvoice != null)
                 {
-                    if (matchedrule.ActiveForThisWorkflow)
+                    if (matchedapprover.ActiveForThisWorkflow)
                     {
                         approveinvoice.ApprovalStatus = ApproveInvoiceStatus.Nieuw;
-                        approveinvoice.ApproveOrder = matchedrule.ApproveOrder;
-                        approveinvoice.MatchingRules = matchedrule.MatchingRules;
+                        approveinvoice.ApproveOrder = matchedapprover.ApproveOrder;
+                        approveinvoice.MatchingRules = matchedapprover.MatchingRules;
                         // Once any approver in the set blocks the invoice, that approver and every
                         // approver processed after it are saved as blocking. Approvers processed
                         // earlier keep their own flag.
-                        if(matchedrule.DoNotBlockInvoice == false)
+                        if(matchedapprover.DoNotBlockInvoice == false)
                         {
                             doblock = true;
                         }
@@ -159,12 +159,12 @@ namespace SELVINIA.Workflow
                         }
                         else
                         {
-                            approveinvoice.DoNotBlockInvoice = matchedrule.DoNotBlockInvoice;
+                            approveinvoice.DoNotBlockInvoice = matchedapprover.DoNotBlockInvoice;
                         }
                         // A negative minimum is stored as its positive value.
-                        if (matchedrule.MinimumApprovers < 0)
+                        if (matchedapprover.MinimumApprovers < 0)
                         {
-                            matchedrule.MinimumApprovers = matchedrule.MinimumApprovers * -1;
+                            matchedapprover.MinimumApprovers = matchedapprover.MinimumApprovers * -1;
                         }
                     }
                     else
@@ -175,9 +175,9 @@ namespace SELVINIA.Workflow
                         approveinvoice.ApproveOrder = 0;
                         approveinvoice.MatchingRules = 0;
                     }
-                    approveinvoice.ApproverGroup = matchedrule.WorkflowApproverApproverGroup;
-                    approveinvoice.MinimumApprovers = matchedrule.MinimumApprovers;
-                    approveinvoice.ApproverGroupOrder = matchedrule.ApproverGroupOrder;
+                    approveinvoice.ApproverGroup = matchedapprover.WorkflowApproverApproverGroup;
+                    approveinvoice.MinimumApprovers = matchedapprover.MinimumApprovers;
+                    approveinvoice.ApproverGroupOrder = matchedapprover.ApproverGroupOrder;
                     SaveOrUpdateWorkflowApproveInvoice(approveinvoice);
                 }
             }

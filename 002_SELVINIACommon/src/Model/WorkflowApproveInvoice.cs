@@ -592,11 +592,11 @@ namespace SELVINIA.Common.Model
         /// </summary>
         public static WorkflowApproveInvoice GetApproveInvoiceByApproveInvoiceID(long ApproveInvoiceID)
         {
-            WorkflowApproveInvoice _list = new WorkflowApproveInvoice();
+            WorkflowApproveInvoice approveinvoice = new WorkflowApproveInvoice();
 
             try
             {
-                _list = SELVINIA.DAL.WorkflowApproveInvoiceDAL.GetApproveInvoiceByApproveInvoiceID(ApproveInvoiceID).Select(x => new WorkflowApproveInvoice
+                approveinvoice = SELVINIA.DAL.WorkflowApproveInvoiceDAL.GetApproveInvoiceByApproveInvoiceID(ApproveInvoiceID).Select(x => new WorkflowApproveInvoice
                 {
                     ID = x.ID,
                     AddedDate = x.AddedDate,
@@ -635,7 +635,7 @@ namespace SELVINIA.Common.Model
                 if (Logging.IsErrorLoggingEnabled())
                     _logger.Error(nameof(GetApproveInvoiceByApproveInvoiceID), ex);
             }
-            return _list;
+            return approveinvoice;
         }
 
         /// <summary>

@@ -325,11 +325,11 @@ namespace SELVINIA.DAL
                     string cmdText = "SELECT COUNT(*) FROM information_schema.tables WHERE table_name = @tablename";
                     SqlCeCommand cmd = new SqlCeCommand(cmdText, con);
                     cmd.Parameters.AddWithValue("@tablename", tablename);
-                    int columnExist = Convert.ToInt32(cmd.ExecuteScalar());
+                    int tableCount = Convert.ToInt32(cmd.ExecuteScalar());
 
                     // CreateTable runs only when no table was found, because || stops at the first
                     // true value.
-                    return ((columnExist > 0 || CreateTable(tablename)));
+                    return ((tableCount > 0 || CreateTable(tablename)));
                 }
             }
             else if (DBType == Enums.DatabaseType.SQLServer)
@@ -341,9 +341,9 @@ namespace SELVINIA.DAL
 
                     SqlCommand cmd = new SqlCommand(cmdText, con);
                     cmd.Parameters.AddWithValue("@tablename", tablename);
-                    int columnExist = Convert.ToInt32(cmd.ExecuteScalar());
+                    int tableCount = Convert.ToInt32(cmd.ExecuteScalar());
 
-                    return ((columnExist > 0 || CreateTable(tablename)));
+                    return ((tableCount > 0 || CreateTable(tablename)));
                 }
             }
             else

@@ -1571,8 +1571,8 @@ namespace SELVINIA.DAL
             {
                 // Returns the AdministratieCode of the first row that uses this account, or null
                 // when no row does.
-                var existingconfig = context.GetTable<KingConfig>().Where(kingconfig => kingconfig.Go2UBLAccount == Go2UBLAzureADAccount).Select(kingconfig => kingconfig.AdministratieCode).FirstOrDefault();
-                return existingconfig;
+                var administratieCode = context.GetTable<KingConfig>().Where(kingconfig => kingconfig.Go2UBLAccount == Go2UBLAzureADAccount).Select(kingconfig => kingconfig.AdministratieCode).FirstOrDefault();
+                return administratieCode;
             }
         }
 
@@ -1582,8 +1582,8 @@ namespace SELVINIA.DAL
             {
                 // Returns the AdministratieCode of the first row with this sharing user, or null
                 // when no row has it.
-                var existingconfig = context.GetTable<KingConfig>().Where(kingconfig => kingconfig.InvoiceSharingUser == InvoiceSharingAccount).Select(kingconfig => kingconfig.AdministratieCode).FirstOrDefault();
-                return existingconfig;
+                var administratieCode = context.GetTable<KingConfig>().Where(kingconfig => kingconfig.InvoiceSharingUser == InvoiceSharingAccount).Select(kingconfig => kingconfig.AdministratieCode).FirstOrDefault();
+                return administratieCode;
             }
         }
 

@@ -175,7 +175,7 @@ namespace SELVINIA.DAL
                 try
                 {
                     //get the last used splitlist
-                    var previoussplitlist = con.GetTable<SplitInvoiceTotal>().Join(con.GetTable<BatchScannedInvoice>(),
+                    var previousinvoiceid = con.GetTable<SplitInvoiceTotal>().Join(con.GetTable<BatchScannedInvoice>(),
                                                      SplitInvoice => SplitInvoice.ScannedInvoiceID,
                                                      invoice => invoice.ID,
                                                      (savedsplitinvoice, invoice) => new { savedsplitinvoice, invoice })
@@ -189,7 +189,7 @@ namespace SELVINIA.DAL
                     // matches no invoice and gives an empty list. LineTotal and the approver
                     // fields are not copied, so a reused split starts without amounts or edit
                     // marks.
-                    returnsplitinvoice = (from x in con.GetTable<SplitInvoiceTotal>().OrderBy(splitinvoice => splitinvoice.ID).Where(splitinvoice => splitinvoice.ScannedInvoiceID == previoussplitlist && splitinvoice.RememberForThisCreditor == true)
+                    returnsplitinvoice = (from x in con.GetTable<SplitInvoiceTotal>().OrderBy(splitinvoice => splitinvoice.ID).Where(splitinvoice => splitinvoice.ScannedInvoiceID == previousinvoiceid && splitinvoice.RememberForThisCreditor == true)
                                           select new SplitInvoiceRowDAL()
                                           {
                                               ID = x.ID,

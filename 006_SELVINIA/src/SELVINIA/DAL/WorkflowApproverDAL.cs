@@ -176,14 +176,14 @@ namespace SELVINIA.DAL
 		/// </summary>
 		public int GetMinimumApprovers(long ruleid, long groupid)
 		{
-			int minaporder = 0;
+			int minimumapprovers = 0;
 			using (var context = DatabaseDAL.Context)
 			{
 				if (ruleid > 0)
 				{
 					// The join converts group.ID to a string to meet the textual ApproverGroup
 					// column; unlike its neighbours this method has no try block.
-					var teller = context.GetTable<SQL.ApproverRuleMatch>()
+					var rulematch = context.GetTable<SQL.ApproverRuleMatch>()
 								 .Join(context.GetTable<SQL.ApproverGroup>(),
 									   approverrulematch => approverrulematch.ApproverGroup,
 									   group => Convert.ToString(group.ID),
@@ -191,13 +191,13 @@ namespace SELVINIA.DAL
 								 .Where(x => x.approverrulematch.RuleID == ruleid && x.approverrulematch.ApproverID == 0 && x.group.ID == groupid)
 								 .Select(x => x.approverrulematch).OrderByDescending(x => x.MinimumApprovers).FirstOrDefault();
 
-					if (teller != null)
+					if (rulematch != null)
 					{
-						minaporder = teller.MinimumApprovers.GetValueOrDefault(0);
+						minimumapprovers = rulematch.MinimumApprovers.GetValueOrDefault(0);
 					}
 				}
 			}
-			return minaporder;
+			return minimumapprovers;
 		}
 
         /// <summary>

@@ -20,12 +20,12 @@ namespace SELVINIA.DAL
         /// </summary>
         public List<WorkflowApproverGroupDAL> GetWorkflowApproverGroupsByKingConfigID(long KingConfigID)
         {
-            var WorkflowApprovers = new List<WorkflowApproverGroupDAL>();
+            var approvergroups = new List<WorkflowApproverGroupDAL>();
             using (var context = DatabaseDAL.Context)
             {
                 try
                 {
-                    WorkflowApprovers = context.GetTable<SQL.ApproverGroup>().Where(approvergroup => approvergroup.KingConfigID == KingConfigID).OrderBy(approvergroup => approvergroup.Name).Select(x => new WorkflowApproverGroupDAL()
+                    approvergroups = context.GetTable<SQL.ApproverGroup>().Where(approvergroup => approvergroup.KingConfigID == KingConfigID).OrderBy(approvergroup => approvergroup.Name).Select(x => new WorkflowApproverGroupDAL()
                     {
                         ID = x.ID,
                         KingConfigID = x.KingConfigID,
@@ -37,17 +37,17 @@ namespace SELVINIA.DAL
                     throw;
                 }
             }
-            return WorkflowApprovers;
+            return approvergroups;
         }
 
         public List<WorkflowApproverGroupDAL> GetWorkflowApproverGroups()
         {
-            var WorkflowApprovers = new List<WorkflowApproverGroupDAL>();
+            var approvergroups = new List<WorkflowApproverGroupDAL>();
             using (var context = DatabaseDAL.Context)
             {
                 try
                 {
-                    WorkflowApprovers = context.GetTable<SQL.ApproverGroup>().OrderBy(approvergroup => approvergroup.Name).Select(x => new WorkflowApproverGroupDAL()
+                    approvergroups = context.GetTable<SQL.ApproverGroup>().OrderBy(approvergroup => approvergroup.Name).Select(x => new WorkflowApproverGroupDAL()
                     {
                         ID = x.ID,
                         KingConfigID = x.KingConfigID,
@@ -59,7 +59,7 @@ namespace SELVINIA.DAL
                     throw;
                 }
             }
-            return WorkflowApprovers;
+            return approvergroups;
         }
 
         /// <summary>
