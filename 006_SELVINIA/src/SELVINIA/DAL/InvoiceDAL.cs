@@ -391,7 +391,7 @@ namespace SELVINIA.DAL
         public static int GetInvoiceStatusByID(long InvoiceID)
         {
             // Starts at 0 so the conversion below yields 0 when nothing is found.
-            int? Invoices = 0;
+            int? factuurStatus = 0;
 
             using (var db = DatabaseDAL.Context)
             {
@@ -399,7 +399,7 @@ namespace SELVINIA.DAL
                 {
                     // SingleOrDefault throws if more than one row shares the ID. A missing row or
                     // a null status yields null here.
-                    Invoices = (from i in db.GetTable<BatchScannedInvoice>() where i.ID == InvoiceID select i.FactuurStatus).SingleOrDefault();
+                    factuurStatus = (from i in db.GetTable<BatchScannedInvoice>() where i.ID == InvoiceID select i.FactuurStatus).SingleOrDefault();
                 }
                 catch (Exception ex)
                 {
@@ -408,7 +408,7 @@ namespace SELVINIA.DAL
             }
             // A null status, including the not-found case, converts to 0. Callers cannot tell a
             // missing invoice from status 0.
-            return Convert.ToInt32(Invoices);
+            return Convert.ToInt32(factuurStatus);
         }
 
         /// <summary>
@@ -601,7 +601,7 @@ namespace SELVINIA.DAL
                     row.UseMiscCreditor = invoice.UseMiscCreditor;
                     // With MatchNumberType 1, a user edit always records the VAT pair and requests
                     // a redirect, even if the VAT number did not change.
-                    if (UserEdited == true && invoice.MatchNumberType == 1)
+                    if (UserEdited == true && invoice.MatchNumberType == (int)Enums.Enums.MatchNumberType.Btw)
                     {
                         // Read before the VATNumber assignment below, so OldVAT holds the stored
                         // value.

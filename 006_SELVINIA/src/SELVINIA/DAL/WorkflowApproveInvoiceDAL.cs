@@ -116,7 +116,7 @@ namespace SELVINIA.DAL
             int ApproveOrderTemp = 0;
             int ApproveOrderCounter = 0;
 
-            foreach (WorkflowApproveInvoiceDAL approvalinvoice in approveinvoices.Where(x => !x.Archived && x.ApprovalStatus != (Enums.Enums.ApproveInvoiceStatus) 99 && x.ApproverID != SELVINIAAdminID).OrderBy(x => x.ApproverGroup).ThenBy(x => x.ApproverGroupOrder).ThenBy(x => x.ApproveOrder).ThenBy(x => x.ApproverID))
+            foreach (WorkflowApproveInvoiceDAL approvalinvoice in approveinvoices.Where(x => !x.Archived && x.ApprovalStatus != Enums.Enums.ApproveInvoiceStatus.Geannuleerd && x.ApproverID != SELVINIAAdminID).OrderBy(x => x.ApproverGroup).ThenBy(x => x.ApproverGroupOrder).ThenBy(x => x.ApproveOrder).ThenBy(x => x.ApproverID))
             {
                 // ApproverGroupTemp starts at 0 and the check requires it to be non-zero. So the
                 // first row always takes a new number, and rows in group 0 never share one, even
@@ -396,7 +396,7 @@ namespace SELVINIA.DAL
                                                  where invoice.KingConfigID == KingConfigID
                                                  where invoice.InvoiceType == InvoiceType
                                                  && (approveinvoice.Archived == false || approveinvoice.Archived == null)
-                                                 && approveinvoice.ApprovalStatus < 50
+                                                 && approveinvoice.ApprovalStatus < (int)Enums.Enums.ApproveInvoiceStatus.Verwerkt
                                                  && ((Enums.Enums.InvoiceStatus)invoice.FactuurStatus) != Enums.Enums.InvoiceStatus.Goedgekeurd
                                                  orderby invoice.ID
                                                  select invoice)
@@ -1373,7 +1373,7 @@ namespace SELVINIA.DAL
                 invoice.KingConfigID == KingConfigID
                 && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Goedgekeurd && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.GedeblokkeerdInKing && invoice.FactuurStatus != (int)Enums.Enums.InvoiceStatus.Geannuleerd
                 && approveinvs.Any(approveinvoice => approveinvoice.InvoiceID == invoice.ID
-                    && approveinvoice.ApprovalStatus < 50
+                    && approveinvoice.ApprovalStatus < (int)Enums.Enums.ApproveInvoiceStatus.Verwerkt
                     && (approveinvoice.Archived == false || approveinvoice.Archived == null)
                     && (ApproverID == 0 || approveinvoice.ApproverID == ApproverID)));
         }
