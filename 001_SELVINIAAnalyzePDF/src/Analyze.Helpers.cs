@@ -286,7 +286,7 @@ namespace SELVINIA.AnalyzePDF
                 XElement ele = pElement.Element(ns + pstrElementName);
                 if (ele != null)
                 {
-                    strRetVal = Convert.ToString(ele.Value);
+                    strRetVal = ele.Value;
                 }
             }
             catch (Exception ex)

@@ -85,9 +85,9 @@ namespace SELVINIA.AnalyzePDF
                                     // A row counts as line plus VAT when VATIncluded is false,
                                     // otherwise as its line total alone. For example, rows 100/21,
                                     // 50/3 and 10/0 add up to 184.
-                                    if (invoice.InvoiceTotal == invoice.FoundInvoiceVATRows.Sum(x => !Convert.ToBoolean(x.VATIncluded) ? x.InvoiceLineTotal + x.InvoiceVATTotal : x.InvoiceLineTotal))
+                                    if (invoice.InvoiceTotal == invoice.FoundInvoiceVATRows.Sum(x => !x.VATIncluded ? x.InvoiceLineTotal + x.InvoiceVATTotal : x.InvoiceLineTotal))
                                     {
-                                        invoice.InvoiceTotal = invoice.FoundInvoiceVATRows.Sum(x => !Convert.ToBoolean(x.VATIncluded) ? x.InvoiceLineTotal + x.InvoiceVATTotal : x.InvoiceLineTotal);
+                                        invoice.InvoiceTotal = invoice.FoundInvoiceVATRows.Sum(x => !x.VATIncluded ? x.InvoiceLineTotal + x.InvoiceVATTotal : x.InvoiceLineTotal);
                                         FoundVATTotal = true;
                                         return FoundVATTotal;
                                     }
@@ -152,7 +152,7 @@ namespace SELVINIA.AnalyzePDF
 
                 // The rows are only attached when their sum equals the invoice total. The shared
                 // FoundInvoiceVATRows list still keeps them.
-                if (invoice.InvoiceTotal != FoundInvoiceVATRows.Sum(x => !Convert.ToBoolean(x.VATIncluded) ? x.InvoiceLineTotal + x.InvoiceVATTotal : x.InvoiceLineTotal))
+                if (invoice.InvoiceTotal != FoundInvoiceVATRows.Sum(x => !x.VATIncluded ? x.InvoiceLineTotal + x.InvoiceVATTotal : x.InvoiceLineTotal))
                 {
                     invoice.FoundInvoiceVATRows = null;
                 }
@@ -485,7 +485,7 @@ namespace SELVINIA.AnalyzePDF
                                 if (cleanupline.Contains(Prefix))
                                 {
                                     string[] SplitStringsInLine = cleanupline.Split(Convert.ToChar(" "));
-                                    for (int i = 0; i <= Convert.ToInt32(SplitStringsInLine.Count()) - 1; i++)
+                                    for (int i = 0; i <= SplitStringsInLine.Count() - 1; i++)
                                     {
                                         // A candidate must start with the prefix and match the
                                         // pattern's full length. Its number must be at least the
@@ -591,12 +591,12 @@ namespace SELVINIA.AnalyzePDF
                                                 decimal instring;
                                                 // A failed parse leaves the value at 0.
                                                 decimal.TryParse(cleanupinspectionpattern, out instring);
-                                                decimal success;
-                                                decimal.TryParse(cleanuppattern, out success);
+                                                decimal patternnumber;
+                                                decimal.TryParse(cleanuppattern, out patternnumber);
 
 
 
-                                                if (instring >= success //string contains only numeric values, and length equals length of invoice number pattern, must be our number
+                                                if (instring >= patternnumber //string contains only numeric values, and length equals length of invoice number pattern, must be our number
                                                     && !invoice.ExternalCustomerID.Contains(cleanupinspectionpattern)
                                                     && !invoice.VATNumber.Contains(cleanupinspectionpattern)
                                                     && !OwnVATID.Replace(".", "").Replace(" ", "").Contains(inspectionlinepattern[j].Replace(".", "").Replace(" ", ""))
@@ -660,8 +660,8 @@ namespace SELVINIA.AnalyzePDF
         private static string InvoiceNumberMatchWithSpaces(string[] original, string[] line)
         {
             string retval = "";
-            int lastcount = Convert.ToInt32(original.Count());
-            for (int i = 0; i <= Convert.ToInt32(line.Count()) -1; i++)
+            int lastcount = original.Count();
+            for (int i = 0; i <= line.Count() -1; i++)
             {
                 if (line[i] == original[0])
                 {

@@ -41,9 +41,8 @@ namespace SELVINIA.AnalyzePDF
                 // with internal spaces therefore fails here and is left to the second pass over
                 // whole lines.
                 string[] splitedstring = line.Split();
-                foreach (string VATString in splitedstring)
+                foreach (string stringvat in splitedstring)
                 {
-                    string stringvat = VATString as string;
                     Regex NetherlandsVATPaternRegex = new Regex(@"(NL){0,1}\s{0,1}\d{2}.{0,1}\d{0,2}.{0,1}\d{2}.{0,1}\d{3}.{0,1}[Bb].{0,1}\d{2}");
                     // OCR often misreads the digits 0 and 1 as the letters O, I, l or Q. These
                     // pairs are rewritten to "01" before matching, so "NL8O0I..." can still match.
@@ -424,15 +423,15 @@ namespace SELVINIA.AnalyzePDF
                             {
                                 invoice.LedgerNumber = debtor.defaultledger;
                             }
-                            string KingVATTariff = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
+                            string kingVATCode = GetKingVatCode(invoice.InvoiceVATTarriff, invoice.CreditorNumber, Convert.ToBoolean(KingConfigSingleton.Instance.NoneVATCompany));
                             // A "-" in the returned code means the VAT code is uncertain. It sets
                             // NotSureAboutVATCode, and the "-" is removed before the code is
                             // stored.
-                            if (KingVATTariff.Contains("-"))
+                            if (kingVATCode.Contains("-"))
                             {
                                 invoice.NotSureAboutVATCode = true;
                             }
-                            invoice.KingVATCode = KingVATTariff.Replace("-", "");
+                            invoice.KingVATCode = kingVATCode.Replace("-", "");
                         }
                     }
                 }

@@ -77,7 +77,7 @@ namespace SELVINIA.AnalyzePDF
 
                             // Treats d as the VAT-exclusive amount. For example, 100.00 at 21%
                             // gives 21.00.
-                            var productvat = Convert.ToDecimal(d * (k.vatpercentage / 100));
+                            var productvat = d * (k.vatpercentage / 100);
                             DecimalListContainsVATTotal(ref invoice, d, k.vatpercentage, decimal.Round(productvat, 2), k.vatcode, blnFoundInvoiceTotalText);
                             // This is the same ±0.01 rate band as above, applied to the exclusive
                             // amount.
@@ -85,16 +85,14 @@ namespace SELVINIA.AnalyzePDF
                             var productvatHigh = decimal.Round(d * (k.vatpercentage + Convert.ToDecimal(0.01)) / 100, 2, MidpointRounding.AwayFromZero);
                             if (productvat < productvatHigh)
                             {
-                                var vatExclLowCheck = Convert.ToDecimal(productvat);
-                                for (decimal i = vatExclLowCheck; i <= productvatHigh; i = i + Convert.ToDecimal(0.01))
+                                for (decimal i = productvat; i <= productvatHigh; i = i + Convert.ToDecimal(0.01))
                                 {
                                     DecimalListContainsVATTotal(ref invoice, d, k.vatpercentage, decimal.Round(i, 2), k.vatcode, blnFoundInvoiceTotalText);
                                 }
                             }
                             else if (productvat > productvatHigh)
                             {
-                                var vatExclLowCheck = Convert.ToDecimal(productvat);
-                                for (decimal i = vatExclLowCheck; i >= productvatHigh; i = i + Convert.ToDecimal(-0.01))
+                                for (decimal i = productvat; i >= productvatHigh; i = i + Convert.ToDecimal(-0.01))
                                 {
                                     DecimalListContainsVATTotal(ref invoice, d, k.vatpercentage, decimal.Round(i, 2), k.vatcode, blnFoundInvoiceTotalText);
                                 }

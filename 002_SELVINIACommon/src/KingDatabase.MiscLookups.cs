@@ -308,7 +308,7 @@ namespace SELVINIA.Common
                                             // Example with unit 1 and rate 1.1: converting 100 to
                                             // euro gives 100 / 1 / 1.1 ≈ 90.91, and converting
                                             // from euro gives 100 / 1 * 1.1 = 110.
-                                            if (CalculateToEuro) result = Convert.ToDecimal(Value / ExchangeUnit / ExchangeRateEuro); else result = Convert.ToDecimal(Value / ExchangeUnit * ExchangeRateEuro);
+                                            if (CalculateToEuro) result = Value / ExchangeUnit / ExchangeRateEuro; else result = Value / ExchangeUnit * ExchangeRateEuro;
                                         }
                                         catch (Exception ex)
                                         {

@@ -198,7 +198,7 @@ namespace SELVINIA.Common.Model
                 IsNameValid("isInvoiceAlreadyUsed", Convert.ToString(isInvoiceAlreadyUsed), SkipInvoice, SplitRows, null);
                 IsNameValid("isItemNumberAlreadyUsed", Convert.ToString(isItemNumberAlreadyUsed), SkipInvoice, SplitRows, null);
                 IsNameValid("isJournalRowReferenceAlreadyUsedCurrentBatch", Convert.ToString(isJournalRowReferenceAlreadyUsedCurrentBatch), SkipInvoice, SplitRows, null);
-                IsNameValid("CurrencyCode", Convert.ToString(CurrencyCode), SkipInvoice, SplitRows, null);
+                IsNameValid("CurrencyCode", CurrencyCode, SkipInvoice, SplitRows, null);
             }
         }
         #endregion
@@ -508,7 +508,7 @@ namespace SELVINIA.Common.Model
             // always passes. In practice only the creditor and the external ID gate the lookup.
             if (!string.IsNullOrEmpty(InvoiceDate.ToString()) && CreditorNumber != null && !string.IsNullOrEmpty(CreditorNumber) && ExternalInvoiceID != null && !string.IsNullOrEmpty(ExternalInvoiceID))
             {
-                isInvoiceAlreadyUsed = Convert.ToBoolean(KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking()));
+                isInvoiceAlreadyUsed = KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking());
             }
         }
         /// <summary>
@@ -621,7 +621,7 @@ namespace SELVINIA.Common.Model
                         // Editing is off before the duplicate flag is set, so that flag's setter
                         // revalidates ExternalInvoiceID without a second lookup.
                         UserIsEditing = false;
-                        isInvoiceAlreadyUsed = Convert.ToBoolean(KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking()));
+                        isInvoiceAlreadyUsed = KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking());
                         IsCreditorLedgerBlocked = KingDatabase.IsCreditorLedgerBlocked(CreditorNumber);
                         DoNotPerformKingChecks = true;
                     }
@@ -797,7 +797,7 @@ namespace SELVINIA.Common.Model
                         {
                             if (!string.IsNullOrEmpty(InvoiceDate.ToString()) && CreditorNumber != null && !string.IsNullOrEmpty(CreditorNumber) && ExternalInvoiceID != null && !string.IsNullOrEmpty(ExternalInvoiceID))
                             {
-                                isInvoiceAlreadyUsed = Convert.ToBoolean(KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking()));
+                                isInvoiceAlreadyUsed = KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking());
                             }
                             // For sales invoices set up to take the item number from the invoice
                             // ID, only digits and spaces are copied. Any other character clears
@@ -851,7 +851,7 @@ namespace SELVINIA.Common.Model
                         }
                         else
                         {
-                            InvoiceCostBookingDate = Convert.ToDateTime(value);
+                            InvoiceCostBookingDate = value;
                         }
                     }
                 }
@@ -894,7 +894,7 @@ namespace SELVINIA.Common.Model
                         }
                         else
                         {
-                            InvoiceBookingDate = Convert.ToDateTime(value);
+                            InvoiceBookingDate = value;
                         }
 
                         PaymentCondition paymentCondition = KingDatabase.GetCreditorPaymentCondition(CreditorNumber, _InvoiceDate);
@@ -929,7 +929,7 @@ namespace SELVINIA.Common.Model
                     // Flags dates more than a month ahead or outside the current calendar year.
                     // For example, on 15 March a date of 20 April is flagged, while 10 April and 1
                     // January are not. The trailing string test is always true.
-                    if ((Convert.ToDateTime(_InvoiceDate) > System.DateTime.Now.AddMonths(1) || Convert.ToDateTime(_InvoiceDate).Year != System.DateTime.Now.Year) && string.IsNullOrWhiteSpace(Convert.ToString(_InvoiceDate)) == false)
+                    if ((_InvoiceDate > System.DateTime.Now.AddMonths(1) || _InvoiceDate.Year != System.DateTime.Now.Year) && string.IsNullOrWhiteSpace(Convert.ToString(_InvoiceDate)) == false)
                     {
                         isInvoiceDateNotThisYear = true;
                     }
@@ -939,7 +939,7 @@ namespace SELVINIA.Common.Model
                     }
                     if (!string.IsNullOrWhiteSpace(InvoiceDate.ToString()) && !string.IsNullOrWhiteSpace(CreditorNumber) && !string.IsNullOrWhiteSpace(ExternalInvoiceID))
                     {
-                        isInvoiceAlreadyUsed = Convert.ToBoolean(KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking()));
+                        isInvoiceAlreadyUsed = KingDatabase.CheckInvoiceDouble(InvoiceDate.ToString(), ExternalInvoiceID, CreditorNumber, this.CheckForCreditBoeking());
                     }
                     if (!string.IsNullOrWhiteSpace(InvoiceDate.ToString()))
                     {
@@ -1356,17 +1356,17 @@ namespace SELVINIA.Common.Model
                             // The VAT number is normalised before the lookup: dots, dashes,
                             // underscores and spaces are removed and lowercase "b" becomes "B".
                             // For example, "nl 1234.56.789.b01" becomes "nl123456789B01".
-                            CreditorNumber = Convert.ToString(KingDatabase.CheckVATNumberExists(_VATNumber.Replace(".", "").Replace("-", "").Replace("_", "").Replace(" ", "").Replace("b", "B")));
+                            CreditorNumber = KingDatabase.CheckVATNumberExists(_VATNumber.Replace(".", "").Replace("-", "").Replace("_", "").Replace(" ", "").Replace("b", "B"));
                         }
 
                         if (!String.IsNullOrWhiteSpace(VATNumber) && MatchNumberType == Convert.ToInt32(Enums.MatchNumberType.Kvk))
                         {
-                            CreditorNumber = Convert.ToString(KingDatabase.GetCreditorBasedOnKvkNumber(_VATNumber));
+                            CreditorNumber = KingDatabase.GetCreditorBasedOnKvkNumber(_VATNumber);
                         }
 
                         if (!String.IsNullOrWhiteSpace(VATNumber) && MatchNumberType == Convert.ToInt32(Enums.MatchNumberType.IBAN))
                         {
-                            CreditorNumber = Convert.ToString(KingDatabase.FindCreditorBasedOnIBAN(_VATNumber));
+                            CreditorNumber = KingDatabase.FindCreditorBasedOnIBAN(_VATNumber);
                         }
                     }
                 }
@@ -2059,24 +2059,24 @@ namespace SELVINIA.Common.Model
                 insertingInvoice.LedgerNumber = newinvoice.LedgerNumber.Left(20);
                 insertingInvoice.PaymentDescription = newinvoice.PaymentDescription.Left(200);
                 insertingInvoice.PDFLocation = newinvoice.PDFLocation;
-                insertingInvoice.SkipInvoice = Convert.ToBoolean(newinvoice.SkipInvoice);
-                insertingInvoice.UseMiscCreditor = Convert.ToBoolean(newinvoice.UseMiscCreditor);
+                insertingInvoice.SkipInvoice = newinvoice.SkipInvoice;
+                insertingInvoice.UseMiscCreditor = newinvoice.UseMiscCreditor;
                 insertingInvoice.VATNumber = newinvoice.VATNumber.Left(40);
                 insertingInvoice.CurrencyCode = newinvoice.CurrencyCode.Left(3);
                 insertingInvoice.ImportUserID = newinvoice.ImportUserID;
                 insertingInvoice.EditUserID = newinvoice.EditUserID;
                 insertingInvoice.ExportUserID = newinvoice.ExportUserID;
                 insertingInvoice.ApproveUserID = newinvoice.ApproveUserID;
-                insertingInvoice.isApproved = Convert.ToBoolean(newinvoice.isApproved);
+                insertingInvoice.isApproved = newinvoice.isApproved;
                 insertingInvoice.CustomXMLLocation = newinvoice.CustomXMLLocation;
                 insertingInvoice.InvoiceType = newinvoice.InvoiceType;
                 insertingInvoice.DAIngelezen = newinvoice.DAingelezen;
                 insertingInvoice.DAExternID = newinvoice.DAExternID;
                 insertingInvoice.FAIngelezen = newinvoice.FAingelezen;
                 insertingInvoice.KingPDFLocation = newinvoice.KingPDFLocation;
-                insertingInvoice.BlockInKing = Convert.ToBoolean(newinvoice.BlockInKing);
+                insertingInvoice.BlockInKing = newinvoice.BlockInKing;
                 insertingInvoice.BlockInKingComments = newinvoice.BlockInKingComments;
-                insertingInvoice.MatchNumberType = Convert.ToInt32(newinvoice.MatchNumberType);
+                insertingInvoice.MatchNumberType = newinvoice.MatchNumberType;
                 insertingInvoice.ItemNumber = newinvoice.ItemNumber;
                 insertingInvoice.JournalrowReferenceNumber = newinvoice.JournalrowReferenceNumber;
                 insertingInvoice.NotSureAboutVATCode = newinvoice.NotSureAboutVATCode;
@@ -2084,10 +2084,10 @@ namespace SELVINIA.Common.Model
                 insertingInvoice.ProcessorQuestion = newinvoice.ProcessorQuestion;
                 insertingInvoice.UBLLocation = newinvoice.UBLLocation;
                 insertingInvoice.ExcelLocation = newinvoice.ExcelLocation;
-                insertingInvoice.DirectDebitInvoice = Convert.ToBoolean(newinvoice.DirectDebitInvoice);
+                insertingInvoice.DirectDebitInvoice = newinvoice.DirectDebitInvoice;
                 insertingInvoice.WarehouseCreditorNumber = newinvoice.WarehouseCreditorNumber;
                 insertingInvoice.CustomPaymentConditionType = (Int32)newinvoice.CustomPaymentConditionType;
-                insertingInvoice.isReadyForExport = Convert.ToBoolean(newinvoice.isReadyForExport);
+                insertingInvoice.isReadyForExport = newinvoice.isReadyForExport;
                 return InvoiceDAL.SaveInvoice(insertingInvoice);
             }
             return 0;
@@ -2121,24 +2121,24 @@ namespace SELVINIA.Common.Model
                 changingInvoice.LedgerNumber = updatedinvoice.LedgerNumber.Left(20);
                 changingInvoice.PaymentDescription = updatedinvoice.PaymentDescription.Left(200);
                 changingInvoice.PDFLocation = updatedinvoice.PDFLocation;
-                changingInvoice.SkipInvoice = Convert.ToBoolean(updatedinvoice.SkipInvoice);
-                changingInvoice.UseMiscCreditor = Convert.ToBoolean(updatedinvoice.UseMiscCreditor);
+                changingInvoice.SkipInvoice = updatedinvoice.SkipInvoice;
+                changingInvoice.UseMiscCreditor = updatedinvoice.UseMiscCreditor;
                 changingInvoice.VATNumber = updatedinvoice.VATNumber.Left(40);
                 changingInvoice.CurrencyCode = updatedinvoice.CurrencyCode.Left(3);
                 changingInvoice.ImportUserID = updatedinvoice.ImportUserID;
                 changingInvoice.EditUserID = updatedinvoice.EditUserID;
                 changingInvoice.ExportUserID = updatedinvoice.ExportUserID;
                 changingInvoice.ApproveUserID = updatedinvoice.ApproveUserID;
-                changingInvoice.isApproved = Convert.ToBoolean(updatedinvoice.isApproved);
+                changingInvoice.isApproved = updatedinvoice.isApproved;
                 changingInvoice.CustomXMLLocation = updatedinvoice.CustomXMLLocation;
                 changingInvoice.InvoiceType = updatedinvoice.InvoiceType;
                 changingInvoice.DAIngelezen = updatedinvoice.DAingelezen;
                 changingInvoice.DAExternID = updatedinvoice.DAExternID;
                 changingInvoice.FAIngelezen = updatedinvoice.FAingelezen;
                 changingInvoice.KingPDFLocation = updatedinvoice.KingPDFLocation;
-                changingInvoice.BlockInKing = Convert.ToBoolean(updatedinvoice.BlockInKing);
+                changingInvoice.BlockInKing = updatedinvoice.BlockInKing;
                 changingInvoice.BlockInKingComments = updatedinvoice.BlockInKingComments;
-                changingInvoice.MatchNumberType = Convert.ToInt32(updatedinvoice.MatchNumberType);
+                changingInvoice.MatchNumberType = updatedinvoice.MatchNumberType;
                 changingInvoice.isReadyForExport = updatedinvoice.isReadyForExport;
                 changingInvoice.ItemNumber = updatedinvoice.ItemNumber;
                 changingInvoice.JournalrowReferenceNumber = updatedinvoice.JournalrowReferenceNumber;
@@ -2147,7 +2147,7 @@ namespace SELVINIA.Common.Model
                 changingInvoice.ProcessorQuestion = updatedinvoice.ProcessorQuestion;
                 changingInvoice.UBLLocation = updatedinvoice.UBLLocation;
                 changingInvoice.ExcelLocation = updatedinvoice.ExcelLocation;
-                changingInvoice.DirectDebitInvoice = Convert.ToBoolean(updatedinvoice.DirectDebitInvoice);
+                changingInvoice.DirectDebitInvoice = updatedinvoice.DirectDebitInvoice;
                 changingInvoice.WarehouseCreditorNumber = updatedinvoice.WarehouseCreditorNumber;
                 changingInvoice.CustomPaymentConditionType = (Int32)updatedinvoice.CustomPaymentConditionType;
                 changingInvoice.isUsed = updatedinvoice.isUsed;
@@ -2253,12 +2253,12 @@ namespace SELVINIA.Common.Model
 
         public Invoice GetInvoiceByID(Int64 InvoiceID)
         {
-            Invoice returnlist = new Invoice();
+            Invoice invoice = new Invoice();
             try
             {
                 // An unknown ID gives null from FirstOrDefault. On an exception the empty Invoice
                 // created above is returned instead.
-                returnlist =
+                invoice =
                InvoiceDAL.GetInvoiceByID(InvoiceID).Select(x => new Invoice()
                {
                    ID = x.ID,
@@ -2322,7 +2322,7 @@ namespace SELVINIA.Common.Model
                     _logger.Error("GetInvoiceByID", ex);
                 }
             }
-            return returnlist;
+            return invoice;
         }
 
         public int GetInvoiceStatusByID(Int64 InvoiceID)

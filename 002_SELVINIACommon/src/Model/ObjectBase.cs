@@ -74,14 +74,14 @@ namespace SELVINIA.Common.Model
                 if (DoNotSkipCheck)
                 {
                     #region Customer Go2UBLAzureADAccountSetForAdministration
-                    string User = KingConfigDAL.AzureADAccountSetForGo2UBL(Go2UBLAzureADAccount);
+                    string administratieCodeInUse = KingConfigDAL.AzureADAccountSetForGo2UBL(Go2UBLAzureADAccount);
                     #endregion
 
-                    if (!String.IsNullOrWhiteSpace(User))
+                    if (!String.IsNullOrWhiteSpace(administratieCodeInUse))
                     {
                         // The "DEFAULT" administration never conflicts. An account held by another
                         // administration is reported for every other code.
-                        if (!(AdministratieCode == User) && AdministratieCode != "DEFAULT")
+                        if (!(AdministratieCode == administratieCodeInUse) && AdministratieCode != "DEFAULT")
                         {
                             AddError("Go2UBLAccount", "go2UBL account kan maar aan één administratie worden toegewezen.", false);
                             return true;
@@ -100,12 +100,12 @@ namespace SELVINIA.Common.Model
                 if (DoNotSkipCheck)
                 {
                     #region Customer InvoiceSharingAccountSet
-                    string User = KingConfigDAL.InvoiceSharingAccountSet(InvoiceSharingAccount);
+                    string administratieCodeInUse = KingConfigDAL.InvoiceSharingAccountSet(InvoiceSharingAccount);
                     #endregion
 
-                    if (!String.IsNullOrWhiteSpace(User))
+                    if (!String.IsNullOrWhiteSpace(administratieCodeInUse))
                     {
-                        if (!(AdministratieCode == User) && AdministratieCode != "DEFAULT")
+                        if (!(AdministratieCode == administratieCodeInUse) && AdministratieCode != "DEFAULT")
                         {
                             AddError("InvoiceSharingUser", "InvoiceSharing account kan maar aan één administratie worden toegewezen.", false);
                             return true;
@@ -912,7 +912,7 @@ namespace SELVINIA.Common.Model
                     // DateIsBlocked returns the message to show, or an empty string when booking
                     // is allowed. The returned text is added as is, and the else branch clears
                     // only the three known texts.
-                    string blocked = Convert.ToString(KingDatabase.DateIsBlocked(Convert.ToDateTime(value)));                    
+                    string blocked = KingDatabase.DateIsBlocked(value);                    
                     #endregion                    
                     if (!string.IsNullOrEmpty(blocked))
                     {
@@ -930,7 +930,7 @@ namespace SELVINIA.Common.Model
                 if (((PropertyName == "InvoiceDate" && (Convert.ToBoolean(KingConfigSingleton.Instance.HideInvoiceBookingDateField) || Convert.ToBoolean(KingConfigSingleton.Instance.HideInvoiceCostBookingDateField))) | PropertyName == "InvoiceBookingDate" | PropertyName == "RowBookingDate" | PropertyName == "InvoiceCostBookingDate"))
                 {
                     #region Customer DateIsAvailable
-                    bool available = KingDatabase.DateIsAvailable(Convert.ToDateTime(value));
+                    bool available = KingDatabase.DateIsAvailable(value);
                     #endregion
                     if (!available)
                     {
@@ -950,7 +950,7 @@ namespace SELVINIA.Common.Model
                     // before the invoice date adds the error.
                     if (!string.IsNullOrWhiteSpace(InvoiceDate) && Information.IsDate(InvoiceDate) && Convert.ToDateTime(InvoiceDate) != DateTime.MinValue)
                     {
-                        if (Convert.ToDateTime(value) < Convert.ToDateTime(InvoiceDate))
+                        if (value < Convert.ToDateTime(InvoiceDate))
                         {
                             AddError(PropertyName, "De vervaldatum mag niet eerder zijn dan de factuurdatum.", false);
                             result = false;

@@ -86,10 +86,10 @@ namespace SELVINIA.Common.Model
             }
 
             IsDecimalValid("LineTotal", LineTotal, SkipInvoice);
-            IsNameValid("LineCurrencyCode", Convert.ToString(LineCurrencyCode), SkipInvoice);
+            IsNameValid("LineCurrencyCode", LineCurrencyCode, SkipInvoice);
             IsDecimalValid("LineVATTarriff", LineVATTarriff, SkipInvoice);
             IsDecimalValid("LineVATTotal", LineVATTotal, SkipInvoice);
-            IsNameValid("LineInvoiceReference", Convert.ToString(LineInvoiceReference), SkipInvoice);
+            IsNameValid("LineInvoiceReference", LineInvoiceReference, SkipInvoice);
             IsNameValid("RowDescription", RowDescription, SkipInvoice);
             IsDateValid("RowBookingDate", RowBookingDate, SkipInvoice);
         }
@@ -429,8 +429,8 @@ namespace SELVINIA.Common.Model
             #region Rounding Issues
             //Prevent problem with Rounding Note: Line type not in row types to be splitted, fixed amouts on order to export to king or codepointement invoice!
 
-            decimal InvoiceRowSum = Convert.ToDecimal(splitinvoicecollection.Where(x => x.LineType != "GREK" && x.LineType != "MAGGRP" && x.LineType != "MAGTUS").Sum(splitinvoice => (splitinvoice.VATIncluded) ? splitinvoice.LineTotal : splitinvoice.LineTotal + splitinvoice.LineVATTotal).Value);
-            decimal InvoiceVATSum = Convert.ToDecimal(splitinvoicecollection.Where(x => x.LineType != "GREK" && x.LineType != "MAGGRP" && x.LineType != "MAGTUS").Sum(splitinvoice => splitinvoice.LineVATTotal).Value);
+            decimal InvoiceRowSum = splitinvoicecollection.Where(x => x.LineType != "GREK" && x.LineType != "MAGGRP" && x.LineType != "MAGTUS").Sum(splitinvoice => (splitinvoice.VATIncluded) ? splitinvoice.LineTotal : splitinvoice.LineTotal + splitinvoice.LineVATTotal).Value;
+            decimal InvoiceVATSum = splitinvoicecollection.Where(x => x.LineType != "GREK" && x.LineType != "MAGGRP" && x.LineType != "MAGTUS").Sum(splitinvoice => splitinvoice.LineVATTotal).Value;
 
             //Round TotalSum to 2 decimals
             InvoiceRowSum = decimal.Round(InvoiceRowSum, 2, MidpointRounding.AwayFromZero);
@@ -573,9 +573,9 @@ namespace SELVINIA.Common.Model
                     {
                         // With VAT included the new row simply takes whatever is left of the
                         // invoice total after the existing rows, rounded to cents.
-                        splitrow.LineTotal = Convert.ToDecimal(decimal.Round(
+                        splitrow.LineTotal = decimal.Round(
                               Convert.ToDecimal(invoice.InvoiceTotal - InvoiceRowSum),
-                              2, MidpointRounding.AwayFromZero)); // No difference between Order and invoice
+                              2, MidpointRounding.AwayFromZero); // No difference between Order and invoice
                     }
                     else
                     {
@@ -620,9 +620,9 @@ namespace SELVINIA.Common.Model
                     {
                         if(invoice.InvoiceVATTotal != null && splitrow.LineVATTarriff == invoice.InvoiceVATTarriff)
                         {
-                            splitrow.LineVATTotal = Convert.ToDecimal(decimal.Round(
+                            splitrow.LineVATTotal = decimal.Round(
                                 (invoice.InvoiceVATTotal - InvoiceVATSum).GetValueOrDefault(),
-                                2, MidpointRounding.AwayFromZero));
+                                2, MidpointRounding.AwayFromZero);
                         }
                     }
 
@@ -988,7 +988,7 @@ namespace SELVINIA.Common.Model
             set
             {
                 _rowDescription = value;
-                IsNameValid("RowDescription", Convert.ToString(value), SkipInvoice);
+                IsNameValid("RowDescription", value, SkipInvoice);
                 OnPropertyChanged("RowDescription");
             }
         }
@@ -1075,7 +1075,7 @@ namespace SELVINIA.Common.Model
                     _LineInvoiceReference = value; //null and empty string
                 }
                     
-                IsNameValid("LineInvoiceReference", Convert.ToString(value), SkipInvoice);
+                IsNameValid("LineInvoiceReference", value, SkipInvoice);
                 OnPropertyChanged("LineInvoiceReference");
             }
         }
