@@ -54,7 +54,7 @@ Partial Public Class CheckInvoiceViewModel
             ' This stays the result when ProcessInvoice throws a PdfException. The initializer
             ' sets no PDFLocation, so the File.Exists check below skips keyword corrections, and
             ' the blank fields are then written over the current invoice and saved.
-            Dim emptyProcessedInvoice As New Model.Invoice With {.DoNotPerformKingChecks = True,
+            Dim processedinvoice As New Model.Invoice With {.DoNotPerformKingChecks = True,
                                                                  .UserIsEditing = False,
                                                                  .CreditorNumber = "",
                                                                  .CustomerName = "",
@@ -73,8 +73,7 @@ Partial Public Class CheckInvoiceViewModel
                                                                  .PaymentDescription = "",
                                                                  .JournalRowDescription = "",
                                                                  .ItemNumber = "",
-                                                                 .MatchNumberType = 1}
-            Dim processedinvoice As Model.Invoice = emptyProcessedInvoice
+                                                                 .MatchNumberType = MatchNumberType.Btw}
 
             Try
                 ' nieuwe factuur importeren

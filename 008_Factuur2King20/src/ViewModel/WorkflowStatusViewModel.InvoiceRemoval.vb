@@ -51,7 +51,7 @@ Namespace ViewModel
                 ' Alleen wijzigen in DB, _niet_ naar OSP zenden 
                 Try
                     ' 99 = Geannuleerd
-                    invoice.UpdateInvoiceStatus(invoice.ID, 99)
+                    invoice.UpdateInvoiceStatus(invoice.ID, InvoiceStatus.Geannuleerd)
                     If Logging.IsLoggingEnabled Then _logger.Info("     Status set to 99")
                 Catch ex As Exception
                     ' A failure to set status 99 is logged, and the remaining steps are skipped
@@ -205,7 +205,7 @@ Namespace ViewModel
                                 ' Each portal update is awaited before the next row is handled, so
                                 ' the rows are sent one after another in collection order. The 99
                                 ' matches the cancelled status written to the database.
-                                Await ChangePortalInvoiceStatus(approveInvoice, sPortalUser, sPortalPassword, 99, False)
+                                Await ChangePortalInvoiceStatus(approveInvoice, sPortalUser, sPortalPassword, ApproveInvoiceStatus.Geannuleerd, False)
                             End If
                         Catch ex As Exception
                             If Logging.IsErrorLoggingEnabled Then _logger.Error("ChangePortalInvoiceStatus", ex)

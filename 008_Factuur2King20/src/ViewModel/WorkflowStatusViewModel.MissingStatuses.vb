@@ -44,7 +44,7 @@ Partial Public Class WorkflowStatusViewModel
                     SplashScreenService.SetSplashScreenProgress(cnt, LWAPortals.Count)
                     ' The finished set passes 50 as the status argument; the deleted set passes
                     ' 99.
-                    Await ChangePortalInvoiceStatus(wap, AppAzureAccount, AppAzurePassword, 50, True)
+                    Await ChangePortalInvoiceStatus(wap, AppAzureAccount, AppAzurePassword, SELVINIA.Enums.Enums.ApproveInvoiceStatus.Verwerkt, True)
                 End If
             Catch Ex
             End Try
@@ -71,7 +71,7 @@ Partial Public Class WorkflowStatusViewModel
                     SplashScreenService.SetSplashScreenProgress(cnt, LWAPortals.Count)
                     ' The deleted set passes 99 as the status argument; the finished set passes
                     ' 50.
-                    Await ChangePortalInvoiceStatus(wap, AppAzureAccount, AppAzurePassword, 99, True)
+                    Await ChangePortalInvoiceStatus(wap, AppAzureAccount, AppAzurePassword, SELVINIA.Enums.Enums.ApproveInvoiceStatus.Geannuleerd, True)
                 End If
             Catch Ex
             End Try

@@ -272,8 +272,7 @@ Namespace ViewModel
                                     IO.File.Delete(approvedInvoiceRow.TemporaryPDFLocation)
                                 End If
                             Catch ex As Exception
-                                Dim errorDeletingTemporaryFile = ex
-                                MessageBox.Show(String.Format("Er heeft zich een fout voorgedaan tijdens het verwijderen van het tijdelijke factuurbestand: {0}{1}{1}{2}.", approvedInvoiceRow.TemporaryPDFLocation, Environment.NewLine, errorDeletingTemporaryFile.Message),
+                                MessageBox.Show(String.Format("Er heeft zich een fout voorgedaan tijdens het verwijderen van het tijdelijke factuurbestand: {0}{1}{1}{2}.", approvedInvoiceRow.TemporaryPDFLocation, Environment.NewLine, ex.Message),
                                        "Probleem bij verwijderen tijdelijk bestand",
                                        MessageBoxButton.OK,
                                        MessageBoxImage.Error)
@@ -286,8 +285,7 @@ Namespace ViewModel
                                     IO.File.Delete(TemporaryPDFLocation)
                                 End If
                             Catch ex As Exception
-                                Dim errorDeletingTemporaryFile = ex
-                                MessageBox.Show(String.Format("Er heeft zich een fout voorgedaan tijdens het verwijderen van het tijdelijke factuurbestand: {0}{1}{1}{2}.", TemporaryPDFLocation, Environment.NewLine, errorDeletingTemporaryFile.Message),
+                                MessageBox.Show(String.Format("Er heeft zich een fout voorgedaan tijdens het verwijderen van het tijdelijke factuurbestand: {0}{1}{1}{2}.", TemporaryPDFLocation, Environment.NewLine, ex.Message),
                                        "Probleem bij verwijderen tijdelijk bestand",
                                        MessageBoxButton.OK,
                                        MessageBoxImage.Error)
@@ -310,7 +308,6 @@ Namespace ViewModel
                             ' stands.
                             portalPassword = RegistrySettings.Decryptvalue(RegistrySettings.GetRegistryValue("InvoicePortalPassword"))
                         Catch ex As Exception
-                            Dim errorGettingPortalPassword = ex
                             portalPassword = RegistrySettings.GetRegistryValue("InvoicePortalPassword")
                         End Try
 
@@ -318,16 +315,15 @@ Namespace ViewModel
                         Await ChangePortalInvoiceStatus(approvedInvoiceRow,
                                                          portalUsername,
                                                          portalPassword,
-                                                         50,
+                                                         ApproveInvoiceStatus.Verwerkt,
                                                          False)
                     End If
                 Next
             Catch ex As Exception
-                Dim errorChangingApprovedStatus = ex
                 SplashScreenService.HideSplashScreen()
                 MessageBox.Show(
                     String.Format("Er heeft zich een fout voorgedaan tijdens het bijwerken van de fiattering status van factuur ""{0}"" van crediteur ""{1}"": {2}{2}{3}.",
-                                  New Object() {ApprovedInvoice.ExternalInvoiceID, ApprovedInvoice.CreditorNumber, Environment.NewLine, errorChangingApprovedStatus.Message}),
+                                  New Object() {ApprovedInvoice.ExternalInvoiceID, ApprovedInvoice.CreditorNumber, Environment.NewLine, ex.Message}),
                                   "Probleem bijwerken fiattering status",
                                   MessageBoxButton.OK,
                                   MessageBoxImage.Error)
