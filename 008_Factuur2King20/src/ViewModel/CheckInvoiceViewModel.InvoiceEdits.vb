@@ -67,9 +67,6 @@ Partial Public Class CheckInvoiceViewModel
                             End If
 
 
-                            'Gemarkeerd als ticket 4324
-                            'start-------------------------------
-
                             If (File.Exists(CType(sender, Invoice).KingPDFLocation) OrElse
                                 File.Exists(CType(sender, Invoice).PDFLocation)) Then
                                 ' Every failure in the rules, VAT, redirect, validation and
@@ -168,7 +165,7 @@ Partial Public Class CheckInvoiceViewModel
                                         End If
 
 
-                                        'Gemarkeerd als ticket 4276 or a miscreditor
+                                        'Not for a miscreditor
                                         If Not CType(sender, Invoice).CreditorNumber = KingConfiguration.SetMiscCreditor AndAlso
                                            Not CType(sender, Invoice).CreditorNumber =
                                            KingConfiguration.DefaultMiscCreditorSalesInvoice Then
@@ -210,7 +207,6 @@ Partial Public Class CheckInvoiceViewModel
                                     'These messages affect the user negatively. Let it go and try it later in the invoice
                                 End Try
                             End If
-                            'end-------------------------------
 
 
                             Dim _splitRows =

@@ -55,7 +55,7 @@ Namespace ViewModel
                             ' flag is set back to True straight after. Keep this order: logic that
                             ' checks the flag sees this write as not a user edit, and the invoice
                             ' still counts as being edited afterwards.
-                            Dim result As MessageBoxResult = MessageBoxService.Show(String.Format("Het totaal van de regels incl. BTW ({0}) en het factuurtotaal ({1}) komen niet overeen,{2}wilt u doorgaan? Het ingevoerde factuurtotaal wordt dan gewijzigd naar {0}.", Convert.ToDecimal(_InvoiceTotal).ToString("N2"), CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal.GetValueOrDefault(0).ToString("N2"), vbCrLf), "Regeltotaal niet gelijk aan factuurtotaal", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
+                            Dim result As MessageBoxResult = MessageBoxService.Show(String.Format("Het totaal van de regels incl. BTW ({0}) en het factuurtotaal ({1}) komen niet overeen,{2}wilt u doorgaan? Het ingevoerde factuurtotaal wordt dan gewijzigd naar {0}.", _InvoiceTotal.ToString("N2"), CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal.GetValueOrDefault(0).ToString("N2"), vbCrLf), "Regeltotaal niet gelijk aan factuurtotaal", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
                             If result = MessageBoxResult.Yes Then
                                 'Regeltotaal opnieuw toekennen aan factuurtotaal
                                 CType(InvoiceCollectionView.View.CurrentItem, Invoice).UserIsEditing = False
@@ -208,7 +208,6 @@ Namespace ViewModel
                 If vSplitRowIsNotDefined Then
                     'Alleen aan factuurbedrag vasthouden als er geen magazijnontvangstregels zijn
                     If _InvoiceTotal = CDec(0.0) Then
-                        Dim vInvoiceAmount As Double = Convert.ToDouble(_InvoiceTotal)
                         Dim result As MessageBoxResult = MessageBoxService.Show(String.Format("Het factuurtotaal is {0}, wilt u deze factuur verwerken als een nulfactuur?", _InvoiceTotal.ToString("N2")), "Verwerken als nulfactuur?", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.No)
                         If result = MessageBoxResult.No Then
                             Return False
@@ -269,7 +268,7 @@ Namespace ViewModel
                     ProcessNewInvoice(Me._processType)
                 End If
 
-                'Bij workflow weer opslaan en opnieuw ophalen. TFS 4225, Namens klant gewijzigd waardes niet zien
+                'Bij workflow weer opslaan en opnieuw ophalen. Namens klant gewijzigd waardes niet zien
                 If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd And _processType = ImportProcessType.ImportUBLInvoice Then
                     ' For UBL purchase imports in Scanned status, the workflow change is signalled
                     ' and then saved with False.
@@ -328,7 +327,7 @@ Namespace ViewModel
 
             End If
 
-            'Bij workflow weer opslaan en opnieuw ophalen. TFS 4225, Namens klant gewijzigd waardes niet zien
+            'Bij workflow weer opslaan en opnieuw ophalen. Namens klant gewijzigd waardes niet zien
             'Wanneer het import proces van de factuur volledig is afgerond dan de simulate change opslaan, om evt. vervolgacties uit te kunnen voeren.
             If CType(InvoiceCollectionView.View.CurrentItem, Invoice).FactuurStatus = InvoiceStatus.Geimporteerd And _processType = ImportProcessType.ImportUBLInvoice Then
                 ValueOfInterestToWorkflowChanged()
