@@ -60,10 +60,10 @@ Public Class LoadDatabaseConnection
         Try
             ' A non-empty result holds the reason the settings could not be written and ends
             ' startup.
-            Dim telegramm As String = RegistrySettings.CopyAndThenClearMySettings()
-            If telegramm IsNot String.Empty Then
+            Dim failureReason As String = RegistrySettings.CopyAndThenClearMySettings()
+            If failureReason IsNot String.Empty Then
                 SplashScreenService.HideSplashScreen()
-                MessageBoxService.Show(String.Format("Het opslaan van de configuratie instellingen in het Windows register is mislukt,{1} met de volgende reden: {0}", telegramm, Environment.NewLine), "Applicatie instellingen kunnen niet worden opgeslagen", MessageBoxButton.OK, MessageBoxImage.Error)
+                MessageBoxService.Show(String.Format("Het opslaan van de configuratie instellingen in het Windows register is mislukt,{1} met de volgende reden: {0}", failureReason, Environment.NewLine), "Applicatie instellingen kunnen niet worden opgeslagen", MessageBoxButton.OK, MessageBoxImage.Error)
                 Try
                     ' Close can throw InvalidOperationException; it is ignored so that False is
                     ' still returned.

@@ -66,15 +66,15 @@ Namespace ViewModel
                     If (CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal.HasValue AndAlso CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceVATTotal.HasValue) Then
 
 
-                        Dim _totaleninclusief As Decimal = 0
+                        Dim vatAmount As Decimal = 0
 
                         ' The VAT base is read before the FAC row is added below. With no split
                         ' rows it is the invoice's VAT total. Otherwise it is the summed VAT of
                         ' every existing non-KRD row.
                         If SplitInvoiceCollection.Count = 0 Then
-                            _totaleninclusief = CDec(CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceVATTotal)
+                            vatAmount = CDec(CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceVATTotal)
                         Else
-                            _totaleninclusief = CDec(SplitInvoiceCollection.Where(Function(x) x.LineType <> "KRD").Sum(Function(x) x.LineVATTotal))
+                            vatAmount = CDec(SplitInvoiceCollection.Where(Function(x) x.LineType <> "KRD").Sum(Function(x) x.LineVATTotal))
                         End If
 
                         ' A FAC row representing the invoice itself is added only when no split
@@ -85,7 +85,7 @@ Namespace ViewModel
                             SplitInvoiceCollection.Add(SplitRow.AddNewSplitInvoiceRow(CType(InvoiceCollectionView.View.CurrentItem, Invoice), SplitInvoiceCollection, False, KingConfigSingleton.Instance.SplitRowsVATIncluded, "FAC"))
                         End If
 
-                        Dim _treuren As Decimal = CDec(CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal)
+                        Dim invoiceTotalAmount As Decimal = CDec(CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal)
                         Dim _percentage As Decimal = CType(InvoiceCollectionView.View.CurrentItem, Invoice).PaymentCreditReductionPercentage
 
                         ' This Invoice only carries values into the KRD split row. It keeps the
@@ -94,7 +94,7 @@ Namespace ViewModel
                                 .CurrencyCode = CType(InvoiceCollectionView.View.CurrentItem, Invoice).CurrencyCode,
                                 .KingVATCode = CType(InvoiceCollectionView.View.CurrentItem, Invoice).KingVATCode,
                                 .LedgerNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).PaymentCreditReductionLedgerNumber,
-                                .InvoiceTotal = Math.Round((((_treuren - _totaleninclusief) / 100) * _percentage), 2, MidpointRounding.AwayFromZero),
+                                .InvoiceTotal = Math.Round((((invoiceTotalAmount - vatAmount) / 100) * _percentage), 2, MidpointRounding.AwayFromZero),
                                 .InvoiceDescription = InvoiceService.GenerateDescription(KingConfigSingleton.Instance.PaymentCreditReductionDefaultDescription, "KRD", CType(InvoiceCollectionView.View.CurrentItem, Invoice), LedgerCollection_GAccount),
                                 .ExternalInvoiceID = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID,
                                 .JournalrowReferenceNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalrowReferenceNumber,
@@ -213,7 +213,7 @@ Namespace ViewModel
 
                             ' InvoiceTotal was checked for a value above, so converting it here
                             ' does not meet an empty total.
-                            Dim _facorticedit As Decimal = CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal
+                            Dim invoiceTotalAmount As Decimal = CType(InvoiceCollectionView.View.CurrentItem, Invoice).InvoiceTotal
                             Dim _percentage As Decimal = CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountPercentage
 
 
@@ -224,7 +224,7 @@ Namespace ViewModel
                                         .CurrencyCode = CType(InvoiceCollectionView.View.CurrentItem, Invoice).CurrencyCode,
                                         .KingVATCode = "NVT",
                                         .LedgerNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).CreditorNumber,
-                                        .InvoiceTotal = Math.Round((_facorticedit - Math.Round(((_facorticedit / 100) * _percentage), 2, MidpointRounding.AwayFromZero)), 2, MidpointRounding.AwayFromZero),
+                                        .InvoiceTotal = Math.Round((invoiceTotalAmount - Math.Round(((invoiceTotalAmount / 100) * _percentage), 2, MidpointRounding.AwayFromZero)), 2, MidpointRounding.AwayFromZero),
                                         .InvoiceDescription = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalRowDescription,
                                         .ExternalInvoiceID = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID,
                                         .JournalrowReferenceNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalrowReferenceNumber,
@@ -239,7 +239,7 @@ Namespace ViewModel
                                    .CurrencyCode = CType(InvoiceCollectionView.View.CurrentItem, Invoice).CurrencyCode,
                                    .KingVATCode = "NVT",
                                    .LedgerNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).GAccountCreditorNumber,
-                                   .InvoiceTotal = Math.Round(((_facorticedit / 100) * _percentage), 2, MidpointRounding.AwayFromZero),
+                                   .InvoiceTotal = Math.Round(((invoiceTotalAmount / 100) * _percentage), 2, MidpointRounding.AwayFromZero),
                                    .InvoiceDescription = InvoiceService.GenerateDescription(KingConfigSingleton.Instance.GAccountDefaultDescription, "GREK", CType(InvoiceCollectionView.View.CurrentItem, Invoice), LedgerCollection_GAccount),
                                    .ExternalInvoiceID = CType(InvoiceCollectionView.View.CurrentItem, Invoice).ExternalInvoiceID,
                                    .JournalrowReferenceNumber = CType(InvoiceCollectionView.View.CurrentItem, Invoice).JournalrowReferenceNumber,

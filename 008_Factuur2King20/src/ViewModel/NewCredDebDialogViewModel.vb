@@ -199,8 +199,8 @@ Public Class NewCredDebDialogViewModel
                     ' This runs a database query every time the CompanyName error or the full
                     ' Error text is read, including from CanExecute. A match is only a warning,
                     ' but it still makes IsValid False and disables the export command.
-                    Dim doesnotexist = DoesNewRelationExist(New Relation With {.CompanyName = Me.CompanyName})
-                    If Not String.IsNullOrEmpty(doesnotexist) Then
+                    Dim existingRelation = DoesNewRelationExist(New Relation With {.CompanyName = Me.CompanyName})
+                    If Not String.IsNullOrEmpty(existingRelation) Then
                         result.Append("Deze relatie komt mogelijk al voor in de administratie" & vbNewLine)
                     End If
                 End If

@@ -2520,7 +2520,7 @@ Public Class StartScreenViewModel : Inherits NavigationViewModelBase
             Dim portalinvoiceClientPassword As String = ""
             Try
                 portalinvoiceClientPassword = RegistrySettings.Decryptvalue(RegistrySettings.GetRegistryValue("InvoicePortalPassword"))
-            Catch gce As Exception
+            Catch ex As Exception
                 portalinvoiceClientPassword = RegistrySettings.GetRegistryValue("InvoicePortalPassword")
             End Try
 

@@ -319,13 +319,13 @@ Partial Public Class WorkflowStatusViewModel : Inherits NavigationViewModelBase
 
             ' Get all invoices that are either converted or has a matchdiff
             If Logging.IsLoggingEnabled Then _logger.Info("             Get all processed invoices")
-            Dim AppoveInvoice As List(Of Invoice) = WorkflowApproveInvoice.GetAllProcessedInvoicesByKingConfigID("CRED", CInt(SelectedConfiguration.ID), CurrentApproverID)
+            Dim processedInvoices As List(Of Invoice) = WorkflowApproveInvoice.GetAllProcessedInvoicesByKingConfigID("CRED", CInt(SelectedConfiguration.ID), CurrentApproverID)
 
             If Logging.IsLoggingEnabled Then _logger.Info("             Count all processed invoices")
             ' Rows are added in ascending ID order. On an exception the collection keeps the rows
             ' added so far.
-            If AppoveInvoice.Count > 0 Then
-                For Each inv In AppoveInvoice.OrderBy(Function(x) x.ID)
+            If processedInvoices.Count > 0 Then
+                For Each inv In processedInvoices.OrderBy(Function(x) x.ID)
                     AllInvoicesCollection.Add(inv)
                 Next
 
