@@ -30,16 +30,13 @@ Partial Public Class InvoicePortalSync
         If authResult IsNot Nothing Then
 
             Dim newHttpClient As HttpClient = Nothing
-            Dim httpRequestClient As HttpClient
             Dim requestUri As Uri
 
             Try
                 newHttpClient = New HttpClient()
                 newHttpClient.Timeout = HttpClientTimeout
 
-                httpRequestClient = newHttpClient
-
-                httpRequestClient.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue(authResult.AccessTokenType, authResult.AccessToken)
+                newHttpClient.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue(authResult.AccessTokenType, authResult.AccessToken)
 
                 requestUri = New Uri(WebAPIUri, "api/InvoicesUploaded/CountInvoicesUploaded")
 
@@ -61,7 +58,7 @@ Partial Public Class InvoicePortalSync
                         Using formData As New MultipartFormDataContent()
                             formData.Add(New StringContent(serializedString))
 
-                            Using r1 As HttpResponseMessage = Await httpRequestClient.PostAsync(requestUri, formData)
+                            Using r1 As HttpResponseMessage = Await newHttpClient.PostAsync(requestUri, formData)
                                 jsonString = r1.Content.ReadAsStringAsync().Result
                             End Using
                         End Using
@@ -123,16 +120,13 @@ Partial Public Class InvoicePortalSync
         If authResult IsNot Nothing Then
 
             Dim newHttpClient As HttpClient = Nothing
-            Dim httpRequestClient As HttpClient
             Dim requestUri As Uri
 
             Try
                 newHttpClient = New HttpClient()
                 newHttpClient.Timeout = HttpClientTimeout
 
-                httpRequestClient = newHttpClient
-
-                httpRequestClient.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue(authResult.AccessTokenType, authResult.AccessToken)
+                newHttpClient.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue(authResult.AccessTokenType, authResult.AccessToken)
 
                 requestUri = New Uri(WebAPIUri, "api/InvoicesUBLWebservices/CountGo2UBLInvoices")
 
@@ -149,7 +143,7 @@ Partial Public Class InvoicePortalSync
                     Using formData As New MultipartFormDataContent()
                         formData.Add(New StringContent(serializedString))
 
-                        Using r1 As HttpResponseMessage = Await httpRequestClient.PostAsync(requestUri, formData)
+                        Using r1 As HttpResponseMessage = Await newHttpClient.PostAsync(requestUri, formData)
                             jsonString = r1.Content.ReadAsStringAsync().Result
                         End Using
                     End Using

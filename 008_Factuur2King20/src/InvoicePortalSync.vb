@@ -263,7 +263,6 @@ Partial Public Class InvoicePortalSync
     ''' JSON part was added.
     ''' </summary>
     Public Shared Function AddInvoiceToContent(ByRef content As MultipartFormDataContent, invoice As Invoice, KingConfiguration As KingConfig, AppAzureAccount As String, ApproverCollection As List(Of PortalModel.PortalApprover)) As Boolean
-        Dim invoiceInProgress As Invoice = invoice
         Try
             'Retrieve ledger info (Tbbedrfs3) for filtering
             Dim ledgerlist = KingDatabase.LoadLedgerNumbers("FAC", Nothing, Nothing)
@@ -272,7 +271,7 @@ Partial Public Class InvoicePortalSync
             'Handle SplitInvoice
             Dim splitrow As New SplitInvoiceRow
             Dim splitrowlist As New List(Of SplitInvoiceRow)
-            For Each splitinvoicerow In splitrow.GetSplitInvoicesByInvoiceID(invoiceInProgress.ID, False, False, True)
+            For Each splitinvoicerow In splitrow.GetSplitInvoicesByInvoiceID(invoice.ID, False, False, True)
                 splitrowlist.Add(splitinvoicerow)
             Next
 
@@ -310,13 +309,13 @@ Partial Public Class InvoicePortalSync
             End If
 
             ' An invoice VAT code that is not in the list leaves vatcodeselected as Nothing.
-            Dim vatcodeselected = vatcodelist.FirstOrDefault(Function(c) c.vatcode = invoiceInProgress.KingVATCode)
+            Dim vatcodeselected = vatcodelist.FirstOrDefault(Function(c) c.vatcode = invoice.KingVATCode)
 
             Dim ledgerdescr As String = ""
             ' A ledger number containing "o.a." is not looked up; the record points to the split
             ' lines instead. An unknown ledger number yields Nothing.
-            If Not invoiceInProgress.LedgerNumber.Contains("o.a.") Then
-                ledgerdescr = ledgerlist.FirstOrDefault(Function(l) l.rksnummer = invoiceInProgress.LedgerNumber)?.combined
+            If Not invoice.LedgerNumber.Contains("o.a.") Then
+                ledgerdescr = ledgerlist.FirstOrDefault(Function(l) l.rksnummer = invoice.LedgerNumber)?.combined
             Else
                 ledgerdescr = "<< zie verdeelregels"
             End If
@@ -338,33 +337,33 @@ Partial Public Class InvoicePortalSync
             ' Amounts use "N2" in the current culture, so 1234.5 becomes "1.234,50" under Dutch
             ' settings and "1,234.50" under US English. Dates are fixed to dd-MM-yyyy. InvoiceGUID
             ' is sent empty, and the GUID is taken from the sync result afterwards.
-            Dim invoicetoSync As New PortalModel.PortalInvoice With {.CreditorNumber = invoiceInProgress.CreditorNumber,
-                                              .CreditorName = invoiceInProgress.CustomerName,
+            Dim invoicetoSync As New PortalModel.PortalInvoice With {.CreditorNumber = invoice.CreditorNumber,
+                                              .CreditorName = invoice.CustomerName,
                                           .VATDescription = vatdescription,
-                                          .CurrencyCode = invoiceInProgress.CurrencyCode,
-                                          .DAIngelezen = invoiceInProgress.DAingelezen,
-                                          .ExternalCustomerID = invoiceInProgress.ExternalCustomerID,
-                                          .ExternalInvoiceID = invoiceInProgress.ExternalInvoiceID,
-                                          .FAIngelezen = invoiceInProgress.FAingelezen,
-                                          .InvoiceBookingDate = invoiceInProgress.InvoiceBookingDate.ToString("dd-MM-yyyy"),
-                                          .InvoiceCostBookingDate = invoiceInProgress.InvoiceCostBookingDate.ToString("dd-MM-yyyy"),
-                                          .InvoiceDate = invoiceInProgress.InvoiceDate.ToString("dd-MM-yyyy"),
-                                          .InvoiceDueDate = invoiceInProgress.InvoiceDueDate.ToString("dd-MM-yyyy"),
-                                          .InvoiceDescription = invoiceInProgress.InvoiceDescription,
-                                          .InvoiceTotal = invoiceInProgress.InvoiceTotal.GetValueOrDefault(0).ToString("N2"),
-                                          .InvoiceVATTotal = invoiceInProgress.InvoiceVATTotal.GetValueOrDefault(0).ToString("N2"),
-                                          .JournalRowDescription = invoiceInProgress.JournalRowDescription,
+                                          .CurrencyCode = invoice.CurrencyCode,
+                                          .DAIngelezen = invoice.DAingelezen,
+                                          .ExternalCustomerID = invoice.ExternalCustomerID,
+                                          .ExternalInvoiceID = invoice.ExternalInvoiceID,
+                                          .FAIngelezen = invoice.FAingelezen,
+                                          .InvoiceBookingDate = invoice.InvoiceBookingDate.ToString("dd-MM-yyyy"),
+                                          .InvoiceCostBookingDate = invoice.InvoiceCostBookingDate.ToString("dd-MM-yyyy"),
+                                          .InvoiceDate = invoice.InvoiceDate.ToString("dd-MM-yyyy"),
+                                          .InvoiceDueDate = invoice.InvoiceDueDate.ToString("dd-MM-yyyy"),
+                                          .InvoiceDescription = invoice.InvoiceDescription,
+                                          .InvoiceTotal = invoice.InvoiceTotal.GetValueOrDefault(0).ToString("N2"),
+                                          .InvoiceVATTotal = invoice.InvoiceVATTotal.GetValueOrDefault(0).ToString("N2"),
+                                          .JournalRowDescription = invoice.JournalRowDescription,
                                           .KingAdministratieCode = KingConfiguration.AdministratieCode,
-                                          .KingPDFLocation = invoiceInProgress.KingPDFLocation,
+                                          .KingPDFLocation = invoice.KingPDFLocation,
                                           .LedgerDescription = ledgerdescr,
                                           .InvoiceGUID = "",
-                                          .PaymentDescription = invoiceInProgress.PaymentDescription,
+                                          .PaymentDescription = invoice.PaymentDescription,
                                           .InvoiceStatus = 0,
                                           .AzureAccountName = AppAzureAccount,
-                                          .ProcessorQuestion = invoiceInProgress.ProcessorQuestion,
+                                          .ProcessorQuestion = invoice.ProcessorQuestion,
                                           .Approvercollection = ApproverCollection,
                                           .SplitRowCollection = portalsplitrowcollection,
-                                          .DirectDebitInvoice = invoiceInProgress.DirectDebitInvoice,
+                                          .DirectDebitInvoice = invoice.DirectDebitInvoice,
                                           .SELVINIAVersion = SELVINIAVersionNumber}
 
             Dim json As String = JsonConvert.SerializeObject(invoicetoSync)
@@ -374,12 +373,11 @@ Partial Public Class InvoicePortalSync
         Catch ex As Exception
             ' Any failure while building the record ends here. A message box is shown and False is
             ' returned, with no JSON part added.
-            MessageBox.Show($"Fout bij laden factuur {invoiceInProgress?.ExternalInvoiceID}: {ex.ToString()}")
+            MessageBox.Show($"Fout bij laden factuur {invoice?.ExternalInvoiceID}: {ex.ToString()}")
         End Try
         Return False
     End Function
     Public Shared Function ProcessSyncResult(syncresult As PortalModel.SyncInvoiceResult, approveinvoiceList As List(Of WorkflowApproveInvoice), invoice As Invoice) As PortalModel.SyncInvoiceResult
-        Dim invoiceinprogress As Invoice = invoice
         If Logging.IsLoggingEnabled Then _logger.Info($"   PROCESS PORTAL SYNC RESULT")
 
         'Update approve invoice record with InvoiceGUID and ApprovalGUID

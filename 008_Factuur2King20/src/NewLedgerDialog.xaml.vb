@@ -33,8 +33,7 @@ Public Class NewLedgerDialog
                 ' The exact type test excludes subclasses, which fall through to the number
                 ' lookup.
                 If newItem.GetType() Is GetType(Ledger) Then
-                    Dim text = CType(newItem, Ledger)
-                    x.SelectedItem = text
+                    x.SelectedItem = newItem
                 Else
                     ' Matches the typed text to rksnummer; no match or a null collection clears
                     ' the selection. Assumes DataContext is a NewLedgerDialogViewModel.
@@ -53,8 +52,7 @@ Public Class NewLedgerDialog
             Dim newItem = x.GetPopupBoxSelectedItem()
             If newItem IsNot Nothing Then
                 If newItem.GetType() Is GetType(CostPlace) Then
-                    Dim text = CType(newItem, CostPlace)
-                    x.SelectedItem = text
+                    x.SelectedItem = newItem
                 Else
                     x.SelectedItem = CType(DataContext, NewLedgerDialogViewModel).CostPlaceCollection?.Where(Function(f) f.KPNumber = x.DisplayText.ToString()).FirstOrDefault()
                 End If
@@ -71,8 +69,7 @@ Public Class NewLedgerDialog
             Dim newItem = x.GetPopupBoxSelectedItem()
             If newItem IsNot Nothing Then
                 If newItem.GetType() Is GetType(CostCarrier) Then
-                    Dim text = CType(newItem, CostCarrier)
-                    x.SelectedItem = text
+                    x.SelectedItem = newItem
                 Else
                     x.SelectedItem = CType(DataContext, NewLedgerDialogViewModel).CostCarrierCollection?.Where(Function(f) f.KDNumber = x.DisplayText.ToString()).FirstOrDefault()
                 End If

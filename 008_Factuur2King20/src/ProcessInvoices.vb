@@ -223,8 +223,7 @@ Public Class ProcessInvoices
             'niets doen
         End Try
 
-        For Each sFile As String In files
-            Dim selectedFile As String = sFile
+        For Each selectedFile As String In files
             ' The directory is listed again for every file, so n files cost n full listings.
             Dim pdffile As FileInfo = dir.EnumerateFiles.Where(Function(x) x.Name = selectedFile).FirstOrDefault
             count += 1
@@ -519,8 +518,7 @@ Public Class ProcessInvoices
 
         Dim findpdffolder As String = kingconfiguration.CustomDev_PDFLocation1
 
-        For Each sXMLFile As String In files
-            Dim selectedFile As String = sXMLFile
+        For Each selectedFile As String In files
             Dim xmlfile As FileInfo = dir.EnumerateFiles.Where(Function(x) x.Name = selectedFile).FirstOrDefault
             SplashScreenService.SetSplashScreenState($"Inlezen ZENNEDEX XML ""{xmlfile.Name}""")
             System.Threading.Thread.Sleep(TimeSpan.FromSeconds(0.3))
@@ -580,8 +578,7 @@ Public Class ProcessInvoices
                 Dim journaalRegelsForJournaalRegel = prodQuery2.ToList
 
                 Dim lastinvoicenumber As String = ""
-                For Each regel In journaalRegelsForJournaalRegel
-                    Dim journaalregel_rekening = regel
+                For Each journaalregel_rekening In journaalRegelsForJournaalRegel
                     invoicerowcount += 1
 
                     ' The first journal row supplies the header fields of the invoice and the
@@ -681,8 +678,7 @@ Public Class ProcessInvoices
 
         Dim files() As String = (dir.EnumerateFiles("*.xml").Select(Function(x) x.Name)).ToArray
         Array.Sort(files, New SELVINIA.Common.Helpers.StringNaturalSort(True))
-        For Each sUBLFile As String In files
-            Dim selectedFile As String = sUBLFile
+        For Each selectedFile As String In files
             Dim xmlfile As FileInfo = dir.EnumerateFiles.Where(Function(x) x.Name = selectedFile).FirstOrDefault
             SplashScreenService.SetSplashScreenState($"Inlezen UBL XML ""{xmlfile.Name}""")
 
@@ -807,7 +803,7 @@ Public Class ProcessInvoices
                                 ' VATIncluded count as they are; the others add their VAT.
                                 ' Example: 100 plus 21 VAT, and 50 including VAT, gives 171, which
                                 ' must equal InvoiceTotal.
-                                If CDec(ProcessedInvoice.InvoiceTotal) = CDec(ProcessedInvoice.FoundInvoiceVATRows.Sum(Function(x) If(x.VATIncluded = True, CDec(x.InvoiceLineTotal), CDec(x.InvoiceLineTotal) + CDec(x.InvoiceVATTotal)))) Then GenerateVATSplitRows(ProcessedInvoice, InvoiceID, ProcessedInvoice.FoundInvoiceVATRows)
+                                If CDec(ProcessedInvoice.InvoiceTotal) = ProcessedInvoice.FoundInvoiceVATRows.Sum(Function(x) If(x.VATIncluded = True, CDec(x.InvoiceLineTotal), CDec(x.InvoiceLineTotal) + CDec(x.InvoiceVATTotal))) Then GenerateVATSplitRows(ProcessedInvoice, InvoiceID, ProcessedInvoice.FoundInvoiceVATRows)
                                 ProcessedInvoice.FoundInvoiceVATRows.Clear()
                             End If
                         End If

@@ -245,8 +245,7 @@ Namespace ViewModel
             If _processType = ImportProcessType.ApproveInvoice Then
                 If SELVINIALicense.Instance.EnterpriseLicense Then
                     If CustomDevSingleton.Instance.IsDalvotorCustomDevActive() Then
-                        Dim configologic = ExportToKingConfig.Instance
-                        KingConfigUserRight = configologic.UserConfigRights
+                        KingConfigUserRight = ExportToKingConfig.Instance.UserConfigRights
                         WorkflowApproverFieldRightsCollection = KingConfigUserRight.WorkflowApproverFieldRightsCollection
                     End If
                 End If

@@ -124,7 +124,6 @@ Namespace ViewModel
             ' stored value rather than the one just built.
             _Database.ConnectionString = Decryptvalue(RegistrySettings.GetRegistryValue("ConnectionString"))
             _Database.DBType = SELVINIAVersion.Instance.DBType
-            Dim _DatabaseModel As Database = _Database
 
             Try
                 ' The result text decides the outcome. Text about creation or installation is an

@@ -150,11 +150,10 @@ Public Class ConfigKingAdministrationViewModel
     Public Sub MatchKingConfigsToODBC()
         GetActiveAdminKingConfigs()
         For Each item In KingODBCCollection
-            Dim odbcadmin = item
             ' ToLower on both sides makes "ABC" and "abc" match. An AdministratieCode or AdminName
             ' of Nothing throws here.
             Dim kingconfig = (From config In KingConfigCollection
-                Where config.AdministratieCode.ToLower = odbcadmin.AdminName.ToLower
+                Where config.AdministratieCode.ToLower = item.AdminName.ToLower
                 Select config).FirstOrDefault()
             If Not kingconfig Is Nothing Then
                 kingconfig.ODBCFound = "Bound"

@@ -74,7 +74,6 @@ Namespace ViewModel
         Private Async Function SendUpdatedApproveInvoiceToPortalAsync(workflowapproveinvoicelist As List(Of WorkflowApproveInvoice), InvoiceGUID As String, MessageBoxService As IMessageBoxService, SplashScreenService As ISplashScreenService) As Task(Of SyncInvoiceResult)
             Dim portalUser As String
             Dim portalPassword As String
-            Dim FFatality As System.Exception
             If (SELVINIAVersion.Instance.Type = SELVINIAType.MU) AndAlso SELVINIALicense.Instance.InvoicePortalLicense Then
                 SplashScreenService.ShowSplashScreen()
                 SplashScreenService.SetSplashScreenState("Doorsturen fiatteerlijst naar factuurportal...")
@@ -85,7 +84,6 @@ Namespace ViewModel
                     portalPassword = RegistrySettings.Decryptvalue(RegistrySettings.GetRegistryValue("InvoicePortalPassword"))
                 Catch ex As Exception
                     'decryptvalue againg this exception for old wrong encryption
-                    FFatality = ex
                     portalPassword = RegistrySettings.GetRegistryValue("InvoicePortalPassword")
 
                 End Try
