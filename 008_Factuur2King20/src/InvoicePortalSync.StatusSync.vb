@@ -75,7 +75,7 @@ Partial Public Class InvoicePortalSync
                 If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"   PROCESS INVOICE APPROVALSTATUS SYNC RESULT"))
                 Dim SameUpdatingAzureAccount As String = ""
                 Dim SameUpdatingAzureAccountCount As Integer = 0
-                Dim SameUpdatingInvoiceGUID As Object = Nothing
+                Dim SameUpdatingInvoiceGUID As String = ""
                 ' An empty batch counts as success and leaves the stored sync time unchanged.
                 If SyncResult.InvoiceStatusCollection.Count > 0 Then
                     If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"      Results returned: " & SyncResult.InvoiceStatusCollection.Count))
@@ -116,7 +116,7 @@ Partial Public Class InvoicePortalSync
                             If ApproveInvoiceCollectionList.Count = 1 Then
                                 If Logging.IsLoggingEnabled Then _logger.Info(String.Format($"      Found 1 ApproveInvoice result, UpdateApprovalStatus"))
                                 Me.UpdateApprovalStatus(ApproveInvoiceCollectionList, ApprovalStatusRow, SyncResult, KingConfiguration, MessageBoxService, SplashScreenService)
-                                If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName AndAlso Object.Equals(SameUpdatingInvoiceGUID, ApprovalStatusRow.InvoiceGUID) Then
+                                If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName AndAlso SameUpdatingInvoiceGUID = ApprovalStatusRow.InvoiceGUID Then
                                     SameUpdatingAzureAccountCount = SameUpdatingAzureAccountCount + 1
                                 Else
                                     SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName
@@ -146,7 +146,7 @@ Partial Public Class InvoicePortalSync
                                     ' consecutive rows for the same invoice and account. It starts at 0 when
                                     ' the invoice or account changes. The branch for a direct ApprovalGUID
                                     ' match moves the same counter.
-                                    If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName AndAlso Object.Equals(SameUpdatingInvoiceGUID, ApprovalStatusRow.InvoiceGUID) Then
+                                    If SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName AndAlso SameUpdatingInvoiceGUID = ApprovalStatusRow.InvoiceGUID Then
                                         SameUpdatingAzureAccountCount = SameUpdatingAzureAccountCount + 1
                                     Else
                                         SameUpdatingAzureAccount = ApprovalStatusRow.AzureAccountName
