@@ -956,6 +956,7 @@ Public Class ProcessInvoices
 
         Dim NewInvoice As New Invoice
         NewInvoice.SaveInvoice(NewSavedInvoice)
+        ImportInProgress.ResetImportInProgress(kingconfiguration)
 
     End Sub
 

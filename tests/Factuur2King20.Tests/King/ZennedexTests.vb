@@ -62,6 +62,8 @@ Namespace King
             Dim Culture = Thread.CurrentThread.CurrentCulture
             ' The program runs in Dutch (App.OnStartup).
             Thread.CurrentThread.CurrentCulture = New CultureInfo("nl-NL")
+            ' A multi-user install flags its configuration while an import runs.
+            SELVINIAVersion.Instance.Type = SELVINIAType.MU
             Try
                 Data.Config.CustomDev_XMLLocation1 = Path.Combine(Data.Folder, "xml")
                 Data.Config.CustomDev_PDFLocation1 = Data.Folder
@@ -78,8 +80,11 @@ Namespace King
                 Dim Saved = ProcessInvoices.GetInvoicesByKingConfigID(Data.Config.ID, "ZENNEDEX").Single
                 Assert.Equal(("Z-200", 121D, "4000"), (Saved.ExternalInvoiceID, Saved.InvoiceTotal, Saved.LedgerNumber))
                 Assert.Equal(("2", 21D, 21D), (Saved.KingVATCode, Saved.InvoiceVATTotal, Saved.InvoiceVATTarriff))
+                ' The flag is released once the journal is read, so the next import may start.
+                Assert.False(Data.Config.ImportInProgress)
             Finally
                 Thread.CurrentThread.CurrentCulture = Culture
+                SELVINIAVersion.Instance.Type = SELVINIAType.SU
             End Try
         End Sub
     End Class
