@@ -172,9 +172,9 @@ Public Class MatchWarehouseReceipt
                                                                                                 (Not String.IsNullOrWhiteSpace(x.ItemCode) AndAlso x.ItemCode = buyersitemidentification)).Count > 0 Then
                 invoiceline.FoundOnOrder = True
                 'See if we have enough quantity, first get ordersquantity of ALL lines where this product is found
-                Dim foundstock As Decimal = warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").Where(Function(x) x.ItemCodeWithSupplier = sellersitemidentification Or
-                                                                                                x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification Or
-                                                                                                x.ItemCode = buyersitemidentification).Sum(Function(x) x.ReceivedStock)
+                Dim foundstock As Decimal = warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").Where(Function(x) (Not String.IsNullOrWhiteSpace(x.ItemCodeWithSupplier) AndAlso x.ItemCodeWithSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.SupplierInformation.ItemCodeAtSupplier) AndAlso x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.ItemCode) AndAlso x.ItemCode = buyersitemidentification)).Sum(Function(x) x.ReceivedStock)
                 'Get invoicedstock
                 Dim invoicedstock As Decimal = 0
                 ' UBLLocation is always set at this point, so only ExcelLocation decides this.
@@ -190,9 +190,9 @@ Public Class MatchWarehouseReceipt
                 invoiceline.StockDifference = foundstock - invoicedstock
                 'If I skip this then I have to test to prevent any stock difference. Make sure that we try to find a match on received and expected stock
                 If invoiceline.StockDifference = 0 Then
-                    For Each w In warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").Where(Function(x) x.ItemCodeWithSupplier = sellersitemidentification Or
-                                                                                                x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification Or
-                                                                                                x.ItemCode = buyersitemidentification)
+                    For Each w In warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").Where(Function(x) (Not String.IsNullOrWhiteSpace(x.ItemCodeWithSupplier) AndAlso x.ItemCodeWithSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.SupplierInformation.ItemCodeAtSupplier) AndAlso x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.ItemCode) AndAlso x.ItemCode = buyersitemidentification))
                         w.FoundOnInvoice = True
                         w.InvoicedStock = w.ReceivedStock
                         w.InvoicedPrice = invoiceline.PriceAmount
@@ -226,14 +226,14 @@ Public Class MatchWarehouseReceipt
                         If String.IsNullOrWhiteSpace(w.ItemCode) And Not String.IsNullOrWhiteSpace(buyersitemidentification) Then w.ItemCode = buyersitemidentification
                     Next
                 End If
-                Dim itemcount = warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").Where(Function(x) x.ItemCodeWithSupplier = sellersitemidentification Or
-                                                                                                x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification Or
-                                                                                                x.ItemCode = buyersitemidentification).Distinct.Count
+                Dim itemcount = warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").Where(Function(x) (Not String.IsNullOrWhiteSpace(x.ItemCodeWithSupplier) AndAlso x.ItemCodeWithSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.SupplierInformation.ItemCodeAtSupplier) AndAlso x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.ItemCode) AndAlso x.ItemCode = buyersitemidentification)).Distinct.Count
                 ' A price difference is set only when exactly one row matches. For example, 12.50
                 ' invoiced against a buying price of 12.00 gives 0.50.
-                If itemcount = 1 Then invoiceline.PriceDifference = invoiceline.PriceAmount - warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").FirstOrDefault(Function(x) x.ItemCodeWithSupplier = sellersitemidentification Or
-                                                                                                x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification Or
-                                                                                                x.ItemCode = buyersitemidentification).BuyingPrice
+                If itemcount = 1 Then invoiceline.PriceDifference = invoiceline.PriceAmount - warehousereceiptlines.Where(Function(x) x.RowNumber <> "xxx").FirstOrDefault(Function(x) (Not String.IsNullOrWhiteSpace(x.ItemCodeWithSupplier) AndAlso x.ItemCodeWithSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.SupplierInformation.ItemCodeAtSupplier) AndAlso x.SupplierInformation.ItemCodeAtSupplier = sellersitemidentification) Or
+                                                                                                (Not String.IsNullOrWhiteSpace(x.ItemCode) AndAlso x.ItemCode = buyersitemidentification)).BuyingPrice
             Else
                 ' The item is missing from the receipt. Its VAT code is the first King VAT code
                 ' whose percentage equals the item's tax percentage.

@@ -45,4 +45,17 @@ Public Class MatchWarehouseReceiptTests
         Assert.Equal("501", Results.Single(Function(x) x.WorkWithThisReceipt).ReceiptNumber)
     End Sub
 
+    <Fact>
+    Public Sub AnInvoiceLineWithoutTheBuyersCodeCountsOnlyTheStockReceivedOfItsOwnItem()
+        ProcessWarehouseReceipt.Instance.UBLLocation = "invoice.xml"
+        ProcessWarehouseReceipt.Instance.ExcelLocation = "invoice.xlsx"
+        Dim Uncoded = Row("501", "B-200", "PB-7701")
+        Uncoded.ItemCode = ""
+        Dim Lines = New List(Of InvoiceItemLine) From {New InvoiceItemLine With {.SellersItemIdentification = "A-100", .InvoicedQuantity = 1D, .PriceAmount = 2D}}
+
+        MatchWarehouseReceipt.CompareInvoiceWithReceipt(Lines, New List(Of WarehouseReceipt) From {Row("501", "A-100", "PB-7701"), Uncoded})
+        Assert.Equal(0D, Lines.Single.StockDifference)
+        Assert.False(Uncoded.FoundOnInvoice)
+    End Sub
+
 End Class
