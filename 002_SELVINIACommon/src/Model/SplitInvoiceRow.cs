@@ -446,10 +446,11 @@ namespace SELVINIA.Common.Model
             if (LineType != "KOR" && LineType != "KRD" && LineType != "GREK" &&
             LineType != "MAGGRP" && LineType != "MAGTUS")
             {
-                // The first row, a row restored for a saved creditor setup, or the row of an item
-                // line (SavedInvoiceRow) copies the invoice given; every later row takes the
-                // remainder of the total and inherits its settings from the last FAC or MAGFAC row.
-                if (splitinvoicecollection.Count == 0 || SavedInvoiceRow)
+                // The first row (no FAC or MAGFAC row yet), a row restored for a saved creditor
+                // setup, or the row of an item line (SavedInvoiceRow) copies the invoice given;
+                // every later row takes the remainder of the total and inherits its settings from
+                // the last FAC or MAGFAC row.
+                if (!splitinvoicecollection.Any(x => x.LineType == "FAC" || x.LineType == "MAGFAC") || SavedInvoiceRow)
                 {
                     splitrow.LineType = LineType;
                     splitrow.LineCurrencyCode = invoice.CurrencyCode;
@@ -534,9 +535,8 @@ namespace SELVINIA.Common.Model
                 {
                     //Coupled to the last Invoice Item Row (FAC) Data.
                     splitrow.LineType = "FAC";
-                    // Throws when the collection has rows but none of type FAC or MAGFAC; this
-                    // branch is reached only with a non-empty collection and SavedInvoiceRow
-                    // false.
+                    // This branch is reached only when the collection holds a FAC or MAGFAC row
+                    // and SavedInvoiceRow is false.
                     SplitInvoiceRow lastfacrow = splitinvoicecollection.Last(x => x.LineType == "FAC" || x.LineType == "MAGFAC");
 
                     if(KeywordMatched)

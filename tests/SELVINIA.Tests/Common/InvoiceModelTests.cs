@@ -93,5 +93,18 @@ namespace SELVINIA.Tests.Common
             });
             Assert.Equal(20.99m, created.LineVATTotal);
         }
+
+        [Fact]
+        public void AnInvoiceRowAddedBesideOnlyACreditRestrictionRowCopiesTheInvoice()
+        {
+            long invoiceID = new Invoice().SaveInvoice(Imported(kingConfigID));
+            var rows = new FullyObservableCollection<SplitInvoiceRow>();
+            rows.Add(new SplitInvoiceRow().AddNewSplitInvoiceRow(new Invoice { DoNotPerformKingChecks = true, ID = invoiceID, InvoiceTotal = -2m, LedgerNumber = "8000", KingVATCode = "2" }, ref rows, false, false, "KRD"));
+            var invoice = new Invoice { DoNotPerformKingChecks = true, ID = invoiceID, InvoiceTotal = 121m, InvoiceVATTotal = 21m, InvoiceVATTarriff = 21m, LedgerNumber = "4000", KingVATCode = "2" };
+
+            var row = new SplitInvoiceRow().AddNewSplitInvoiceRow(invoice, ref rows, false, true, "FAC");
+            Assert.Equal(("FAC", "4000", "2", 121m), (row.LineType, row.LineLedgerNumber, row.LineKingVATCode, row.LineTotal.Value));
+        }
+
     }
 }
