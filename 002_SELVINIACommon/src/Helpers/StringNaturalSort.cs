@@ -82,7 +82,7 @@ namespace SELVINIA.Common.Helpers
                     }
                     else
                     {
-                        return -1 * Order;
+                        return Order;
                     }
                 }
 
@@ -91,7 +91,7 @@ namespace SELVINIA.Common.Helpers
                     return 0;
                 }
 
-                return Order;
+                return -1 * Order;
             }
 
 

@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using Newtonsoft.Json;
+using SELVINIA.Common.Helpers;
 using SELVINIA.Common.Model;
 using SELVINIA.Common.Singletons;
 using SELVINIA.Helpers;
@@ -106,5 +107,15 @@ namespace SELVINIA.Tests.Common
             Assert.Equal(("FAC", "4000", "2", 121m), (row.LineType, row.LineLedgerNumber, row.LineKingVATCode, row.LineTotal.Value));
         }
 
+        /// <summary>
+        /// The order the import reads a folder's files in (ProcessInvoices.vb).
+        /// </summary>
+        [Fact]
+        public void FilesAreReadInNaturalOrderWithANameBeforeItsLongerForms()
+        {
+            var files = new[] { "scan10", "scan2b", "scan2", "scan1" };
+            Array.Sort(files, new StringNaturalSort(true));
+            Assert.Equal(new[] { "scan1", "scan2", "scan2b", "scan10" }, files);
+        }
     }
 }
