@@ -13,7 +13,7 @@ Public Class KingFeedback_DebtorOrCreditor_creditornr
     Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         If value Is Nothing Then Return "Onbekend"
 
-        Return If(SELVINIA.Common.Singletons.ProcessType.Instance.ImportProcessType = Enums.ImportProcessType.ImportSalesInvoice, "Debiteurnr.", "Crediteurnr.")
+        Return If(SELVINIA.Common.Singletons.ProcessType.Instance.ImportProcessType = Enums.ImportProcessType.ImportSalesInvoice OrElse SELVINIA.Common.Singletons.ProcessType.Instance.ImportProcessType = Enums.ImportProcessType.ImportUBLSalesInvoice, "Debiteurnr.", "Crediteurnr.")
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
