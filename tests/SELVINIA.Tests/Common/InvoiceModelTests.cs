@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using Newtonsoft.Json;
+using SELVINIA.Common.Helpers;
 using SELVINIA.Common.Model;
 using SELVINIA.Common.Singletons;
 using SELVINIA.Helpers;
@@ -92,6 +93,29 @@ namespace SELVINIA.Tests.Common
                 LineVATTotal = 20.99m, LineKingVATCode = "2", RowDescription = "huur", LineType = "", RowBookingDate = DateTime.Today
             });
             Assert.Equal(20.99m, created.LineVATTotal);
+        }
+
+        [Fact]
+        public void AnInvoiceRowAddedBesideOnlyACreditRestrictionRowCopiesTheInvoice()
+        {
+            long invoiceID = new Invoice().SaveInvoice(Imported(kingConfigID));
+            var rows = new FullyObservableCollection<SplitInvoiceRow>();
+            rows.Add(new SplitInvoiceRow().AddNewSplitInvoiceRow(new Invoice { DoNotPerformKingChecks = true, ID = invoiceID, InvoiceTotal = -2m, LedgerNumber = "8000", KingVATCode = "2" }, ref rows, false, false, "KRD"));
+            var invoice = new Invoice { DoNotPerformKingChecks = true, ID = invoiceID, InvoiceTotal = 121m, InvoiceVATTotal = 21m, InvoiceVATTarriff = 21m, LedgerNumber = "4000", KingVATCode = "2" };
+
+            var row = new SplitInvoiceRow().AddNewSplitInvoiceRow(invoice, ref rows, false, true, "FAC");
+            Assert.Equal(("FAC", "4000", "2", 121m), (row.LineType, row.LineLedgerNumber, row.LineKingVATCode, row.LineTotal.Value));
+        }
+
+        /// <summary>
+        /// The order the import reads a folder's files in (ProcessInvoices.vb).
+        /// </summary>
+        [Fact]
+        public void FilesAreReadInNaturalOrderWithANameBeforeItsLongerForms()
+        {
+            var files = new[] { "scan10", "scan2b", "scan2", "scan1" };
+            Array.Sort(files, new StringNaturalSort(true));
+            Assert.Equal(new[] { "scan1", "scan2", "scan2b", "scan10" }, files);
         }
     }
 }
