@@ -25,14 +25,14 @@ Partial Public Class WorkflowStatusViewModel
             Dim tempinvoicelist = WorkflowApproveInvoice.GetToApproveInvoicesByKingConfigID(KingConfigID, InvoiceType, ApproverID)
             ' Enum.Parse throws ArgumentException unless ApprovalStatus is exactly a member name
             ' of ApproveInvoiceStatus, so a non-empty filter must match an enum name.
-            For Each tmpinv In tempinvoicelist.Where(Function(x) x.ApprovalStatus = CType(([Enum].Parse(GetType(SELVINIA.Enums.Enums.ApproveInvoiceStatus), ApprovalStatus)), SELVINIA.Enums.Enums.ApproveInvoiceStatus).ToString).OrderBy(Function(x) x.ID)
+            For Each tmpinv In tempinvoicelist.Where(Function(x) x.ApprovalStatus = [Enum].Parse(GetType(SELVINIA.Enums.Enums.ApproveInvoiceStatus), ApprovalStatus).ToString).OrderBy(Function(x) x.ID)
                 updatedinvoicelist.Add(tmpinv)
             Next
             If AlsoIncludeUBL Then
                 Dim updatedublinvoicelist As List(Of Invoice) = WorkflowApproveInvoice.GetToApproveInvoicesByKingConfigID(KingConfigID, "UBL", ApproverID)
                 ' UBL invoices get the same status filter as the requested invoice type, so both
                 ' sources narrow alike.
-                For Each tmpublinv In updatedublinvoicelist.Where(Function(x) x.ApprovalStatus = CType(([Enum].Parse(GetType(SELVINIA.Enums.Enums.ApproveInvoiceStatus), ApprovalStatus)), SELVINIA.Enums.Enums.ApproveInvoiceStatus).ToString).OrderBy(Function(x) x.ID)
+                For Each tmpublinv In updatedublinvoicelist.Where(Function(x) x.ApprovalStatus = [Enum].Parse(GetType(SELVINIA.Enums.Enums.ApproveInvoiceStatus), ApprovalStatus).ToString).OrderBy(Function(x) x.ID)
                     updatedinvoicelist.Add(tmpublinv)
                 Next
             End If
