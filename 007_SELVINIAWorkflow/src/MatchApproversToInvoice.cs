@@ -249,7 +249,7 @@ namespace SELVINIA.Workflow
                             
                             // This compares the raw ApproveOrder sum, not the rounded average used
                             // for sorting. A new value starts the next step: 1, 2, 3 and so on. A
-                            // repeat of the previous value is given 1.
+                            // repeat of the previous value shares the current step.
                             if (order != approveinvoice.ApproveOrder)
                             {
                                 // new order so increase
@@ -261,8 +261,8 @@ namespace SELVINIA.Workflow
                             else
                             {
                                 order = approveinvoice.ApproveOrder;
-                                approveinvoice.CalculatedApprovalOrder = 1;
-                                approveinvoice.CalculatedApprovalOrderBasedOnRules = 1;
+                                approveinvoice.CalculatedApprovalOrder = calculateorder;
+                                approveinvoice.CalculatedApprovalOrderBasedOnRules = calculateorder;
                             }
                         }
                     }

@@ -94,6 +94,19 @@ namespace SELVINIA.Tests.Workflow
         }
 
         [Fact]
+        public void ApproversWithTheSameOrderShareTheirStep()
+        {
+            var data = new WorkflowTestData();
+            WorkflowApprover anna = data.Approver("Anna"), bart = data.Approver("Bart"), cees = data.Approver("Cees");
+            data.Rule("[InvoiceTotal] > 0", (anna, 1, 0m), (bart, 2, 0m), (cees, 2, 0m));
+
+            var approvers = data.Match(data.Invoice(100m, "1001"));
+
+            // Anna alone takes the first step; Bart and Cees share the second.
+            Assert.Equal(new[] { 1, 2, 2 }, approvers.Select(x => x.CalculatedApprovalOrder));
+        }
+
+        [Fact]
         public void ApprovalCommentsGoToKingUntilTheWebserviceTakesThem()
         {
             var data = new WorkflowTestData();
