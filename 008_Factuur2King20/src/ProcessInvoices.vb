@@ -258,6 +258,7 @@ Public Class ProcessInvoices
                 ' saved stay saved.
                 ProcessedInvoice.PDFLocation = MoveInvoicesForProcessing(pdffile.FullName, False, "", kingconfiguration.TempPDFLocationSELVINIAServer)
             Catch ex As Exception
+                ImportInProgress.ResetImportInProgress(kingconfiguration)
                 Return String.Format($"Het bestand {pdffile.FullName} kon niet worden verplaatst naar de 'processing' map.{vbCrLf}Het systeem gaf de volgende reden: {ex.Message}")
             End Try
 
@@ -268,6 +269,7 @@ Public Class ProcessInvoices
                 Try
                     ProcessedInvoice.ExcelLocation = MoveInvoicesForProcessing(excellocation, False, "", kingconfiguration.TempPDFLocationSELVINIAServer)
                 Catch ex As Exception
+                    ImportInProgress.ResetImportInProgress(kingconfiguration)
                     Return String.Format($"Het bestand {excellocation} kon niet worden verplaatst naar de 'processing' map.{vbCrLf}Het systeem gaf de volgende reden: {ex.Message}")
                 End Try
             End If

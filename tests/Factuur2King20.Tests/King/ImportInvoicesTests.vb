@@ -4,6 +4,7 @@ Imports System.Threading
 Imports DevExpress.Mvvm
 Imports SELVINIA.AnalyzePDF
 Imports SELVINIA.Common.Model
+Imports SELVINIA.Common.Singletons
 Imports SELVINIA.Enums.Enums
 Imports SELVINIA.Helpers
 Imports UglyToad.PdfPig.Core
@@ -63,6 +64,23 @@ Namespace King
             ' What the check screen reads from the saved file when it opens the invoice (CheckInvoiceViewModel.ProcessNewInvoice).
             Dim Read = Analyze.ProcessInvoice(Saved.PDFLocation, Data.Config, ImportProcessType.ImportInvoice, New FullyObservableCollection(Of JournalRow), Data.Messages, Splash)
             Assert.Equal(("1001", "240457", #2024-03-15#, 121D), (Read.CreditorNumber, Read.ExternalInvoiceID, Read.InvoiceDate, Read.InvoiceTotal))
+        End Sub
+
+        <Fact>
+        Public Sub AScannedInvoiceThatCannotBeMovedLeavesTheNextImportFree()
+            ' A multi-user install flags its configuration while an import runs.
+            SELVINIAVersion.Instance.Type = SELVINIAType.MU
+            Try
+                ' A folder this deep leaves no room for the file name in the 200 characters of the processing path.
+                Data.Config.LocatiePDFScanBestanden = Path.Combine(Enumerable.Repeat("Inkoopfacturen", 12).Prepend(Data.Folder).ToArray)
+                Directory.CreateDirectory(Data.Config.LocatiePDFScanBestanden)
+                File.WriteAllText(Path.Combine(Data.Config.LocatiePDFScanBestanden, "factuur.pdf"), "")
+
+                Assert.StartsWith("Het bestand", ProcessInvoices.GetPDFFiles(ImportProcessType.ImportInvoice, Splash, Data.Messages, Data.Config))
+                Assert.False(ImportInProgress.CheckImportInProgress(Data.Config))
+            Finally
+                SELVINIAVersion.Instance.Type = SELVINIAType.SU
+            End Try
         End Sub
     End Class
 
