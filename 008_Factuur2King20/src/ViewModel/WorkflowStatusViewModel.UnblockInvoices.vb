@@ -157,11 +157,11 @@ Namespace ViewModel
 
                         'Any approvers do not unblock
                         Dim approveInvoicesByInvoiceID = WorkflowApproveInvoice.GetApproveInvoicesByInvoiceID(invoice.ID, False, False, 0, False)
+                        ' The setting is taken afresh for each invoice, so such an approver lifts
+                        ' the block for this invoice only.
+                        Dim InvoiceKeepBlockWhenApproved = WorkflowKeepBlockWhenApproved
                         If approveInvoicesByInvoiceID IsNot Nothing AndAlso approveInvoicesByInvoiceID.Any(Function(x) x.DoNotBlockInvoice = True) Then
-                            ' The shared flag is never set back to True, so once one invoice has
-                            ' such an approver, the block is lifted for every later invoice in
-                            ' this run as well.
-                            WorkflowKeepBlockWhenApproved = False
+                            InvoiceKeepBlockWhenApproved = False
                         End If
 
                         ' Without GREK rows the invoice is unblocked once, using its creditor
@@ -175,7 +175,7 @@ Namespace ViewModel
                                     ' loop runs once. Any retrying happens inside that method.
                                     unblockResult = Await UnblockInvoiceInKing(invoice,
                                                                                splitRow.LineLedgerNumber,
-                                                                               WorkflowKeepBlockWhenApproved,
+                                                                               InvoiceKeepBlockWhenApproved,
                                                                                invoice.TemporaryPDFLocation,
                                                                                rWebserviceLocation,
                                                                                ConfigurationTuple.AdministratieCode,
@@ -188,7 +188,7 @@ Namespace ViewModel
                             Do
                                 unblockResult = Await UnblockInvoiceInKing(invoice,
                                                                            invoice.CreditorNumber,
-                                                                           WorkflowKeepBlockWhenApproved,
+                                                                           InvoiceKeepBlockWhenApproved,
                                                                            invoice.TemporaryPDFLocation,
                                                                            rWebserviceLocation,
                                                                            ConfigurationTuple.AdministratieCode,
