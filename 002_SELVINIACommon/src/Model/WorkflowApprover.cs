@@ -260,6 +260,9 @@ namespace SELVINIA.Common.Model
              catch (Exception ExceptionInfo)
              {
                  Console.WriteLine(ExceptionInfo.Message);
+                 // Rethrown, as an empty list would read as no admin approver and make callers
+                 // create another one.
+                 throw;
              }
              return approverslist;
         }
