@@ -304,8 +304,8 @@ namespace SELVINIA.Common.Model
         /// <summary>
         /// Copies every setting onto a new data-layer object and saves it. The caller's
         /// customconfig is ignored for the default record, which is always saved with
-        /// UseCustomConfig false. Exceptions are written to the console only, so the caller cannot
-        /// tell whether the save failed.
+        /// UseCustomConfig false. Exceptions are written to the console and rethrown, so the caller
+        /// does not take a failed save for a saved one.
         /// </summary>
         public void SaveConfiguration(KingConfig kingconfig, bool customconfig)
         {
@@ -456,6 +456,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
+                throw;
             }
         }
 
