@@ -461,8 +461,8 @@ namespace SELVINIA.Common.Model
         }
 
         /// <summary>
-        /// Exceptions are written to the console and not rethrown, so a failed save leaves the
-        /// stored ID unchanged without telling the caller.
+        /// Exceptions are written to the console and rethrown, so the caller learns that the
+        /// stored ID is unchanged. The same holds for the other Save*ID methods.
         /// </summary>
         public static void SaveLastInvoiceID(long KingConfigID, int LastInvoiceID)
         {
@@ -473,7 +473,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
@@ -486,7 +486,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
@@ -499,7 +499,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
@@ -512,7 +512,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
