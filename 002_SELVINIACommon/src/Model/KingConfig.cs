@@ -304,8 +304,8 @@ namespace SELVINIA.Common.Model
         /// <summary>
         /// Copies every setting onto a new data-layer object and saves it. The caller's
         /// customconfig is ignored for the default record, which is always saved with
-        /// UseCustomConfig false. Exceptions are written to the console only, so the caller cannot
-        /// tell whether the save failed.
+        /// UseCustomConfig false. Exceptions are written to the console and rethrown, so the caller
+        /// does not take a failed save for a saved one.
         /// </summary>
         public void SaveConfiguration(KingConfig kingconfig, bool customconfig)
         {
@@ -456,12 +456,13 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
+                throw;
             }
         }
 
         /// <summary>
-        /// Exceptions are written to the console and not rethrown, so a failed save leaves the
-        /// stored ID unchanged without telling the caller.
+        /// Exceptions are written to the console and rethrown, so the caller learns that the
+        /// stored ID is unchanged. The same holds for the other Save*ID methods.
         /// </summary>
         public static void SaveLastInvoiceID(long KingConfigID, int LastInvoiceID)
         {
@@ -472,7 +473,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
@@ -485,7 +486,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
@@ -498,7 +499,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
@@ -511,7 +512,7 @@ namespace SELVINIA.Common.Model
             catch (Exception ex)
             {
                 Console.WriteLine(ex.Message);
-                return;
+                throw;
             }
         }
 
